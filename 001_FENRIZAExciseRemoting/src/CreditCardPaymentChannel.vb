@@ -1,0 +1,12 @@
+''' <summary>
+''' Use This to determine the type of credit card payment.
+''' </summary>
+Public Enum CreditCardPaymentChannel
+    ''' <summary>
+    ''' Unknown is 0, the default value of an unset field.
+    ''' </summary>
+    Unknown = 0
+    InPerson = 1
+    Mail = 2
+    Phone = 3
+End Enum

@@ -1,0 +1,122 @@
+Imports System.Web.UI.WebControls
+Imports FENRIZA.Excise.Remoting
+Imports FENRIZA.Excise.Remoting.DataLayer
+
+
+Public Class EditRDCDepartments
+    Inherits ExcisePage
+
+    Private _tRDCDepartments As cRDCDepartments = Nothing
+    Private returnItem As cRDCDepartment
+    Private dvData As DataTable
+
+    ''' <summary>
+    ''' Runs on every request, postbacks included, so the rights check happens before any grid event
+    ''' handler.
+    ''' </summary>
+    Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+        'if logged on user is allowed to admin then load page
+        If Not IsEmployee() Or Not CurrentUser.Rights.CanAccess("ViewAdminEditor") Then
+            Response.Redirect(ProperHomePage())
+        Else
+            InitPage()
+        End If
+    End Sub
+    Protected Sub InitPage()
+
+        _tRDCDepartments = New cRDCDepartments(DataLayer.DataBase, DataLayer.Globals)
+        ' Loaded on every request, postbacks included, so GetByID and CreateNew in the event
+        ' handlers have a collection to work on.
+        _tRDCDepartments.Load("SELECT * FROM [tblRDCDepartment] WITH(NOLOCK) ORDER BY [Description]")
+
+
+        ' On postbacks the grid is not bound here. Handlers that change it call FillGrid
+        ' themselves.
+        If Not Page.IsPostBack Then
+            'build the data table to display
+            Dim dvData As DataTable = _tRDCDepartments.GetDataTable
+
+            'bind the data to the Grid
+            grvItems.DataSource = dvData
+            grvItems.DataBind()
+        End If
+    End Sub
+    Protected Sub btnCreateNew_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnCreateNew.Click
+        'creates a new item for us
+        NewItem()
+
+
+    End Sub
+    ''' <summary>
+    ''' EditIndex is taken from the row count before FillGrid rebinds, so it points one past the
+    ''' last row shown so far.
+    ''' </summary>
+    Private Sub NewItem()
+
+        returnItem = _tRDCDepartments.CreateNew
+
+        returnItem.Description = ""
+        returnItem.FeeAmount = 0
+        returnItem.RenewalMonth = 0
+        returnItem.NeedsReturns = False
+        returnItem.Active = True
+
+        'set the grid to edit mode
+        grvItems.EditIndex = grvItems.Rows.Count
+
+        FillGrid()
+
+    End Sub
+    Protected Sub grvItems_RowEditing(sender As Object, e As GridViewEditEventArgs) Handles grvItems.RowEditing
+
+        grvItems.EditIndex = e.NewEditIndex
+        FillGrid()
+
+    End Sub
+
+    Protected Sub grvItems_RowCancelingEdit(sender As Object, e As System.Web.UI.WebControls.GridViewCancelEditEventArgs) Handles grvItems.RowCancelingEdit
+
+        grvItems.EditIndex = -1
+        FillGrid()
+    End Sub
+
+    Protected Sub grvItems_RowUpdating(sender As Object, e As System.Web.UI.WebControls.GridViewUpdateEventArgs) Handles grvItems.RowUpdating
+
+        ' DataKeys needs DataKeyNames set on the grid. The key is the ID of the row being edited.
+        returnItem = _tRDCDepartments.GetByID(grvItems.DataKeys(e.RowIndex).Value)
+
+        ' Cell indexes follow the column order in the markup, and each cell's first control must
+        ' be a TextBox or CType throws.
+        returnItem.Description = CType(grvItems.Rows(e.RowIndex).Cells(2).Controls(0), TextBox).Text
+        ' CDec throws on empty or non-numeric text such as "" or "abc", and then nothing is saved.
+        returnItem.FeeAmount = CDec(CType(grvItems.Rows(e.RowIndex).Cells(3).Controls(0), TextBox).Text)
+        returnItem.RenewalMonth = CType(grvItems.Rows(e.RowIndex).Cells(4).Controls(0), TextBox).Text
+        ' Text converts to Boolean only as "True", "False" or a number, with "0" giving False. Any
+        ' other text throws.
+        returnItem.NeedsReturns = CType(grvItems.Rows(e.RowIndex).Cells(5).Controls(0), TextBox).Text
+        returnItem.Active = CType(grvItems.Rows(e.RowIndex).Cells(6).Controls(0), TextBox).Text
+
+
+        ' LastGlobalLoadTime is set only after Save returns without throwing.
+        returnItem.Save(FENRIZALib.FENRIZATime.Now)
+
+        'set global last update time
+        LastGlobalLoadTime = FENRIZALib.FENRIZATime.Now
+
+        'reset the edit index
+        grvItems.EditIndex = -1
+
+        FillGrid()
+
+    End Sub
+
+    Private Sub FillGrid()
+        'build the data table to display
+        dvData = _tRDCDepartments.GetDataTable
+
+        'bind the data to the Grid
+        grvItems.DataSource = dvData
+        grvItems.DataBind()
+    End Sub
+
+End Class

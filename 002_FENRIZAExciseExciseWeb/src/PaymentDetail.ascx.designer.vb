@@ -1,0 +1,47 @@
+Partial Public Class PaymentDetail
+
+    '''<summary>
+    '''ddlYear control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents ddlYear As Global.System.Web.UI.WebControls.DropDownList
+
+    '''<summary>
+    '''rptPayment control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents rptPayment As Global.System.Web.UI.WebControls.Repeater
+
+    '''<summary>
+    '''lblNoPayments control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents lblNoPayments As Global.System.Web.UI.WebControls.Label
+
+    '''<summary>
+    '''btnConvertPayments control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents btnConvertPayments As Global.System.Web.UI.WebControls.Button
+
+    '''<summary>
+    '''rptPaymentAllocs control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents rptPaymentAllocs As Global.System.Web.UI.WebControls.Repeater
+End Class

@@ -1,0 +1,12 @@
+''' <summary>
+''' The page's control fields are declared in its designer partial class.
+''' </summary>
+Public Class ReturnsUpload
+    Inherits System.Web.UI.Page
+
+    Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+
+    End Sub
+
+
+End Class

@@ -1,0 +1,24 @@
+Option Strict On
+Option Explicit On
+
+
+Partial Public Class UserTitleBarMobile
+
+    '''<summary>
+    '''litPageTitle control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents litPageTitle As Global.System.Web.UI.WebControls.Literal
+
+    '''<summary>
+    '''hlUser control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents hlUser As Global.System.Web.UI.WebControls.HyperLink
+End Class

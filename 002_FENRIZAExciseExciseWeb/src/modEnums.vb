@@ -1,0 +1,9 @@
+Public Class modEnums
+    ''' <summary>
+    ''' No explicit values are given, so AddNew is 0 and EditExisting is 1.
+    ''' </summary>
+    Public Enum enumReturnEditMode
+        AddNew
+        EditExisting
+    End Enum
+End Class
