@@ -3,7 +3,7 @@
 set -euo pipefail
 cd "$(dirname "$0")/.."
 need=()
-for p in mono-complete mono-fastcgi-server4 nginx-light mariadb-server; do
+for p in mono-complete mono-fastcgi-server4 nginx-light mariadb-server fonts-dejavu-core; do
   dpkg -s "$p" >/dev/null 2>&1 || need+=("$p")
 done
 if [ ${#need[@]} -gt 0 ]; then

@@ -9,4 +9,7 @@ Public Enum CreditCardPaymentChannel
     InPerson = 1
     Mail = 2
     Phone = 3
+    ' Names the callers use: a POS pin pad is in person; Web is none of the three.
+    POS = InPerson
+    Web = 4
 End Enum

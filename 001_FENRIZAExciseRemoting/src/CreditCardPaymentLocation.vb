@@ -7,4 +7,8 @@ Public Enum CreditCardPaymentLocation
     ''' </summary>
     InPerson = 0
     Online = 1
+    ' Names the callers use: WEB is Online, the ALOHA counter is in person.
+    WEB = Online
+    ALOHA = InPerson
+    Outside = 2
 End Enum

@@ -466,6 +466,16 @@ Public Class ExciseDataLayer
         End Get
     End Property
 
+    Public Function NewcReturn() As cReturn
+        Return CF.NewcReturn()
+    End Function
+
+    Public Function NewcPaymentAllocation(piPaymentAllocationID As Integer) As cPaymentAllocation
+        Dim loAllocation As cPaymentAllocation = CF.NewcPaymentallocation()
+        loAllocation.Load(piPaymentAllocationID)
+        Return loAllocation
+    End Function
+
     Private _Tag As Object
     Property Tag As Object
         Get
@@ -572,7 +582,7 @@ Public Class ExciseDataLayer
         MyBase.New()
         SetDatabase(System.Configuration.ConfigurationManager.AppSettings("ConnectionString"))
     End Sub
-    Public Function AddLoginHistoryEntry(pUserID As Integer, ByRef tFENRIZAUser As FENRIZAUser, psHostAddress As String, psSource As String) As Integer
+    Public Function AddLoginHistoryEntry(pUserID As Integer, ByRef tFENRIZAUser As FENRIZAUser, psHostAddress As String, Optional psSource As String = Nothing) As Integer
         Dim plh As cLoginHistories = New cLoginHistories(DataBase, Globals)
         Dim lh As cLoginHistory = plh.CreateNew()
 

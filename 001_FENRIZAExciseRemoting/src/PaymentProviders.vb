@@ -890,7 +890,7 @@ Public Class PaymentProviders
     ''' </summary>
     Private Function HandlePaymentExpressRequest(Of T As PaymentExpressCommonRequest, R As PaymentExpressCommonResponse)(client As RestClient, jsonRequest As T, process As String, handleError As Action(Of IRestResponse(Of R), String)) As R
         Dim request As New RestRequest("api/action/epayment")
-        Dim requestBody As String = JsonConvert.SerializeObject(jsonRequest, Formatting.None, New JsonSerializerSettings With {.NullValueHandling = NullValueHandling.Ignore})
+        Dim requestBody As String = JsonConvert.SerializeObject(jsonRequest, Newtonsoft.Json.Formatting.None, New JsonSerializerSettings With {.NullValueHandling = NullValueHandling.Ignore})
         request.AddParameter("application/json", requestBody, ParameterType.RequestBody)
         'Never Log Password Here
         Dim loggedRequestBody As String = requestBody
@@ -1087,7 +1087,7 @@ Public Class PaymentProviders
             .product = Settings.ECheckPaymentProviderProduct,
             .previousStatus = PaymentExpressStatus.activation_pending.ToString
         }
-        Dim requestBody As String = JsonConvert.SerializeObject(json, Formatting.None, New JsonSerializerSettings With {.NullValueHandling = NullValueHandling.Ignore})
+        Dim requestBody As String = JsonConvert.SerializeObject(json, Newtonsoft.Json.Formatting.None, New JsonSerializerSettings With {.NullValueHandling = NullValueHandling.Ignore})
         ' AddObject adds each property as a request parameter, and on this GET they go into the
         ' query string. requestBody above is built only for the log lines.
         request.AddObject(json)
@@ -1245,6 +1245,13 @@ Public Class PaymentProviders
         upmACHAccount = 2
         upmExternalApi = 3
         upmVoucher = 4
+        ' Names the callers use for the same methods.
+        CreditCard = upmCreditCard
+        Credit = upmCreditCard
+        ECheck = upmECheck
+        Check = upmECheck
+        electronic = upmECheck
+        ACH = upmACHAccount
     End Enum
     Public Property CheckAccountHolderName() As String
         Get
@@ -2110,6 +2117,8 @@ Public Class PaymentProviders
             String.Empty
         Dim strEmessage As String =
             String.Empty
+        Dim bolCommunicationFailure As Boolean =
+            False
         If bolTestRequest Then
             cPaySimpleLog.PSAskInfo(PayingUser.UserCode, decAmount)
             returnStrings =

@@ -1126,7 +1126,7 @@ Public Class cAccount
                     ' rates.
                     If Not r Is Nothing AndAlso (r.IsUnpaidActive Or Not r.IsNeeded) Then
                         r.Status = If(Me(iNewMonth, iNewYear) AndAlso (Me.IsActive OrElse r.SubmittedDate <> Date.MinValue), "A", "I").ToString()
-                        r.TaxRate = GlobalClass.PeriodRates.GetByPeriod(iNewYear, iNewMonth).Item(r.AccountID, r.ReturnYear, r.ReturnMonth)
+                        r.TaxRate = GlobalClass.PeriodRates.GetByPeriod(iNewYear, iNewMonth).TaxRatePercentageCustom(r.AccountID, r.ReturnYear, r.ReturnMonth)
                         ' Sub-account detail is re-synced only for returns that remain unpaid and
                         ' active.
                         If r.IsUnpaidActive Then r.UseSubAccountDetail = Me.HasSubAccounts

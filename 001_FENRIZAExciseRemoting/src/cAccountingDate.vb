@@ -895,7 +895,7 @@ Public Class cAccountingDate
             Dim snapsql As String = String.Format("Insert into  tblSnapshotGroup (SourceTable, SourceTableId, reason) values ('{0}',{1},'{2}');   SELECT SCOPE_IDENTITY()", tableName, recId, reasonTag)
             Dim snapShotGroupId As Integer = Convert.ToInt32(_DB.ExecuteScalar(snapsql))
 
-            For Each pmt In oPayments
+            For Each pmt As cPendingPayment In oPayments
                 ' All group updates are collected and sent as one batch in a single call.
                 sb.AppendLine(String.Format("update tblPendingPayment set groupid={0} where [PendingPaymentID]={1} ", snapShotGroupId, pmt.PendingPaymentID))
             Next

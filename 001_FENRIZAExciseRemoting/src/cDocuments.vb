@@ -451,6 +451,8 @@ Public Class cDocument
     Public Enum DocumentOverwriteTypes
         Overwrite = 0
         AppendPage = 1
+        ' The upload page's name for keeping the existing pages.
+        DontOverwriteIfNameMatches = AppendPage
     End Enum
 
     Public Function StoreBitmap(ByVal pImageBytes As Byte()(), pOverWriteMode As DocumentOverwriteTypes, Optional ByVal infoMessages As System.Collections.Specialized.StringCollection = Nothing) As Boolean

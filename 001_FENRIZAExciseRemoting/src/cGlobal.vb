@@ -395,7 +395,7 @@ Public Class cGlobal
     Public Sub Load(ByVal psSettingsGroup As String)
         SettingsGroup = psSettingsGroup
     End Sub
-    Public Sub LogMessage(ByVal psMessage As String, ByVal pEx As System.Exception, Optional ByVal pErrorType As System.Diagnostics.TraceEventType = TraceEventType.Error)
+    Public Sub LogMessage(ByVal psMessage As String, Optional ByVal pEx As System.Exception = Nothing, Optional ByVal pErrorType As System.Diagnostics.TraceEventType = TraceEventType.Error)
         ' Messages are dropped silently when no delegate is attached. pShownToUser is always False
         ' from here.
         If delegateLogMessage IsNot Nothing Then delegateLogMessage.Invoke(psMessage, pEx, pErrorType, False)

@@ -11,8 +11,8 @@ Imports FENRIZA.SharedRemoting
 <Serializable()>
 <FENRIZATableInfo("tblLetterTemplate", "Holds the Letter Templates for Correspondence",
     FENRIZATableInfo.eClassType.Public, FENRIZATableInfo.eCollectionOrItem.Individual,
-    False, False,
-    , , "cLetterTemplate", "cLetterTemplates", True)>
+    ExcludeAudit:=False, ExcludeModify:=False,
+    SingleClassName:="cLetterTemplate", CollectionClassName:="cLetterTemplates", HasGlobalPointer:=True)>
 Public Class cLetterTemplate
     Inherits FENRIZA.SharedRemoting.FENRIZABaseClassItem
 

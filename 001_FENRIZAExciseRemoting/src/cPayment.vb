@@ -588,7 +588,7 @@ Public Class cPayment
                         remainingAmount = SetAppliedAmount(remainingAmount, tPaymentAllocation.Fee2Applied, tPaymentAllocation.Fee2Balance)
                     Case Me.GlobalClass.Settings.Fee3Position
                         remainingAmount = SetAppliedAmount(remainingAmount, tPaymentAllocation.Fee3Paid, tPaymentAllocation.Fee3Balance)
-                    Case Me.GlobalClass.Settings(sCustomPayApplyWaterfall)
+                    Case Me.GlobalClass.Settings.TaxPrincipalPosition(sCustomPayApplyWaterfall)
                         remainingAmount = SetAppliedAmount(remainingAmount, tPaymentAllocation.PrincipalApplied, tPaymentAllocation.PrincipalBalance)
                 End Select
             Next

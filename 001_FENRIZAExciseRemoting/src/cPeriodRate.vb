@@ -87,13 +87,13 @@ Public Class cPeriodRate
     ''' period query uses the parameters, but the fee start check below uses Me.ReturnYear and
     ''' Me.ReturnMonth.
     ''' </summary>
-    Public ReadOnly Property TaxRatePercentageCustom(AccountID As Integer, ReturnYear As Integer, ReturnMonth As Integer) As Double
+    Default Public ReadOnly Property TaxRatePercentageCustom(AccountID As Integer, ReturnYear As Integer, ReturnMonth As Integer) As Double
         Get
             Dim ret = 0.0
             ' Only a value starting with "f" (any case) or exactly "0" returns the stored rate
             ' without touching the database. Any other value still runs the period query. Only
             ' "1" or a value starting with "t" also runs the district lookup.
-            Dim SettingEnableTblPeriodRatePhysicalBusinessLocation = GetSetting("EnableTblPeriodRatePhysicalBusinessLocation")
+            Dim SettingEnableTblPeriodRatePhysicalBusinessLocation = GlobalClass.Settings.GetSettingValue("EnableTblPeriodRatePhysicalBusinessLocation")
 
             If SettingEnableTblPeriodRatePhysicalBusinessLocation.ToLower().StartsWith("f") Then '' setting use is false
                 ret = TaxRatePercentage
@@ -238,7 +238,7 @@ Public Class cPeriodRate
                 Return L_TaxRatePercentage
             End If
 
-            Dim SettingEnableTblPeriodRatePhysicalBusinessLocation = GetSetting("EnableTblPeriodRatePhysicalBusinessLocation")
+            Dim SettingEnableTblPeriodRatePhysicalBusinessLocation = GlobalClass.Settings.GetSettingValue("EnableTblPeriodRatePhysicalBusinessLocation")
 
             If SettingEnableTblPeriodRatePhysicalBusinessLocation = "1" Or SettingEnableTblPeriodRatePhysicalBusinessLocation.ToLower().StartsWith("t") Then
                 Dim L_DistrictTaxRatePercetage As Double = 0.0

@@ -24,6 +24,10 @@ Partial Public Class cQueryHistory
         MyBase.New()
         Init()
     End Sub
+    Public Sub New(ByRef pDB As FENRIZA.SharedRemoting.FENRIZADataBase)
+        MyBase.New(pDB, Nothing)
+        Init()
+    End Sub
 
 #End Region
 

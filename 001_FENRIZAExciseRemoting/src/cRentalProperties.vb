@@ -328,7 +328,7 @@ Public Class cRentalProperties
     ''' nothing is deleted or saved if any error is found. Only after a clean pass are today's
     ''' properties deleted and each row saved. Returns True when psbErrors is still empty.
     ''' </summary>
-    Public Function ExcelDatasetImport24(ByVal dsData As DataSet, ByVal psbErrors As Text.StringBuilder, ByVal idDeleteExistingProperties As Boolean) As Boolean
+    Public Function ExcelDatasetImport24(ByVal dsData As DataSet, ByVal psbErrors As System.Text.StringBuilder, ByVal idDeleteExistingProperties As Boolean) As Boolean
         Dim dt1 As Data.DataTable = dsData.Tables(0)
 
         Dim liExcelRowIndex As Integer = 0
@@ -536,7 +536,7 @@ Public Class cRentalProperties
     ''' Same two-pass import as ExcelDatasetImport24, using the longer layout. The one
     ''' difference is that the community value is shortened before it is stored.
     ''' </summary>
-    Public Function ExcelDatasetImport28(ByVal dsData As DataSet, ByVal psbErrors As Text.StringBuilder, ByVal idDeleteExistingProperties As Boolean) As Boolean
+    Public Function ExcelDatasetImport28(ByVal dsData As DataSet, ByVal psbErrors As System.Text.StringBuilder, ByVal idDeleteExistingProperties As Boolean) As Boolean
         Dim dt1 As Data.DataTable = dsData.Tables(0)
 
         Dim liExcelRowIndex As Integer = 0

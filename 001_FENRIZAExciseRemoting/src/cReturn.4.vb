@@ -6,6 +6,7 @@ Partial Public Class cReturn
 
     Public Const cAmendingUp As String = "AmendingUp"
     Public Const cAmendingDown As String = "AmendingDown"
+    Public Const FieldStatus As String = "Status"
 
 #Region "AmendState"
 

@@ -467,7 +467,7 @@ Partial Public Class cReturn
         Dim i As Integer = -1
         Dim pr As cPeriodRate = Nothing
 
-        Me.GlobalClass.CurrentAccountId = Me.AccountID
+        Me._DB.CurrentAccountId = Me.AccountID
         strText.Append("function GetPerDiemRateForMonthAfterDueDate(monthsafterduedate)" & vbCrLf)
         strText.Append("{" & vbCrLf)
         strText.Append(" switch (monthsafterduedate)" & vbCrLf)

@@ -469,7 +469,7 @@ Optional currentlySubmitting As Boolean = False)
 
         Dim lTempTaxDue As Decimal = Me.GetCalculatedTotalTaxDue
 
-        Dim lTaxRate As Decimal = CDec(PeriodRate.TaxRate(Me.AccountID, Me.ReturnYear, Me.ReturnMonth))
+        Dim lTaxRate As Decimal = CDec(PeriodRate.TaxRatePercentageCustom(Me.AccountID, Me.ReturnYear, Me.ReturnMonth))
 
         TaxRate = lTaxRate
         Dim lRateToUse As Decimal = TaxRate

@@ -133,24 +133,24 @@ Public Class cRiseReport
 					If Not tExcisePropertyParses.SalesTaxNumberExists(tPP.SalesTaxNumber) Then
 						If Not tExcisePropertyParses.Exists(tPP.KEY) Then
 							' IN DOR, NOT IN EXCISE -->> ADD
-							ExciseDB.ExecuteNonQuery(tPP.yADD)
+							ExciseDB.ExecuteNonQuery(tPP.InsertSQL(True, False))
 						Else
-							ExciseDB.ExecuteNonQuery(tPP.yCORRECTION)
+							ExciseDB.ExecuteNonQuery(tPP.InsertSQL(True, True))
 						End If
 					Else
 						' IN DOR & IN EXCISE --> CORRECT
-						ExciseDB.ExecuteNonQuery(tPP.yCORRECTION)
+						ExciseDB.ExecuteNonQuery(tPP.InsertSQL(True, True))
 					End If
 				Else
 					If tPP.KEY <> "" Then
 						If Not tExcisePropertyParses.Exists(tPP.KEY) Then
 							' IN DOR not in Excise a new Account
-							ExciseDB.ExecuteNonQuery(tPP.yADD)
+							ExciseDB.ExecuteNonQuery(tPP.InsertSQL(True, False))
 						Else
-							ExciseDB.ExecuteNonQuery(tPP.yCORRECTION)
+							ExciseDB.ExecuteNonQuery(tPP.InsertSQL(True, True))
 						End If
 					Else
-						ExciseDB.ExecuteNonQuery(tPP.yADD)
+						ExciseDB.ExecuteNonQuery(tPP.InsertSQL(True, False))
 					End If
 				End If
 			Next

@@ -224,5 +224,9 @@ Partial Public Class cSettings
         MyBase.New()
         Init()
     End Sub
+    Public Sub New(ByRef pDB As FENRIZA.SharedRemoting.FENRIZADataBase)
+        MyBase.New(pDB, Nothing)
+        Init()
+    End Sub
 
 End Class

@@ -228,33 +228,33 @@ Imports FENRIZA.SharedRemoting.Attributes
             Dim bValid As Boolean = True
             'AddRecord User
             If .Address1.Trim <> "" Then
-                pCorrespondence.Address(liStart) = .UserName.Trim
+                pCorrespondence.AddressLineByNumber(liStart) = .UserName.Trim
                 liStart += 1
             End If
             If .Address1.Trim <> "" Then
-                pCorrespondence.Address(liStart) = .Address1.Trim
+                pCorrespondence.AddressLineByNumber(liStart) = .Address1.Trim
                 liStart += 1
             Else
                 bValid = False 'Line 1 is Required
             End If
             If .Address2.Trim <> "" Then
-                pCorrespondence.Address(liStart) = .Address2.Trim
+                pCorrespondence.AddressLineByNumber(liStart) = .Address2.Trim
                 liStart += 1
             End If
             If .City.Trim <> "" Then
-                pCorrespondence.Address(liStart) = .City.Trim & ", " & .State.Trim & " " & .Zip.Trim
+                pCorrespondence.AddressLineByNumber(liStart) = .City.Trim & ", " & .State.Trim & " " & .Zip.Trim
                 liStart += 1
             Else
                 bValid = False 'City is Required
             End If
             If .UserCountry.Trim <> "" AndAlso .UserCountry.Trim.ToLower <> "usa" Then
-                pCorrespondence.Address(liStart) = .UserCountry.Trim
+                pCorrespondence.AddressLineByNumber(liStart) = .UserCountry.Trim
                 liStart += 1
             End If
             If bValid = False Then
                 'Blank out the rest
                 For liBlank As Integer = 1 To 5
-                    pCorrespondence.Address(liBlank) = ""
+                    pCorrespondence.AddressLineByNumber(liBlank) = ""
                 Next
             End If
 

@@ -254,10 +254,7 @@ End Class
 
 <Serializable()>
 <FENRIZA.SharedRemoting.Attributes.FENRIZATableInfo("tblSetting", "Application Level Configuration Settings", SharedRemoting.Attributes.FENRIZATableInfo.eClassType.Class_for_a_database_Table, SharedRemoting.Attributes.FENRIZATableInfo.eCollectionOrItem.Class_is_Item,
-                            ,
-                            ,
-                            ,
-                            "cSetting", "cSettings", , True)>
+                            SingleClassName:="cSetting", CollectionClassName:="cSettings", IsSettingsClass:=True)>
 Public Class cSetting
     Inherits ExciseBaseDataItem
 

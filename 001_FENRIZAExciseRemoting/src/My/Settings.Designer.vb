@@ -49,6 +49,15 @@ Namespace My
                 Return CType(Me("ExciseDataLayer_PartnerService_PartnerWebSvcs"),String)
             End Get
         End Property
+        
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("127.0.0.1")>  _
+        Public ReadOnly Property EmailServerAddress() As String
+            Get
+                Return CType(Me("EmailServerAddress"),String)
+            End Get
+        End Property
     End Class
 End Namespace
 

@@ -1,8 +1,0 @@
-Imports Xunit
-
-Public Class SmokeTests
-    <Fact>
-    Public Sub Runs()
-        Assert.Equal(4, 2 + 2)
-    End Sub
-End Class
