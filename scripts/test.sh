@@ -4,4 +4,11 @@ set -euo pipefail
 cd "$(dirname "$0")/.."
 export MONO_IOMAP=all
 dotnet build Excise.sln -nologo -v q
-dotnet test Excise.sln --no-build -nologo
+log=$(mktemp)
+status=0
+dotnet test Excise.sln --no-build -nologo 2>&1 | tee "$log" || status=$?
+# One closing line over all test projects.
+sed -n 's/.*Failed: *\([0-9]*\), Passed: *\([0-9]*\),.*/\1 \2/p' "$log" |
+  awk '{f+=$1; p+=$2} END {printf "%d passed, %d failed\n", p, f}'
+rm -f "$log"
+exit $status
