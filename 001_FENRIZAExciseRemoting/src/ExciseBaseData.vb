@@ -44,12 +44,14 @@ Public Class ExciseBaseDataCollection(Of T As FENRIZABaseClassItem)
     End Sub
 
     ''' <summary>
-    ''' Items are made with New(pDB, pGlobal) where T has it (the Excise items); other items, such
-    ''' as cAudit, are made by the base with the database only.
+    ''' Items are made with New(pDB, pGlobal) where T has it; other items, such as cAudit, are made
+    ''' by the base with the database only, and an Excise item among them still gets GlobalClass.
     ''' </summary>
     Protected Overrides Function CreateItem() As T
         Dim ctor As System.Reflection.ConstructorInfo = GetType(T).GetConstructor(New Type() {GetType(FENRIZADataBase).MakeByRefType(), GetType(cGlobal).MakeByRefType()})
-        If ctor Is Nothing Then Return MyBase.CreateItem()
-        Return DirectCast(ctor.Invoke(New Object() {_DB, GlobalClass}), T)
+        If ctor IsNot Nothing Then Return DirectCast(ctor.Invoke(New Object() {_DB, GlobalClass}), T)
+        Dim item As T = MyBase.CreateItem()
+        If TypeOf item Is ExciseBaseDataItem Then DirectCast(CObj(item), ExciseBaseDataItem).GlobalClass = GlobalClass
+        Return item
     End Function
 End Class
