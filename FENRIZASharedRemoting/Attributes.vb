@@ -96,7 +96,6 @@ Namespace FENRIZA.SharedRemoting.Attributes
 
         <Flags()>
         Public Enum eCollectionOrItem
-            None = 0
             Collection = 1
             Item = 2
             CollectionAndItem = Collection Or Item

@@ -42,6 +42,7 @@ Namespace FENRIZA.SharedRemoting
 
         Private Sub New(ByVal t As Type)
             TableInfo = DirectCast(System.Attribute.GetCustomAttribute(t, GetType(FENRIZATableInfo), True), FENRIZATableInfo)
+            If TableInfo Is Nothing Then TableInfo = FindInfoNamingClass(t)
             TableName = If(TableInfo Is Nothing, "", TableInfo.TableName)
             For Each pd As PropertyDescriptor In TypeDescriptor.GetProperties(t)
                 Dim attr As DBColumn = TryCast(pd.Attributes(GetType(DBColumn)), DBColumn)
@@ -62,6 +63,28 @@ Namespace FENRIZA.SharedRemoting
                 If PrimaryKey Is Nothing Then PrimaryKey = Columns(0)
             End If
         End Sub
+
+        ''' <summary>
+        ''' For an item class without FENRIZATableInfo of its own: the FENRIZATableInfo in the
+        ''' same assembly whose SingleClassName names the class (its collection's, e.g.).
+        ''' </summary>
+        Private Shared Function FindInfoNamingClass(ByVal t As Type) As FENRIZATableInfo
+            Dim types As Type()
+            Try
+                types = t.Assembly.GetTypes()
+            Catch ex As Reflection.ReflectionTypeLoadException
+                types = ex.Types.Where(Function(x) x IsNot Nothing).ToArray()
+            End Try
+            For Each other As Type In types
+                Dim info As FENRIZATableInfo = Nothing
+                Try
+                    info = DirectCast(System.Attribute.GetCustomAttribute(other, GetType(FENRIZATableInfo), False), FENRIZATableInfo)
+                Catch ex As Exception
+                End Try
+                If info IsNot Nothing AndAlso String.Equals(info.SingleClassName, t.Name, StringComparison.OrdinalIgnoreCase) Then Return info
+            Next
+            Return Nothing
+        End Function
 
         Public Function Find(ByVal Name As String) As ColumnMap
             Dim col As ColumnMap = Nothing

@@ -37,16 +37,52 @@ Namespace FENRIZA.SharedRemoting
         End Property
 
         ''' <summary>
-        ''' Makes a new, empty item for this collection. By default T's New(pDB) constructor, or
-        ''' New() with the database set afterwards.
+        ''' Makes a new, empty item for this collection. By default T's New(pDB) constructor;
+        ''' failing that a New(pDB, …) whose other arguments are this collection's public fields
+        ''' or properties of those types (such as a GlobalClass); failing that New() with the
+        ''' database set afterwards.
         ''' </summary>
         Protected Overridable Function CreateItem() As T
-            Dim ctor As Reflection.ConstructorInfo = GetType(T).GetConstructor(New Type() {GetType(FENRIZADataBase).MakeByRefType()})
-            If ctor Is Nothing Then ctor = GetType(T).GetConstructor(New Type() {GetType(FENRIZADataBase)})
-            If ctor IsNot Nothing Then Return DirectCast(ctor.Invoke(New Object() {_DB}), T)
+            Dim ctors As Reflection.ConstructorInfo() = GetType(T).GetConstructors().OrderBy(Function(c) c.GetParameters().Length).ToArray()
+            For Each ctor As Reflection.ConstructorInfo In ctors
+                Dim params As Reflection.ParameterInfo() = ctor.GetParameters()
+                If params.Length = 0 OrElse ParamType(params(0)) IsNot GetType(FENRIZADataBase) Then Continue For
+                Dim args(params.Length - 1) As Object
+                args(0) = _DB
+                Dim bComplete As Boolean = True
+                For i As Integer = 1 To params.Length - 1
+                    If Not TryGetMemberOfType(ParamType(params(i)), args(i)) Then
+                        bComplete = False
+                        Exit For
+                    End If
+                Next
+                If bComplete Then Return DirectCast(ctor.Invoke(args), T)
+            Next
             Dim item As T = Activator.CreateInstance(Of T)()
             item._DB = _DB
             Return item
+        End Function
+
+        Private Shared Function ParamType(ByVal p As Reflection.ParameterInfo) As Type
+            If p.ParameterType.IsByRef Then Return p.ParameterType.GetElementType()
+            Return p.ParameterType
+        End Function
+
+        ''' <summary>The value of this collection's public field or property of the given type.</summary>
+        Private Function TryGetMemberOfType(ByVal pType As Type, ByRef Value As Object) As Boolean
+            For Each fi As Reflection.FieldInfo In Me.GetType().GetFields(Reflection.BindingFlags.Public Or Reflection.BindingFlags.Instance)
+                If fi.FieldType Is pType Then
+                    Value = fi.GetValue(Me)
+                    Return True
+                End If
+            Next
+            For Each pi As Reflection.PropertyInfo In Me.GetType().GetProperties(Reflection.BindingFlags.Public Or Reflection.BindingFlags.Instance)
+                If pi.PropertyType Is pType AndAlso pi.CanRead AndAlso pi.GetIndexParameters().Length = 0 Then
+                    Value = pi.GetValue(Me, Nothing)
+                    Return True
+                End If
+            Next
+            Return False
         End Function
 
 #Region " Properties "

@@ -236,7 +236,7 @@ Namespace FENRIZA.SharedRemoting
         ''' Converts a database (or loosely typed) value to a property type. NULL gives "" for
         ''' strings, Date.MinValue for dates, Nothing for nullables and 0/False for other values.
         ''' </summary>
-        Public Shared Function ConvertFromDB(ByVal Value As Object, ByVal TargetType As Type) As Object
+        Friend Shared Function ConvertFromDB(ByVal Value As Object, ByVal TargetType As Type) As Object
             Dim underlying As Type = Nullable.GetUnderlyingType(TargetType)
             If Value Is Nothing OrElse IsDBNull(Value) Then
                 If underlying IsNot Nothing Then Return Nothing
@@ -392,7 +392,7 @@ Namespace FENRIZA.SharedRemoting
                     iRows = _DB.ExecuteNonQuery(cmd)
                 End Using
                 If iRows > 0 Then
-                    WriteAudit("UPDATE", AuditXml(changed, True), AuditXml(changed, False))
+                    WriteAudit("UPDATE", changed)
                 End If
             Else
                 iRows = 1
@@ -409,8 +409,7 @@ Namespace FENRIZA.SharedRemoting
                 iRows = _DB.ExecuteNonQuery(cmd)
             End Using
             If iRows > 0 Then
-                Dim sXml As String = AuditXml(Map.Columns, False)
-                WriteAudit("DELETE", sXml, sXml)
+                WriteAudit("DELETE", Map.Columns)
             End If
             _ChangedFields.Clear()
             Return iRows
@@ -452,12 +451,18 @@ Namespace FENRIZA.SharedRemoting
             Return Convert.ToString(v, CultureInfo.InvariantCulture)
         End Function
 
-        ''' <summary>One tblAudit row, unless the table is excluded or NeedsAudit is off. Errors are ignored.</summary>
-        Private Sub WriteAudit(ByVal Action As String, ByVal OldXml As String, ByVal NewXml As String)
+        ''' <summary>
+        ''' One tblAudit row for the columns, unless the table is excluded or NeedsAudit is off:
+        ''' for an UPDATE the old and new values, for a DELETE the row's values in both. Errors are
+        ''' ignored.
+        ''' </summary>
+        Private Sub WriteAudit(ByVal Action As String, ByVal cols As IEnumerable(Of ColumnMap))
             If Not _NeedsAudit Then Return
             If Map.TableInfo Is Nothing OrElse Map.TableInfo.ExcludeAudit Then Return
             If String.Equals(GetTableName(), "tblAudit", StringComparison.OrdinalIgnoreCase) Then Return
             Try
+                Dim NewXml As String = AuditXml(cols, False)
+                Dim OldXml As String = If(Action = "UPDATE", AuditXml(cols, True), NewXml)
                 Using cmd As DbCommand = _DB.GetCommand("INSERT INTO tblAudit (SourceTableName, SourceTableID, Action, OldXml, NewXml, LoginHistoryID, CreateByUserID, CreateDate) VALUES (@SourceTableName, @SourceTableID, @Action, @OldXml, @NewXml, @LoginHistoryID, @CreateByUserID, @CreateDate)")
                     cmd.Parameters.Add(_DB.Param("@SourceTableName", GetTableName(), DbType.AnsiString))
                     cmd.Parameters.Add(_DB.Param("@SourceTableID", ID))

@@ -65,7 +65,10 @@ Namespace FENRIZA.SharedRemoting
             Return result.ToArray()
         End Function
 
-        ''' <summary>Compiles the script; "" on success, else the compiler's errors, one a line.</summary>
+        ''' <summary>
+        ''' Compiles the script; "" on success, else the compiler's errors, one a line (or why the
+        ''' compiler could not be run).
+        ''' </summary>
         Public Function Compile() As String
             _Compiled = Nothing
             Dim provider As CodeDomProvider
@@ -78,7 +81,13 @@ Namespace FENRIZA.SharedRemoting
                 Dim options As New CompilerParameters(_References.ToArray())
                 options.GenerateInMemory = True
                 options.GenerateExecutable = False
-                Dim results As CompilerResults = provider.CompileAssemblyFromSource(options, _ScriptText)
+                Dim results As CompilerResults
+                Try
+                    results = provider.CompileAssemblyFromSource(options, _ScriptText)
+                Catch ex As SystemException
+                    ' The compiler itself could not be run (e.g. no VB compiler on this machine).
+                    Return ex.Message
+                End Try
                 Dim sb As New StringBuilder
                 For Each err As CompilerError In results.Errors
                     If err.IsWarning Then Continue For

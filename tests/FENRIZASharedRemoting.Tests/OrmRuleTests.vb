@@ -111,6 +111,17 @@ Public Class CollectionTests
     End Sub
 
     <Fact>
+    Public Sub CreateNewGivesTheItemTheCollectionsDatabaseAndContext()
+        Dim db As New FENRIZA.SharedRemoting.FENRIZADataBase("Data Source=none", FENRIZA.SharedRemoting.FENRIZADataBase.PTGDBPlatform.SQLServer, Nothing, False, 0)
+        Dim ctx As New cContext
+        Dim c As New cGadgets(db, ctx)
+        Dim g As cGadget = c.CreateNew()
+        Assert.Same(ctx, g.Context)
+        Assert.Same(c, g.ParentCollection)
+        Assert.Equal(1, c.Count())
+    End Sub
+
+    <Fact>
     Public Sub RemoveNoEventRemovesExactlyThatItem()
         Dim c As cWidgets = cWidgets.Sample()
         c.RemoveNoEvent(20)

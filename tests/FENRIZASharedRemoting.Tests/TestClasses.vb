@@ -99,3 +99,45 @@ Public Class cWidgets
         Return c
     End Function
 End Class
+
+''' <summary>What a collection hands its items besides the database (as cGlobal does in the parts).</summary>
+Public Class cContext
+End Class
+
+''' <summary>An item with only a (database, context) constructor.</summary>
+<Serializable(), FENRIZATableInfo("tblGadget", "Test table")>
+Public Class cGadget
+    Inherits FENRIZABaseClassItem
+
+    Public Context As cContext
+    Private _GadgetID As Integer
+
+    Public Sub New(ByRef pDB As FENRIZADataBase, ByRef pContext As cContext)
+        MyBase.New(pDB)
+        Context = pContext
+    End Sub
+
+    <DBColumn(False, DbType.Int32, PrimaryKey:=True, ColumnName:="GadgetID")>
+    Public Property GadgetID() As Integer
+        Get
+            Return _GadgetID
+        End Get
+        Set(value As Integer)
+            If _GadgetID <> value Then
+                ValueChanged("GadgetID", _GadgetID, value)
+                _GadgetID = value
+            End If
+        End Set
+    End Property
+End Class
+
+Public Class cGadgets
+    Inherits FENRIZABaseClassCollection(Of cGadget)
+
+    Public Context As cContext
+
+    Public Sub New(ByRef pDB As FENRIZADataBase, ByRef pContext As cContext)
+        MyBase.New(pDB)
+        Context = pContext
+    End Sub
+End Class
