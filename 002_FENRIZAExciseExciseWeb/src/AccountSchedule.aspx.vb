@@ -143,8 +143,7 @@ Partial Class AccountSchedule
             Dim drv As DataRowView = CType(e.Item.DataItem, DataRowView)
             Dim dl As Remoting.ExciseDataLayer = ExciseWebGlobal.GetDataLayer()
 
-            Dim trt As New Remoting.cReturn(dl.DataBase, dl.Globals) _
-                With {.DataLayer = dl}
+            Dim trt As New Remoting.cReturn(dl.DataBase, dl.Globals)
             trt.Load(CIntFromObj(drv("ReturnID")))
 
             tlbl = CType(e.Item.FindControl("lblReturnPeriod"), Label)

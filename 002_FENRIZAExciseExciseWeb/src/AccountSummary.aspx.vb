@@ -421,7 +421,7 @@ Public Class AccountSummary
             p.Save()
         Next
 
-        For Each id In ids
+        For Each id As Integer In ids
             Dim sd = DataLayerHelper.GetAccount(id)
             If sd.HasSubAccounts Then Continue For
             Dim deactivate = True

@@ -642,7 +642,7 @@ Partial Public Class AccountSummaryItem
                 End If
 
                 If htBalanceByReturnType.Count > 1 AndAlso Settings.ShowLineItemForReturnTypes Then
-                    Dim mainTooltip As New Text.StringBuilder
+                    Dim mainTooltip As New System.Text.StringBuilder
                     Dim eachBalance As System.Collections.IDictionaryEnumerator = htBalanceByReturnType.GetEnumerator
                     Do While eachBalance.MoveNext
                         Dim thisBalance As System.Collections.DictionaryEntry = eachBalance.Current

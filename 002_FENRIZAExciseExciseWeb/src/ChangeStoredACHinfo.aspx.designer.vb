@@ -317,7 +317,7 @@ Partial Public Class ChangeStoredACHinfo
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents DoubleLoginCheck1 As Global.doubleLoginCheck
+    Protected WithEvents DoubleLoginCheck1 As Global.FENRIZA.Excise.ExciseWeb.doubleLoginCheck
 
     '''<summary>
     '''btnCompletechanges control.

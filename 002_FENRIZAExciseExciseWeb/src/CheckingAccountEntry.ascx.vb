@@ -41,7 +41,7 @@ Partial Class CheckingAccountEntry
     Public Sub PopulateFields()
 
         txtBankName.Text = _AccountInfo.BankName
-        chkMakeDefault.Checked = Users(_AccountInfo.UserID).DefaultBankAccountID = _AccountInfo.ID
+        chkMakeDefault.Checked = Globals.Users(_AccountInfo.UserID).DefaultBankAccountID = _AccountInfo.ID
 
         radACH.Checked = _AccountInfo.PaymentType = "ACH"
         radECheck.Checked = _AccountInfo.PaymentType = "ECHECK"
@@ -111,17 +111,17 @@ Partial Class CheckingAccountEntry
 
             ' The user's default changes only when the checkbox disagrees with the current state.
             ' Each change saves the user list and stamps LastGlobalLoadTime.
-            If Users(_AccountInfo.UserID).DefaultBankAccountID = _AccountInfo.ID Then
+            If Globals.Users(_AccountInfo.UserID).DefaultBankAccountID = _AccountInfo.ID Then
                 If Not chkMakeDefault.Checked Then
-                    Users(_AccountInfo.UserID).DefaultBankAccountID = 0
-                    Users.Save()
+                    Globals.Users(_AccountInfo.UserID).DefaultBankAccountID = 0
+                    Globals.Users.Save()
                     ExciseWebGlobal.LastGlobalLoadTime = FENRIZALib.FENRIZATime.Now()
 
                 End If
             Else
                 If chkMakeDefault.Checked Then
-                    Users(_AccountInfo.UserID).DefaultBankAccountID = _AccountInfo.ID
-                    Users.Save()
+                    Globals.Users(_AccountInfo.UserID).DefaultBankAccountID = _AccountInfo.ID
+                    Globals.Users.Save()
                     ExciseWebGlobal.LastGlobalLoadTime = FENRIZALib.FENRIZATime.Now()
                 End If
             End If
@@ -140,9 +140,9 @@ Partial Class CheckingAccountEntry
             ' Toggles between inactive "I" and active "A". In either direction the account stops
             ' being the user's default.
             _AccountInfo.Status = IIf(_AccountInfo.Status = "I", "A", "I").ToString
-            If Users(_AccountInfo.UserID).DefaultBankAccountID = _AccountInfo.ID Then
-                Users(_AccountInfo.UserID).DefaultBankAccountID = 0
-                Users.Save()
+            If Globals.Users(_AccountInfo.UserID).DefaultBankAccountID = _AccountInfo.ID Then
+                Globals.Users(_AccountInfo.UserID).DefaultBankAccountID = 0
+                Globals.Users.Save()
                 ExciseWebGlobal.LastGlobalLoadTime = FENRIZALib.FENRIZATime.Now
             End If
         End If

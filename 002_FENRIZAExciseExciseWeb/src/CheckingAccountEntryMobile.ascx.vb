@@ -73,11 +73,11 @@ Partial Class CheckingAccountEntryMobile
             btnDelete.Visible = False
         End If
 
-        radECheck.Visible = FENRIZA.Excise.Payments.Settings.CheckPaymentAllowed
-        radACH.Visible = FENRIZA.Excise.Payments.Settings.ACHAllow
+        radECheck.Visible = Settings.CheckPaymentAllowed
+        radACH.Visible = Settings.ACHAllow
         radSavings.Visible = False
 
-        If FENRIZA.Excise.Payments.Settings.CheckPaymentAllowed Or FENRIZA.Excise.Payments.Settings.ACHAllow Then
+        If Settings.CheckPaymentAllowed Or Settings.ACHAllow Then
             radSavings.Visible = True
         End If
 

@@ -612,7 +612,7 @@ Partial Class Controls_ContactInfo
         End If
 
         Dim btnSave As Button = CType(FindControlByID(Page.Controls, "btnSave"), Button)
-        Utilities.TieButton(Page, txtPassword2, btnSave)
+        FENRIZA.Shared.Utilities.TieButton(Page, txtPassword2, btnSave)
 
 
     End Sub
@@ -773,12 +773,12 @@ Partial Class Controls_ContactInfo
                 Else
                     'obtain a user guid and hash the user entered password for storing
                     Dim sPW As String = txtPassword1.Text.Replace("'", "")
-                    Dim iSalt As Integer = Utilities.Password.CreateRandomSalt()
-                    Dim pw As Utilities.Password = New Utilities.Password(sPW, iSalt)
+                    Dim iSalt As Integer = FENRIZA.Shared.Utilities.Password.CreateRandomSalt()
+                    Dim pw As FENRIZA.Shared.Utilities.Password = New FENRIZA.Shared.Utilities.Password(sPW, iSalt)
                     Dim sHashPassword As String = pw.ComputeSaltedHash_DratarelExcise()
                     Do Until sHashPassword.Contains("'") = False
-                        iSalt = Utilities.Password.CreateRandomSalt()
-                        pw = New Utilities.Password(sPW, iSalt)
+                        iSalt = FENRIZA.Shared.Utilities.Password.CreateRandomSalt()
+                        pw = New FENRIZA.Shared.Utilities.Password(sPW, iSalt)
                         sHashPassword = pw.ComputeSaltedHash_DratarelExcise()
                     Loop
                     Dim objUser As cUser = DataLayerHelper.GetUserByCode(txtUserCode.Text)

@@ -48,7 +48,6 @@ Partial Public Class RentalPropertyEdit
 
 #End Region
 
-    Public Property RentalPropertyID As Integer
 
 #Region "Event SaveCurrentAccountInfo"
     ''' <summary>

@@ -37,7 +37,6 @@ Partial Public Class EditAccount
 
 #Region " Web Form Designer Generated Code "
 
-    Protected WithEvents InsertControl1 As Global.FENRIZA.Shared.Web.InsertControl
 
 #End Region
 

@@ -90,7 +90,7 @@ Partial Public Class EditAccount
         End Try
 
         If CanEditAccount Then
-            lblCreateDate.Text = $"Created: {ToStr(_Account.CreateDate.ToShortDateString())}"
+            lblCreateDate.Text = $"Created: {_Account.CreateDate.ToShortDateString()}"
             lblCreateDate.ToolTip = "Account Created on " & _Account.CreateDate.ToString() & " by " & _
                                     DataLayer.GetUserCodeString(_Account.CreateByUserID, "(Conversion)") & vbCrLf & _
                                                        "Last Modified on " & _Account.ModifyDate & " by " & _

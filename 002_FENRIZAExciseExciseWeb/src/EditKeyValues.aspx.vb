@@ -5,7 +5,7 @@ Imports FENRIZALib
 Partial Class EditKeyValues
     Inherits ExcisePage
 
-    Dim tLookups As FENRIZA.Excise.Remoting.Clookups = FENRIZA.Excise.Globals.Lookups
+    Dim tLookups As FENRIZA.Excise.Remoting.Clookups = Globals.Lookups
     Dim lookupItem As cLookup
     Dim dvData As DataView
 

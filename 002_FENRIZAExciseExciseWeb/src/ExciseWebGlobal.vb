@@ -30,20 +30,20 @@ Public Module ExciseWebGlobal
     ''' </summary>
     Public Property SmtpServerAddress() As String
         Get
-            Dim loResult As Object = Configuration.ConfigurationManager.AppSettings("SmtpServerAddress")
+            Dim loResult As Object = ConfigurationManager.AppSettings("SmtpServerAddress")
             If loResult Is Nothing Then
                 loResult = "127.0.0.1"
             End If
             Return loResult
         End Get
         Set(ByVal Value As String)
-            Configuration.ConfigurationManager.AppSettings("SmtpServerAddress") = Value
+            ConfigurationManager.AppSettings("SmtpServerAddress") = Value
         End Set
     End Property
 
     ReadOnly Property WebSiteName As String
         Get
-            Dim result As String = StringUtils.GetString(Configuration.ConfigurationManager.AppSettings("WebsiteName"))
+            Dim result As String = StringUtils.GetString(ConfigurationManager.AppSettings("WebsiteName"))
             If result = "" Then
                 result = "Excise on " & My.Computer.Name
             End If
@@ -53,7 +53,7 @@ Public Module ExciseWebGlobal
 
     ReadOnly Property SettingsGroup As String
         Get
-            Return StringUtils.GetString(Configuration.ConfigurationManager.AppSettings("SettingGroup"))
+            Return StringUtils.GetString(ConfigurationManager.AppSettings("SettingGroup"))
         End Get
     End Property
 
@@ -64,14 +64,14 @@ Public Module ExciseWebGlobal
     ''' <returns>When empty, defaults to Port 25.</returns>
     Public Property SmtpServerPort() As Integer
         Get
-            Dim lnResult As Integer = CIntFromObj(Configuration.ConfigurationManager.AppSettings("SmtpServerPort"))
+            Dim lnResult As Integer = CIntFromObj(ConfigurationManager.AppSettings("SmtpServerPort"))
             If lnResult = 0 Then
                 lnResult = 25
             End If
             Return lnResult
         End Get
         Set(ByVal value As Integer)
-            Configuration.ConfigurationManager.AppSettings("SmtpServerPort") = value.ToString
+            ConfigurationManager.AppSettings("SmtpServerPort") = value.ToString
         End Set
     End Property
 
@@ -80,7 +80,7 @@ Public Module ExciseWebGlobal
     ''' </summary>
     ReadOnly Property HighUsageMode As Boolean
         Get
-            Return CBoolFromObj(Configuration.ConfigurationManager.AppSettings("HighUsageMode"))
+            Return CBoolFromObj(ConfigurationManager.AppSettings("HighUsageMode"))
         End Get
     End Property
 
@@ -98,12 +98,12 @@ Public Module ExciseWebGlobal
             Return loResult
         End Get
         Set(ByVal Value As String)
-            Configuration.ConfigurationManager.AppSettings("SmtpServerUser") = Value
+            ConfigurationManager.AppSettings("SmtpServerUser") = Value
         End Set
     End Property
     Public ReadOnly Property DatalayerCacheTimeout() As Integer
         Get
-            Dim lnResult As Integer = CIntFromObj(Configuration.ConfigurationManager.AppSettings("DataLayerCacheTimeout"))
+            Dim lnResult As Integer = CIntFromObj(ConfigurationManager.AppSettings("DataLayerCacheTimeout"))
             If lnResult <= 0 Then
                 lnResult = 25
             End If
@@ -119,14 +119,14 @@ Public Module ExciseWebGlobal
     ''' <returns>Empty when not set.</returns>
     Public Property SmtpServerPassword() As String
         Get
-            Dim loResult As Object = Configuration.ConfigurationManager.AppSettings("SmtpServerPassword")
+            Dim loResult As Object = ConfigurationManager.AppSettings("SmtpServerPassword")
             If loResult Is Nothing Then
                 loResult = ""
             End If
             Return loResult
         End Get
         Set(ByVal Value As String)
-            Configuration.ConfigurationManager.AppSettings("SmtpServerPassword") = Value
+            ConfigurationManager.AppSettings("SmtpServerPassword") = Value
         End Set
     End Property
 
@@ -143,7 +143,7 @@ Public Module ExciseWebGlobal
             Return result
         End Get
         Set(ByVal Value As Integer)
-            Configuration.ConfigurationManager.AppSettings("LoggedInSessionTimeout") = Value.ToString
+            ConfigurationManager.AppSettings("LoggedInSessionTimeout") = Value.ToString
         End Set
     End Property
 
@@ -247,7 +247,7 @@ Public Module ExciseWebGlobal
 
     ReadOnly Property ShowToggleThemes As Boolean
         Get
-            Return FENRIZALib.Shared.CBoolFromObj(Configuration.ConfigurationManager.AppSettings("ShowThemeToggleButton"))
+            Return FENRIZALib.Shared.CBoolFromObj(ConfigurationManager.AppSettings("ShowThemeToggleButton"))
         End Get
     End Property
 
@@ -310,8 +310,8 @@ Public Module ExciseWebGlobal
 
         Dim result As ExciseDataLayer = Nothing
 
-        Dim lbUsingRemotingServer As Boolean = FENRIZALib.Shared.CBoolFromObj(Configuration.ConfigurationManager.AppSettings("Use_Remoting"))
-        Dim lsRemotingSererUrl As String = StringUtils.GetString(Configuration.ConfigurationManager.AppSettings("ExciseRemotingServerUrl"))
+        Dim lbUsingRemotingServer As Boolean = FENRIZALib.Shared.CBoolFromObj(ConfigurationManager.AppSettings("Use_Remoting"))
+        Dim lsRemotingSererUrl As String = StringUtils.GetString(ConfigurationManager.AppSettings("ExciseRemotingServerUrl"))
 
         Try
             If lbUsingRemotingServer Then
@@ -386,12 +386,12 @@ Public Module ExciseWebGlobal
         loResult.Globals.BaseAppPath = HttpContext.Current.Server.MapPath("")
         loResult.DataBase.CurrentUser = loResult.CurrentUser
 
-        loResult.SettingsGroup = StringUtils.GetString(Configuration.ConfigurationManager.AppSettings("SettingGroup"))
+        loResult.SettingsGroup = StringUtils.GetString(ConfigurationManager.AppSettings("SettingGroup"))
         loResult.CurrentUser.Rights.delegateLogMessage = AddressOf LogMessage
         loResult.TimeZoneOffset = TimeZoneoffset
         If LastGlobalLoadTime = Nothing OrElse loResult.LastGlobalLoadTime <> LastGlobalLoadTime Then
             loResult.ClearGlobals()
-            loResult.SettingsGroup = StringUtils.GetString(Configuration.ConfigurationManager.AppSettings("SettingGroup"))
+            loResult.SettingsGroup = StringUtils.GetString(ConfigurationManager.AppSettings("SettingGroup"))
             loResult.LastGlobalLoadTime = LastGlobalLoadTime
             loResult.delegateLogMessage = AddressOf LogMessage
             loResult.Globals.BaseAppPath = HttpContext.Current.Server.MapPath("")
@@ -1116,7 +1116,7 @@ Public Module ExciseWebGlobal
             End If
 
             If Not pEx Is Nothing Then
-                My.Application.Log.WriteException(pEx, pErrorType)
+                My.Application.Log.WriteException(pEx, pErrorType, "")
             End If
 
         Catch ex As Exception

@@ -199,11 +199,11 @@ Public Class ForgotPassword
         End If
 
         Dim emailSent As New Dictionary(Of String, String)
-        Dim sPassword As String = Utilities.Password.CreateRandomPassword(10)
+        Dim sPassword As String = FENRIZA.Shared.Utilities.Password.CreateRandomPassword(10)
         For Each user As Remoting.cUser In oUsers
             If user.EMailAddress <> "" Then
                 Dim nUserGUID As Integer = CreateRandomSalt()
-                Dim oPassword As New Utilities.Password(sPassword, nUserGUID)
+                Dim oPassword As New FENRIZA.Shared.Utilities.Password(sPassword, nUserGUID)
                 Dim sComputedSaltedHash As String = oPassword.ComputeSaltedHash_DratarelExcise
                 user.Password = sComputedSaltedHash
                 user.UserGUID = nUserGUID
@@ -321,12 +321,12 @@ Public Class ForgotPassword
 
         Dim sPassword As String = txtNewPassword.Text
         Dim nUserGUID As Integer = CreateRandomSalt()
-        Dim oPassword As New Utilities.Password(sPassword, nUserGUID)
+        Dim oPassword As New FENRIZA.Shared.Utilities.Password(sPassword, nUserGUID)
         Dim sComputedSaltedHash As String = oPassword.ComputeSaltedHash_DratarelExcise
         While sComputedSaltedHash.Contains("'")
             ' ?'! would make a SQL bad.
             nUserGUID = CreateRandomSalt()
-            oPassword = New Utilities.Password(sPassword, nUserGUID)
+            oPassword = New FENRIZA.Shared.Utilities.Password(sPassword, nUserGUID)
             sComputedSaltedHash = oPassword.ComputeSaltedHash_DratarelExcise
         End While
         oUser.Password = sComputedSaltedHash

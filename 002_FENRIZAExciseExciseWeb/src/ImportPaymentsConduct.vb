@@ -251,7 +251,7 @@ Public Class ImportPaymentsConduct
             .Comment = ""
             .SubmittedDate = dlTemp.CurrentDate
             .SubmittedAccountingDate = dlTemp.CurrentAccountingDate.PrimaryDate
-            .AsOfDate = GetCurrentAccountingDate.StartTime
+            .AsOfDate = DataLayerHelper.GetCurrentAccountingDate.StartTime
             .Save()
         End With
 

@@ -146,7 +146,7 @@ Partial Public Class List
                 Dim txwr As New StringWriter
                 Try
 
-                    Dim xmlD As Xml.XmlDocument = FENRIZALib.Shared.StringToXMLDocument(oData.Globals.Queries(Convert.ToInt32(ddlQuery.SelectedValue)).QueryLayout)
+                    Dim xmlD As System.Xml.XmlDocument = FENRIZALib.Shared.StringToXMLDocument(oData.Globals.Queries(Convert.ToInt32(ddlQuery.SelectedValue)).QueryLayout)
                     xmlD.Save(txwr)
 
                     Dim tmpString As String = txwr.ToString()

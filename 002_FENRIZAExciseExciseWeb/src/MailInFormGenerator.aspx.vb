@@ -75,7 +75,7 @@ Partial Class MailInFormGenerator
 							_TotalAmount += rt.Balance
 
 							' Show the return.
-							Dim ctl As ReturnReceipt = LoadControl("controls/ReturnReceipt.ascx")
+							Dim ctl As ReturnAccountSummaryReceipt = LoadControl("controls/ReturnAccountSummaryReceipt.ascx")
 							ctl.ReturnID = rt.ID
 							phReturns.Controls.Add(ctl)
 

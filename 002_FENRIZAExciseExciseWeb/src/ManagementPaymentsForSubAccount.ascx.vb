@@ -20,7 +20,7 @@ Partial Public Class ManagementPaymentsForSubAccount
     '------------------------------------------------------------------------
     Public Sub DisplayManagement(ByVal pSourceAccountID As Integer, ByVal pManagedByID As Integer)
         'Grab all of the account information based on the account ID
-        With New cReturn(DataBase, Globals)
+        With New cReturn(DataLayer.DataBase, Globals)
             .AccountID = pSourceAccountID
             Dim pDSPayments As DataSet = .GetSubReturnPaymentInfoByManagement(pManagedByID)
             Dim pDVPayments As DataView
@@ -32,7 +32,7 @@ Partial Public Class ManagementPaymentsForSubAccount
             If _ShortPeriod <> 0 Then
                 ' The period is read as YYYYMM, e.g. 202403 gives ReturnYear '2024' and
                 ' ReturnMonth '3'.
-                pDVPayments = New DataView(pDSPayments.Tables(Payment.AppropriateTable), _
+                pDVPayments = New DataView(pDSPayments.Tables(0), _
                     "ReturnYear = '" & _ShortPeriod \ 100 & "' AND ReturnMonth = '" & _ShortPeriod Mod 100 & "'", _
                     "ReturnYear DESC, ReturnMonth DESC", DataViewRowState.CurrentRows)
                 ' The copied table holds only the filtered, sorted rows, so the row count below
@@ -40,7 +40,7 @@ Partial Public Class ManagementPaymentsForSubAccount
                 pDTPayments = pDVPayments.ToTable()
             Else
                 ' With no period, rows are bound in table order, unsorted.
-                pDTPayments = pDSPayments.Tables(Payment.AppropriateTable)
+                pDTPayments = pDSPayments.Tables(0)
             End If
 
             'Start Repeater code
@@ -50,7 +50,7 @@ Partial Public Class ManagementPaymentsForSubAccount
             Else
                 Dim pNoRecordsFound As Boolean = False
                 With DataLayer.LoadAccountByAccountID(pManagedByID)
-                    If (Not .IsNothing) Then
+                    If (.ID > 0) Then
                         Dim pReturn As cReturn = .Returns.GetReturnByYearMonthType(_ShortPeriod \ 100, _ShortPeriod Mod 100, Trim("R"))
                         If Not pReturn Is Nothing AndAlso pReturn.Subreturns.HasSubItemForAccount(pSourceAccountID) Then
                             ltlNoRecordsFound.Text = "<p>No payments have been made by this management company"
@@ -78,7 +78,7 @@ Partial Public Class ManagementPaymentsForSubAccount
 
     Public Function SetPaymentStatus(ByVal statusCode As String) As String
         'This is a convenience/aesthetic function for getting a status description rathar than code
-        With New cReturn(DataBase, Globals)
+        With New cReturn(DataLayer.DataBase, Globals)
             ' The status code is trimmed before lookup, so surrounding spaces do not stop a match.
             Return StringUtils.WebString(.GlobalClass.Lookups.GetDescriptionForObject(statusCode.Trim(), .FieldAttributes(cReturn.FieldStatus)), cstNBSP)
         End With

@@ -141,7 +141,7 @@ Partial Public Class PaymentSelection
 			If _Selectedaccount Is Nothing Then
 				AccountID = CIntFromObj(ddlAchAccounts.SelectedValue)
 				If AccountID > 0 Then
-					_Selectedaccount = New cAccountInfo(DataBase, Globals)
+					_Selectedaccount = New cAccountInfo(DataLayer.DataBase, Globals)
 					_Selectedaccount.Load(AccountID)
 					' An ID of zero or less after Load means no account was found, so Nothing is
 					' returned rather than an empty object.
@@ -258,7 +258,7 @@ Partial Public Class PaymentSelection
 
 		' This work is done on first load only. On a postback the items come back from view state.
 		If (IsPostBack = False) Then
-			Dim sourcedata As New cAccountInfos(DataBase, Globals)
+			Dim sourcedata As New cAccountInfos(DataLayer.DataBase, Globals)
 			sourcedata.LoadByUserID(ExciseWebGlobal.ActiveAdminUserID, "ACH")
 
 

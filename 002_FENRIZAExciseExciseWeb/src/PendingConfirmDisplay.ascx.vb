@@ -166,7 +166,7 @@ Partial Public Class PendingConfirmDisplay
         Dim tLinkPeriod As New HyperLink
         ' A new DateTimeFormatInfo uses invariant culture, so month names are English.
         ' GetMonthName accepts only 1 to 13 and throws otherwise.
-        Dim tMonthName As New Globalization.DateTimeFormatInfo
+        Dim tMonthName As New System.Globalization.DateTimeFormatInfo
         If Not tReturn Is Nothing Then
             tLinkPeriod.Text = tMonthName.GetMonthName(tReturn.ReturnMonth) & " " & tReturn.ReturnYear
             tLinkPeriod.NavigateUrl = ResolveUrl("~/" & tReturn.PeriodHyperlinkURL)

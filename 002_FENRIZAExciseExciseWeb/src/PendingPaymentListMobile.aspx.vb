@@ -57,9 +57,9 @@ Partial Public Class PendingPaymentListMobile
                 Dim _PendingPayment As cPendingPayment = _PendingPayments(_drv("PendingPaymentID"))
                 _VisiblePaymentCount += 1
                 Dim _CashierUser As cUser = Nothing
-                If _PendingPayment.CashierID > 0 Then _CashierUser = Users(_PendingPayment.CashierID)
+                If _PendingPayment.CashierID > 0 Then _CashierUser = Globals.Users(_PendingPayment.CashierID)
                 Dim _CreateUser As cUser = Nothing
-                If _PendingPayment.CreateByUserID > 0 Then _CreateUser = Users(_PendingPayment.CreateByUserID)
+                If _PendingPayment.CreateByUserID > 0 Then _CreateUser = Globals.Users(_PendingPayment.CreateByUserID)
 
                 Dim lblDate As Label = DirectCast(e.Item.FindControl("lblScheduledDate"), Label)
                 lblDate.Text = _PendingPayment.ScheduledDate.ToShortDateString

@@ -11,5 +11,5 @@ Partial Public Class PrintReturn
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents ReturnReceipt1 As Global.FENRIZA.Excise.ExciseWeb.ReturnReceipt
+    Protected WithEvents ReturnReceipt1 As Global.FENRIZA.Excise.ExciseWeb.ReturnAccountSummaryReceipt
 End Class

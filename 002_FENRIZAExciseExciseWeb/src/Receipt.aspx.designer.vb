@@ -29,7 +29,7 @@ Partial Public Class Receipt
 	'''Auto-generated field.
 	'''To modify move field declaration from designer file to code-behind file.
 	'''</remarks>
-	Protected WithEvents JumpToAccount1 As Global.JumpToAccount
+	Protected WithEvents JumpToAccount1 As Global.FENRIZA.Excise.ExciseWeb.JumpToAccount
 
 	'''<summary>
 	'''SimpleNoteEditor1 control.
@@ -38,5 +38,5 @@ Partial Public Class Receipt
 	'''Auto-generated field.
 	'''To modify move field declaration from designer file to code-behind file.
 	'''</remarks>
-	Protected WithEvents SimpleNoteEditor1 As Global.SimpleNoteEditor
+	Protected WithEvents SimpleNoteEditor1 As Global.FENRIZA.Excise.ExciseWeb.SimpleNoteEditor
 End Class

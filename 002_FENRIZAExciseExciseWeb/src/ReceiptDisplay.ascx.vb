@@ -843,7 +843,7 @@ Public Class ReceiptDisplay
 
             ' Every row links to the history of PaymentIdList(0), not of its own allocation's
             ' payment.
-            linkhistory.NavigateUrl = "~/admin/viewauditlog.aspx?table=tblPayment&rowid=" & PaymentIdList(0).ToString & "&prevpage=" & Web.HttpUtility.UrlEncode(Request.RawUrl)
+            linkhistory.NavigateUrl = "~/admin/viewauditlog.aspx?table=tblPayment&rowid=" & PaymentIdList(0).ToString & "&prevpage=" & System.Web.HttpUtility.UrlEncode(Request.RawUrl)
             cellHistory.ToolTip = "View this records history"
             linkhistory.Text = "History"
             cellHistory.HorizontalAlign = HorizontalAlign.Right
@@ -861,7 +861,7 @@ Public Class ReceiptDisplay
     End Function
 
     Protected Sub imgViewHistory_Click(sender As Object, e As ImageClickEventArgs) Handles imgViewHistory.Click
-        Response.Redirect("~/admin/viewauditlog.aspx?table=tblPayment&rowid=" & PaymentIdList(0).ToString & "&prevpage=" & Web.HttpUtility.UrlEncode(Request.RawUrl))
+        Response.Redirect("~/admin/viewauditlog.aspx?table=tblPayment&rowid=" & PaymentIdList(0).ToString & "&prevpage=" & System.Web.HttpUtility.UrlEncode(Request.RawUrl))
     End Sub
 
     ''' <summary>

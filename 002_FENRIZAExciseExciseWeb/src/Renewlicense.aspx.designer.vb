@@ -148,10 +148,10 @@ Partial Public Class RenewLicense
     '''<summary>
     '''PaymentSelection1 control.
     '''</summary>
-    Protected WithEvents PaymentSelection1 As Global.PaymentSelection
+    Protected WithEvents PaymentSelection1 As Global.FENRIZA.Excise.ExciseWeb.PaymentSelection
 
     '''<summary>
     '''UserPaymentOptions1 control.
     '''</summary>
-    Protected WithEvents UserPaymentOptions1 As Global.UserPaymentOptions
+    Protected WithEvents UserPaymentOptions1 As Global.FENRIZA.Excise.ExciseWeb.UserPaymentOptions
 End Class

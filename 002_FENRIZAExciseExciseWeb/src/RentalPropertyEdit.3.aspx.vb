@@ -22,7 +22,7 @@ Partial Public Class RentalPropertyEdit
 
             Dim status As String = ddlStatus.SelectedItem.Value.Trim.ToUpper
             Dim sqlStatement As String = "Update tblRentalProperty set Status= '" & status.Replace("'", "''") & "' where rentalpropertyid = " & Convert.ToInt32(idLblRentalPropertyId.Text).ToString()
-            DataBase.ExecuteNonQuery(sqlStatement)
+            DataLayer.DataBase.ExecuteNonQuery(sqlStatement)
 
             lblStatusNotifier.Text = "Status has been updated successfully"
             lblStatusNotifier.Visible = True
@@ -30,7 +30,7 @@ Partial Public Class RentalPropertyEdit
             '' We need to handle cReturn update only if the Rental Properties active and idLblAccountId is not blank.
             If status = "A" AndAlso idLblAccountId.Text <> String.Empty AndAlso Convert.ToInt32(idLblAccountId.Text) > 0 Then
                 ' Loads every return for the account; the filtering happens in memory below.
-                Dim retPeriods As cReturns = GetReturnsSql(String.Format("select * from tblReturn (nolock) where accountid ={0}", Convert.ToInt32(idLblAccountId.Text).ToString()))
+                Dim retPeriods As cReturns = DataLayerHelper.GetReturnsSql(String.Format("select * from tblReturn (nolock) where accountid ={0}", Convert.ToInt32(idLblAccountId.Text).ToString()))
 
                 For Each ret As cReturn In retPeriods
                     Dim testResult As Boolean = False

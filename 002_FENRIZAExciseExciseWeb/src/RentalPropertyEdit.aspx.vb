@@ -39,5 +39,5 @@ Partial Public Class RentalPropertyEdit
     ''' Field initialisers run during construction, before the Init and Load events, so DataLayer is
     ''' read once per request at that point.
     ''' </summary>
-    Private dl As ExciseDataLayer = DataLayer
+    Private dl As Remoting.ExciseDataLayer = DataLayer
 End Class

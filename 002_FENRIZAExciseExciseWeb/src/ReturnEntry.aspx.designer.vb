@@ -622,7 +622,7 @@ Partial Public Class ReturnEntry
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents GridPaymentsForReturn1 As GridPaymentsForReturn
+    Protected WithEvents GridPaymentsForReturn1 As GridPaymentsForReturnMobile
 
     '''<summary>
     '''Control pnlReturnSnapshots.

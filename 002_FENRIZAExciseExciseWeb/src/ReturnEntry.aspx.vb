@@ -81,7 +81,6 @@ Partial Public Class ReturnEntry
     Protected WithEvents chkCalcSameasForm As Global.System.Web.UI.WebControls.CheckBox
     Protected WithEvents idtrOnLineBookings As Global.System.Web.UI.HtmlControls.HtmlTableRow
     Protected WithEvents lblOnLineBookings As Global.System.Web.UI.WebControls.Label
-    Protected WithEvents InsReturnMessage As Global.FENRIZA.Shared.Web.InsertControl
 
 #End Region
 

@@ -602,7 +602,6 @@ Partial Class ReturnEntryMobile
 
             WebUtils.DisableCaching(Response)
 
-            LoadMyUserData()
             _EditMode = DetermineEditMode()
             If Not IsPostBack AndAlso Not _Return Is Nothing AndAlso _Return.AccountID > 0 Then
                 PropertyAccount.AccountID = _Return.AccountID
@@ -1212,7 +1211,7 @@ Partial Class ReturnEntryMobile
         If Not _Return.GlobalClass.Settings.ShowCurrencySymbol Then
             ' The clone is taken before txtCollectionAllowance is reassigned, and every box then
             ' shares one format with no currency symbol.
-            Dim nfiNoCurr As Globalization.NumberFormatInfo = CType(txtCollectionAllowance.NumberFormat.Clone(), Globalization.NumberFormatInfo)
+            Dim nfiNoCurr As System.Globalization.NumberFormatInfo = CType(txtCollectionAllowance.NumberFormat.Clone(), System.Globalization.NumberFormatInfo)
             nfiNoCurr.CurrencySymbol = ""
 
             txtGrossRentalReceipts.NumberFormat = nfiNoCurr

@@ -43,7 +43,7 @@ Partial Public Class ReturnHistory
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents ReturnReceipt1 As Global.FENRIZA.Excise.ExciseWeb.ReturnReceipt
+    Protected WithEvents ReturnReceipt1 As Global.FENRIZA.Excise.ExciseWeb.ReturnAccountSummaryReceipt
 
     '''<summary>
     '''lblError control.

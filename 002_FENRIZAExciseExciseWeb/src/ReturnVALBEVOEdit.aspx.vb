@@ -378,7 +378,7 @@ Public Class ReturnVALBEVOEdit
                     on p.PaymentID = cte.PaymentID
                     and p.PaymentID = __paymentid__".Replace("__paymentid__", pmntid.ToString)
 
-            Dim iRowsUpdated As Integer = DataLayerHelper.ExecuteSQL(sRecalcPayAmount)
+            DataLayerHelper.ExecuteSQL(sRecalcPayAmount)
         Next
         Response.Redirect(Request.RawUrl)
 
@@ -410,7 +410,7 @@ Public Class ReturnVALBEVOEdit
         ' The id comes from the label filled on the first load, not from the query string.
         If Integer.TryParse(lblAccountId.Text, iDeleteAccountId) Then
             Dim sSql As String = String.Format("Delete tblaccount where accountid={0}", iDeleteAccountId)
-            Dim iRowsDelted = DataLayerHelper.ExecuteSQL(sSql)
+            DataLayerHelper.ExecuteSQL(sSql)
         End If
 
         Response.Redirect(Request.Url.ToString())

@@ -666,7 +666,7 @@ Partial Public Class SearchAccounts
             Dim ods2 As New ObjectDataSource
             ods2.ID = "ods1"
             ods2.EnablePaging = dgdUsers.AllowPaging
-            ods2.TypeName = "PTGLIB.PagedDataAdapter"
+            ods2.TypeName = "FENRIZALib.PagedDataAdapter, FENRIZALib"
             ods2.SelectMethod = "GetData"
             ods2.SelectCountMethod = "VirtualItemCount"
             ods2.StartRowIndexParameterName = "startRow"

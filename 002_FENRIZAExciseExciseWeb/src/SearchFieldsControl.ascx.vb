@@ -117,7 +117,7 @@ Partial Public Class controls_SearchParameters
         Dim iVisibleCount As Integer = 0
         If _bReloadFields Then
             Dim dl = GetDataLayer()
-            mFields = Queries.Item(_QueryId).QueryFields
+            mFields = dl.Globals.Queries.Item(_QueryId).QueryFields
             _bReloadFields = False
         End If
 

@@ -509,7 +509,7 @@ Public Class SearchProperties
             Dim ods As New ObjectDataSource()
             ods.ID = "ods1"
             ods.EnablePaging = dgdUsers.AllowPaging
-            ods.TypeName = "PTGLIB.PagedDataAdapter"
+            ods.TypeName = "FENRIZALib.PagedDataAdapter, FENRIZALib"
             ods.SelectMethod = "GetData"
             ods.SelectCountMethod = "VirtualItemCount"
             ods.StartRowIndexParameterName = "startRow"

@@ -26,7 +26,7 @@ Public Class Users
         DisableButtonOnClick(btnSearch, "Searching...", "")
 
         If Not IsPostBack Then
-            PopulateDropDown(Me.ddlRoles, Roles.GetDataViewSorted("RoleName", "", False).ToTable, "RoleID", "RoleName")
+            PopulateDropDown(Me.ddlRoles, Globals.Roles.GetDataViewSorted("RoleName", "", False).ToTable, "RoleID", "RoleName")
             Dim item As New ListItem
             item.Text = "All"
             item.Value = ""
@@ -328,7 +328,7 @@ Public Class Users
             Dim ods As New ObjectDataSource()
             ods.ID = "ods1"
             ods.EnablePaging = dgdUsers.AllowPaging
-            ods.TypeName = "PTGLIB.PagedDataAdapter"
+            ods.TypeName = "FENRIZALib.PagedDataAdapter, FENRIZALib"
             ods.SelectMethod = "GetData"
             ods.SelectCountMethod = "VirtualItemCount"
             ods.StartRowIndexParameterName = "startRow"

@@ -9,7 +9,7 @@ Imports System.Xml
 Public Class ViewAuditLog
     Inherits ExcisePage
 
-    Private tAudits As SharedRemoting.cAudits
+    Private tAudits As Remoting.cAudits
     Private dtData As DataTable
     Private strTable As String = String.Empty
     Private intRowID As Integer = -1

@@ -524,7 +524,7 @@ Public Class SearchReceipts
       Dim oDS As New ObjectDataSource
       oDS.ID = "ods1"
       oDS.EnablePaging = dgdUsers.AllowPaging
-      oDS.TypeName = "PTGLIB.PagedDataAdapter"
+      oDS.TypeName = "FENRIZALib.PagedDataAdapter, FENRIZALib"
       oDS.SelectMethod = "GetData"
       oDS.SelectCountMethod = "VirtualItemCount"
       oDS.StartRowIndexParameterName = "startRow"
@@ -588,7 +588,7 @@ Public Class SearchReceipts
     ' Header and pager rows have no data item, so only data rows get tooltips.
     If drv IsNot Nothing Then
       e.Row.Cells(_colIndexUser).ToolTip = "Login: " & StringUtils.GetString(drv.Item("UserCode"), "")
-      e.Row.Cells(_colIndexDate).ToolTip = "Create Date:" & StringUtils.GetString(drv.Item("CreateDate"), "") & vbCrLf & "Create User: " & ExciseWeb.DataLayer.GetUserCodeString(Conversion.CIntFromObj(drv.Item("CreateByUserID")), "Unknown")
+      e.Row.Cells(_colIndexDate).ToolTip = "Create Date:" & StringUtils.GetString(drv.Item("CreateDate"), "") & vbCrLf & "Create User: " & DataLayer.GetUserCodeString(Conversion.CIntFromObj(drv.Item("CreateByUserID")), "Unknown")
     End If
   End Sub
 

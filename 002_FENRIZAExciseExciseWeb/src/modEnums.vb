@@ -5,5 +5,6 @@ Public Class modEnums
     Public Enum enumReturnEditMode
         AddNew
         EditExisting
+        ProcessedbyDataEntry
     End Enum
 End Class

@@ -48,8 +48,8 @@ Public Class receiptPf
 				payment.Load(_ReceiptID)
 
 				For Each pa As cPaymentAllocation In payment.PaymentAllocations
-					Dim tReturnReceipt As Control = LoadControl("~/Controls/ReturnReceipt.ascx")
-					Dim tReturnControl As ReturnReceipt = CType(tReturnReceipt, ReturnReceipt)
+					Dim tReturnReceipt As Control = LoadControl("~/Controls/ReturnAccountSummaryReceipt.ascx")
+					Dim tReturnControl As ReturnAccountSummaryReceipt = CType(tReturnReceipt, ReturnAccountSummaryReceipt)
 					tReturnControl.ReturnID = pa.ReturnID
 					tReturnControl.PaymentID = _ReceiptID
 					pclReturnInfo.Controls.Add(tReturnReceipt)
@@ -60,8 +60,8 @@ Public Class receiptPf
 		If DL.Settings.BTOnlyNo_R_Returns = False Then
 			If pclReturnInfo.Controls.Count = 0 Then
 				'we don't have a return with a payment, this is a penalty payment, so go ahead and show the latest return
-				Dim tReturnReceipt As Control = LoadControl("~/Controls/ReturnReceipt.ascx")
-				Dim tReturnControl As ReturnReceipt = CType(tReturnReceipt, ReturnReceipt)
+				Dim tReturnReceipt As Control = LoadControl("~/Controls/ReturnAccountSummaryReceipt.ascx")
+				Dim tReturnControl As ReturnAccountSummaryReceipt = CType(tReturnReceipt, ReturnAccountSummaryReceipt)
 				pclReturnInfo.Controls.Add(tReturnReceipt)
 			End If
 		End If

@@ -73,8 +73,7 @@ namespace CrystalDecisions.CrystalReports.Engine
         {
             var bytes = Render(formatType);
             response.Clear();
-            response.ContentType = ContentType(formatType);
-            response.AddHeader("Content-Disposition", (asAttachment ? "attachment" : "inline") + "; filename=" + attachmentName);
+            SharedUtils.SetResponseContent(response, formatType, asAttachment, attachmentName);
             response.BinaryWrite(bytes);
         }
 
@@ -82,18 +81,6 @@ namespace CrystalDecisions.CrystalReports.Engine
         {
             _data = null;
             _path = null;
-        }
-
-        private static string ContentType(ExportFormatType formatType)
-        {
-            switch (formatType)
-            {
-                case ExportFormatType.PortableDocFormat: return "application/pdf";
-                case ExportFormatType.WordForWindows: return "application/msword";
-                case ExportFormatType.RichText: return "application/rtf";
-                case ExportFormatType.Excel: return "application/vnd.ms-excel";
-                default: return "text/html";
-            }
         }
 
         private byte[] Render(ExportFormatType formatType)

@@ -1,6 +1,36 @@
 // Stands in for Crystal Reports for .NET (CrystalDecisions.Shared): the export option types and enums the parts use.
 namespace CrystalDecisions.Shared
 {
+    /// <summary>Writes an export to an HTTP response: its content type and file name, then its bytes.</summary>
+    public static class SharedUtils
+    {
+        public static void SetResponseContent(System.Web.HttpResponse response, ExportFormatType formatType, bool asAttachment, string attachmentName)
+        {
+            response.ContentType = ContentType(formatType);
+            response.AddHeader("Content-Disposition", (asAttachment ? "attachment" : "inline") + "; filename=" + attachmentName);
+        }
+
+        public static void WriteToResponse(System.Web.HttpResponse response, System.IO.Stream stream, bool closeStream)
+        {
+            stream.Position = 0;
+            stream.CopyTo(response.OutputStream);
+            if (closeStream) stream.Close();
+        }
+
+        internal static string ContentType(ExportFormatType formatType)
+        {
+            switch (formatType)
+            {
+                case ExportFormatType.PortableDocFormat: return "application/pdf";
+                case ExportFormatType.WordForWindows: return "application/msword";
+                case ExportFormatType.RichText: return "application/rtf";
+                case ExportFormatType.Excel: return "application/vnd.ms-excel";
+                default: return "text/html";
+            }
+        }
+
+    }
+
     public enum ExportFormatType
     {
         NoFormat = 0,
