@@ -243,6 +243,7 @@ public sealed class Session
             AllowLoadLocalInfile = false,
             Pooling = false,
             CharacterSet = "utf8mb4",
+            NoBackslashEscapes = true,   // the server runs with NO_BACKSLASH_ESCAPES, as T-SQL literals need
         };
         var c = new MySqlConnection(b.ConnectionString);
         c.Open();
