@@ -1,0 +1,9 @@
+<%@ Page Language="C#" AutoEventWireup="false" MasterPageFile="~/ExciseMaster.Master" Inherits="FENRIZA.Excise.ExciseWeb.EditPeriodRates" %>
+<%@ Register Src="~/AdminEditorNav.ascx" TagPrefix="uc" TagName="AdminEditorNav" %>
+<asp:Content ID="Content1" ContentPlaceHolderID="ContentPlaceHolder1" runat="server">
+<div><uc:AdminEditorNav ID="AdminEditorNav1" runat="server" /></div>
+<div><asp:DropDownList ID="ddlGroups" runat="server" AutoPostBack="true" /></div>
+<asp:Panel ID="pnlPeriodRates" runat="server"><div><asp:Button ID="updateInterestRateRangeButton" runat="server" Text="update Interest Rate Range Button" /></div></asp:Panel>
+<asp:GridView ID="grvItems" runat="server" AutoGenerateColumns="false" DataKeyNames="PeriodRateID"><Columns><asp:CommandField ShowEditButton="true" ShowDeleteButton="true" /><asp:BoundField DataField="PeriodRateID" HeaderText="ID" ReadOnly="true" /><asp:BoundField DataField="ReturnPeriod" HeaderText="ReturnPeriod" /><asp:BoundField DataField="ReturnMonth" HeaderText="ReturnMonth" /><asp:BoundField DataField="ReturnYear" HeaderText="ReturnYear" /><asp:BoundField DataField="DueDate" HeaderText="DueDate" /><asp:BoundField DataField="TaxRatePercentage" HeaderText="TaxRatePercentage" /><asp:BoundField DataField="MinimumPenalty" HeaderText="MinimumPenalty" /><asp:BoundField DataField="PenaltyPercentage" HeaderText="PenaltyPercentage" /><asp:BoundField DataField="InterestRateAnnual" HeaderText="InterestRateAnnual" /><asp:BoundField DataField="AllowanceRatePercent" HeaderText="AllowanceRatePercent" /><asp:BoundField DataField="AllowanceMaxAmount" HeaderText="AllowanceMaxAmount" /></Columns></asp:GridView>
+<asp:Panel ID="updateInterestRatePanel" runat="server"><div><telerik:RadNumericTextBox ID="interestRadNumbericTextBox" runat="server" /></div></asp:Panel>
+</asp:Content>

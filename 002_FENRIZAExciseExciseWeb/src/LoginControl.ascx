@@ -1,0 +1,2 @@
+<%@ Control Language="C#" AutoEventWireup="false" Inherits="FENRIZA.Excise.ExciseWeb.controls_LoginControl" %>
+<div><asp:LinkButton ID="lnkLogOut" runat="server" Text="Log Out" /></div>

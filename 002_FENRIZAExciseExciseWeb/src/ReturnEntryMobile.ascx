@@ -1,0 +1,73 @@
+<%@ Control Language="C#" AutoEventWireup="false" Inherits="FENRIZA.Excise.ExciseWeb.ReturnEntryMobile" %>
+<%@ Register Src="~/GridPaymentsForReturnMobile.ascx" TagPrefix="uc" TagName="GridPaymentsForReturnMobile" %>
+<%@ Register Src="~/PropertyAccountPickerMobile.ascx" TagPrefix="uc" TagName="PropertyAccountPickerMobile" %>
+<%@ Register Src="~/SubReturnControl.ascx" TagPrefix="uc" TagName="SubReturnControl" %>
+<div><uc:PropertyAccountPickerMobile ID="PropertyAccount" runat="server" /></div>
+<asp:Panel ID="pnlBottomHalf" runat="server"> </asp:Panel>
+<div><asp:Label ID="lblAmendMode" runat="server" /></div>
+<div id="divHasScheduledPayments" runat="server"><div><asp:HyperLink ID="hlScheduledPayments" runat="server" Text="Scheduled Payments" /></div><div><asp:TextBox ID="txtPenaltyPaid" runat="server" /></div><div><asp:TextBox ID="txtInterestAndFeesPaid" runat="server" /></div></div>
+<asp:Panel ID="pnlPostmarkDate" runat="server"><div><asp:Label ID="lblPostmarkDate" runat="server" /></div><div><telerik:RadDatePicker ID="rdpPostMarkDate" runat="server" /></div><div><asp:Label ID="lblDueDate" runat="server" /></div><div><asp:Label ID="lblReturnStatus" runat="server" /></div><div><asp:Label ID="lblSubmitDate" runat="server" /></div><div><asp:HiddenField ID="hfAmendMode" runat="server" /></div></asp:Panel>
+<div><asp:RadioButton ID="RBMailInPayment" runat="server" Text="RBMail In Payment" /></div>
+<div><asp:RadioButton ID="RBPayOnline" runat="server" Text="RBPay Online" /></div>
+<div><asp:Label ID="lblMailInPaymentMessage" runat="server" /></div>
+<div><asp:CheckBox ID="chkZeroBalanceReturn" runat="server" Text="Zero Balance Return" /></div>
+<div><asp:Literal ID="litInfoMessage" runat="server" /></div>
+<asp:Panel ID="pnlSubAccountSwitch" runat="server"><div><asp:CheckBox ID="chkUseSubAccounts" runat="server" AutoPostBack="true" Text="Use Sub Accounts" /></div></asp:Panel>
+<div><uc:SubReturnControl ID="SubReturnControl1" runat="server" /></div>
+<div><div id="colReturnMessage" runat="server"></div></div>
+<div><fenriza:InsertControl ID="InsReturnMessage" runat="server" /></div>
+<div><div id="MainReturnHolderCell" runat="server"></div></div>
+<div><asp:Table ID="MainReturnTable" runat="server" /></div>
+<div><asp:Label ID="lblPaperCoupon" runat="server" /></div>
+<div><asp:Label ID="lblDifference" runat="server" /></div>
+<div><asp:ImageButton ID="imgViewHistory" runat="server" AlternateText="View History" /></div>
+<div><asp:Label ID="lblGrossReceipts" runat="server" /></div>
+<div><igtxt:WebCurrencyEdit ID="txtGrossRentalReceipts" runat="server" /></div>
+<div><asp:Label ID="lblExemptions" runat="server" /></div>
+<div><igtxt:WebCurrencyEdit ID="txtExemptRentalReceipts" runat="server" /></div>
+<div><asp:CheckBox ID="chkCalcSameasForm" runat="server" Text="Calc Sameas Form" /></div>
+<div><asp:Label ID="lblTaxableRentalReceipts" runat="server" /></div>
+<div><igtxt:WebCurrencyEdit ID="txtTaxableRentalReceiptsAudit" runat="server" /></div>
+<div><igtxt:WebCurrencyEdit ID="txtTaxableRentalReceipts" runat="server" /></div>
+<div><igtxt:WebCurrencyEdit ID="txtTaxableRentalReceiptsDifference" runat="server" /></div>
+<div><asp:Label ID="lblTotalTax" runat="server" /></div>
+<div><asp:Label ID="lblTaxRate" runat="server" /></div>
+<div><asp:CheckBox ID="chkOverrideTotalTax" runat="server" Text="Override Total Tax" /></div>
+<div><igtxt:WebCurrencyEdit ID="txtTotalTaxAudit" runat="server" /></div>
+<div><igtxt:WebCurrencyEdit ID="txtTotalTax" runat="server" /></div>
+<div><igtxt:WebCurrencyEdit ID="txtTotalTaxDifference" runat="server" /></div>
+<div><asp:Label ID="lblLessCollectioAllowance" runat="server" /></div>
+<div><igtxt:WebCurrencyEdit ID="txtCollectionAllowanceAudit" runat="server" /></div>
+<div><igtxt:WebCurrencyEdit ID="txtCollectionAllowance" runat="server" /></div>
+<div><asp:CheckBox ID="chkKeepCollectionAllowance" runat="server" Text="Keep Collection Allowance" /></div>
+<div><asp:Label ID="lblCalcValue" runat="server" /></div>
+<div><igtxt:WebCurrencyEdit ID="txtCollectionAllowanceDifference" runat="server" /></div>
+<div><asp:Label ID="lblPlusPenalty" runat="server" /></div>
+<div><asp:CheckBox ID="chkWaive" runat="server" Text="Waive" /></div>
+<div><igtxt:WebCurrencyEdit ID="txtPlusPenaltyAudit" runat="server" /></div>
+<div><igtxt:WebCurrencyEdit ID="txtPlusPenalty" runat="server" /></div>
+<div><igtxt:WebCurrencyEdit ID="txtPlusPenaltyDifference" runat="server" /></div>
+<div><asp:TableRow ID="PenaltyWaivedRow" runat="server" /></div>
+<div><asp:Label ID="idLbiReasonPenaltyWaived" runat="server" /></div>
+<div><textarea id="txtReasonPenaltyWaived" runat="server"></textarea></div>
+<div><asp:Label ID="lblPlusInterest" runat="server" /></div>
+<div><asp:CheckBox ID="chkWaiveInterest" runat="server" Text="Waive Interest" /></div>
+<div><igtxt:WebCurrencyEdit ID="txtPlusInterestAudit" runat="server" /></div>
+<div><igtxt:WebCurrencyEdit ID="txtPlusInterest" runat="server" /></div>
+<div><igtxt:WebCurrencyEdit ID="txtPlusInterestDifference" runat="server" /></div>
+<div><asp:TableRow ID="trFee1" runat="server" /></div>
+<div><asp:Label ID="lblFee1" runat="server" /></div>
+<div><asp:DropDownList ID="ddlFee1" runat="server" /></div>
+<div><asp:TextBox ID="txtFee1Description" runat="server" /></div>
+<div><igtxt:WebCurrencyEdit ID="txtFee1" runat="server" /></div>
+<div><asp:TableRow ID="trFee2" runat="server" /></div>
+<div><asp:Label ID="lblFee2" runat="server" /></div>
+<div><asp:DropDownList ID="ddlFee2" runat="server" /></div>
+<div><asp:TextBox ID="txtFee2Description" runat="server" /></div>
+<div><igtxt:WebCurrencyEdit ID="txtFee2" runat="server" /></div>
+<div><igtxt:WebCurrencyEdit ID="txtTotalAmountDueAudit" runat="server" /></div>
+<div><igtxt:WebCurrencyEdit ID="txtTotalAmountDue" runat="server" /></div>
+<div><igtxt:WebCurrencyEdit ID="txtTotalAmountDueDifference" runat="server" /></div>
+<div><uc:GridPaymentsForReturnMobile ID="GridPaymentsForReturn1" runat="server" /></div>
+<div><asp:Literal ID="ltlJavascriptOnLoadHolder" runat="server" /></div>
+<asp:Panel ID="pnlJavaScript" runat="server"> </asp:Panel>

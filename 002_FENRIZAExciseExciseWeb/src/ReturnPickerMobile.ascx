@@ -1,0 +1,3 @@
+<%@ Control Language="C#" AutoEventWireup="false" Inherits="FENRIZA.Excise.ExciseWeb.ReturnPickerMobile" %>
+<div><telerik:RadDatePicker ID="rdpReturnDate" runat="server" /></div>
+<div><asp:DropDownList ID="ddlReturnType" runat="server" AutoPostBack="true" /></div>

@@ -1,0 +1,22 @@
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="FENRIZA.Excise.ExciseWeb.ScanWindowDynasoftV18" %>
+<!DOCTYPE html>
+<html>
+<head runat="server">
+<title></title>
+<script src="/Scripts/jquery.min.js" type="text/javascript"></script>
+<script src="/Scripts/web-controls.js" type="text/javascript"></script>
+</head>
+<body>
+<form id="form1" runat="server">
+<div><asp:Label ID="idlblDateScanningLicenseExpires" runat="server" /></div>
+<div><asp:TextBox ID="txtDescription" runat="server" /></div>
+<div><input type="text" id="txtReturnToUrl" runat="server" /></div>
+<div><input type="radio" id="BW" runat="server" /></div>
+<div><input type="radio" id="Gray" runat="server" /></div>
+<div><input type="radio" id="RGB" runat="server" /></div>
+<div><input type="checkbox" id="ADF" runat="server" /></div>
+<div><input type="checkbox" id="ShowUI" runat="server" /></div>
+<div><select id="Resolution" runat="server"></select></div>
+</form>
+</body>
+</html>

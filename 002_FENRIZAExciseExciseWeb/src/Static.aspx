@@ -1,0 +1,4 @@
+<%@ Page Language="C#" AutoEventWireup="false" MasterPageFile="~/ExciseMaster.Master" Inherits="FENRIZA.Excise.ExciseWeb.StaticContent" %>
+<asp:Content ID="Content1" ContentPlaceHolderID="ContentPlaceHolder1" runat="server">
+<div><fenriza:InsertControl ID="InsertControl1" runat="server" /></div>
+</asp:Content>

@@ -1,0 +1,14 @@
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="FENRIZA.Excise.ExciseWeb.ShowImage" %>
+<!DOCTYPE html>
+<html>
+<head runat="server">
+<title></title>
+<script src="/Scripts/jquery.min.js" type="text/javascript"></script>
+<script src="/Scripts/web-controls.js" type="text/javascript"></script>
+</head>
+<body>
+<form id="form1" runat="server">
+
+</form>
+</body>
+</html>
