@@ -965,7 +965,7 @@ Partial Public Class EditCorrespondenceControl
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents iframeGreetingsLetter As Global.System.Web.UI.HtmlControls.HtmlIframe
+    Protected WithEvents iframeGreetingsLetter As Global.System.Web.UI.HtmlControls.HtmlGenericControl
 
     '''<summary>
     '''idhtmlTextAreaForGreetingsLetter control.
@@ -983,7 +983,7 @@ Partial Public Class EditCorrespondenceControl
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents iframeForCorrespondence As Global.System.Web.UI.HtmlControls.HtmlIframe
+    Protected WithEvents iframeForCorrespondence As Global.System.Web.UI.HtmlControls.HtmlGenericControl
 
     '''<summary>
     '''idhtmlTextAreaForCorrespondence control.

@@ -479,7 +479,7 @@ Partial Public Class RentalPropertyEditMobile
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents rdpPurchaseDate As Global.System.Web.UI.HtmlControls.HtmlInputGenericControl
+    Protected WithEvents rdpPurchaseDate As Global.System.Web.UI.HtmlControls.HtmlInputText
 
     '''<summary>
     '''rdpPurchaseDateValidator control.

@@ -119,5 +119,5 @@ Partial Public Class Reports
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents ifrmReport As Global.System.Web.UI.HtmlControls.HtmlIframe
+    Protected WithEvents ifrmReport As Global.System.Web.UI.HtmlControls.HtmlGenericControl
 End Class

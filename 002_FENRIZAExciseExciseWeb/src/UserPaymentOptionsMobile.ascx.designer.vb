@@ -142,7 +142,7 @@ Partial Public Class UserPaymentOptionsMobile
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents rdpScheduleDate As Global.System.Web.UI.HtmlControls.HtmlInputGenericControl
+    Protected WithEvents rdpScheduleDate As Global.System.Web.UI.HtmlControls.HtmlInputText
 
     '''<summary>
     '''tablePayNowCheck control.

@@ -20,6 +20,7 @@ namespace Infragistics.WebUI.WebDataInput
         public string ValueChange { get; set; }
     }
 
+    [ValidationProperty("Text")]
     public abstract class TextEditorBase : WebControl, IPostBackDataHandler
     {
         private readonly ClientSideEvents _clientSideEvents = new ClientSideEvents();

@@ -8,6 +8,7 @@ using System.Web.UI.WebControls;
 
 namespace Infragistics.WebUI.WebSchedule
 {
+    [ValidationProperty("Value")]
     public class WebDateChooser : WebControl, IPostBackDataHandler
     {
         public delegate void ValueChangedEventHandler(object sender, WebDateChooserEventArgs e);

@@ -14,6 +14,7 @@ namespace Telerik.Web.UI
 
     [ParseChildren(true)]
     [PersistChildren(false)]
+    [ValidationProperty("Text")]
     public class RadComboBox : WebControl, IPostBackDataHandler
     {
         private readonly RadComboBoxItemCollection _items = new RadComboBoxItemCollection();

@@ -8,6 +8,7 @@ using Telerik.Web.UI.Calendar;
 
 namespace Telerik.Web.UI
 {
+    [ValidationProperty("SelectedDate")]
     public class RadDatePicker : WebControl, IPostBackDataHandler
     {
         private DateTime? _oldDate;

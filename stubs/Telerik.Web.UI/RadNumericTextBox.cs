@@ -7,6 +7,7 @@ using System.Web.UI.WebControls;
 
 namespace Telerik.Web.UI
 {
+    [ValidationProperty("Text")]
     public class RadNumericTextBox : WebControl, IPostBackDataHandler
     {
         private readonly NumberFormat _numberFormat = new NumberFormat();
