@@ -1,7 +1,7 @@
 <%@ Page Language="C#" AutoEventWireup="false" MasterPageFile="~/MobileMasterPage.Master" Inherits="FENRIZA.Excise.ExciseWeb.AccountSummaryMobile" %>
 <asp:Content ID="Content1" ContentPlaceHolderID="ContentPlaceHolder1" runat="server">
 <div><asp:LinkButton ID="lbAddNew" runat="server" Text="Add New" /></div>
-<div><fenriza:InsertControl ID="icNewAccountNotice" runat="server" /></div>
+<div><fenriza:InsertControl ID="icNewAccountNotice" runat="server" FileName="NewAccountNotice.html" /></div>
 <div><asp:DropDownList ID="ddlView" runat="server" /></div>
 <div><asp:Label ID="numAccounts" runat="server" /></div>
 <div><asp:Label ID="lblNumAccounts" runat="server" /></div>
@@ -9,6 +9,6 @@
 <div><asp:PlaceHolder ID="phSummary" runat="server" /></div>
 <div><asp:Label ID="lblEmployeeForTimeout" runat="server" /></div>
 <table id="tblLegend" runat="server"><tr><td><div><asp:Image ID="imgLegendWaivedPenalty" runat="server" /></div></td></tr></table>
-<div><fenriza:InsertControl ID="ICBlankMessage" runat="server" /></div>
+<div><fenriza:InsertControl ID="ICBlankMessage" runat="server" FileName="AccountSummaryBlank.html" /></div>
 <div><asp:Label ID="lblAccountDoesnotExist" runat="server" /></div>
 </asp:Content>

@@ -3,7 +3,7 @@
 <asp:Panel ID="idpnlPasswordSuccess" runat="server"> </asp:Panel>
 <table><tr id="LoginRow" runat="server"><td><div><asp:Label ID="lblUserCode" runat="server" /></div><div><asp:Label ID="lblUserCodevalidator" runat="server" /></div><div><asp:TextBox ID="txtUserCode" runat="server" /></div></td></tr></table>
 <div><asp:CustomValidator ID="Loginvalidator" runat="server" ErrorMessage="*">*</asp:CustomValidator></div>
-<div><fenriza:InsertControl ID="icPasswordReq" runat="server" /></div>
+<div><fenriza:InsertControl ID="icPasswordReq" runat="server" FileName="PasswordRequirements.html" /></div>
 <table><tr id="OldPasswordRow" runat="server"><td><div><asp:Label ID="lblOldPasswordValidator" runat="server" /></div><div><asp:TextBox ID="txtOldPassword" runat="server" TextMode="Password" /></div><div><asp:CustomValidator ID="OldPasswordValidator" runat="server" ControlToValidate="txtOldPassword" ErrorMessage="*">*</asp:CustomValidator></div><div><asp:RequiredFieldValidator ID="txtOldPasswordValidator" runat="server" ControlToValidate="txtOldPassword" ErrorMessage="*">*</asp:RequiredFieldValidator></div></td></tr></table>
 <table><tr id="NewPasswordRowText" runat="server"><td><div><asp:Label ID="lblPassword1" runat="server" /></div><div><asp:Label ID="lblPassword1validator" runat="server" /></div><div><asp:TextBox ID="txtPassword1" runat="server" TextMode="Password" /></div></td></tr></table>
 <div><asp:CustomValidator ID="Password1Validator" runat="server" ControlToValidate="txtPassword1" ErrorMessage="*">*</asp:CustomValidator></div>

@@ -5,7 +5,7 @@
 <div><asp:Label ID="lblUserCodevalidator" runat="server" /></div>
 <div><asp:TextBox ID="txtUserCode" runat="server" /></div>
 <div><asp:CustomValidator ID="Loginvalidator" runat="server" ErrorMessage="*">*</asp:CustomValidator></div>
-<div><fenriza:InsertControl ID="icPasswordReq" runat="server" /></div>
+<div><fenriza:InsertControl ID="icPasswordReq" runat="server" FileName="PasswordRequirements.html" /></div>
 <div><div id="OldPasswordRow" runat="server"></div></div>
 <div><asp:Label ID="lblOldPasswordValidator" runat="server" /></div>
 <div><asp:TextBox ID="txtOldPassword" runat="server" TextMode="Password" /></div>

@@ -2,7 +2,7 @@
 <%@ Register Src="~/JumpToAccount.ascx" TagPrefix="uc" TagName="JumpToAccount" %>
 <%@ Register Src="~/JumpToUser.ascx" TagPrefix="uc" TagName="JumpToUser" %>
 <asp:Content ID="Content1" ContentPlaceHolderID="ContentPlaceHolder1" runat="server">
-<div><fenriza:InsertControl ID="InsertControl1" runat="server" /></div>
+<div><fenriza:InsertControl ID="InsertControl1" runat="server" FileName="CountyHome.html" /></div>
 <div><asp:Label ID="lblLastBachJobSuccess" runat="server" /></div>
 <div><asp:Label ID="lblCanaryInCoalMine" runat="server" /></div>
 <div><asp:Label ID="lblEmployeeForTimeout" runat="server" /></div>

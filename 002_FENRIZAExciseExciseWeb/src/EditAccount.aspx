@@ -8,7 +8,7 @@
 <asp:Content ID="Content1" ContentPlaceHolderID="ContentPlaceHolder1" runat="server">
 <div><asp:HiddenField ID="hdnIsLOBAdded" runat="server" /></div>
 <div><asp:HiddenField ID="hdnNewRentalPropertyIDAdded" runat="server" /></div>
-<div><fenriza:InsertControl ID="InsertControl1" runat="server" /></div>
+<div><fenriza:InsertControl ID="InsertControl1" runat="server" FileName="EditAccountHeader.html" /></div>
 <asp:Panel ID="pnlErrorText" runat="server"> </asp:Panel>
 <div><asp:Label ID="lblErrorText" runat="server" /></div>
 <div><asp:Label ID="lblUserMessage" runat="server" /></div>
@@ -77,5 +77,5 @@
 <div><asp:Label ID="dialogConfirmDivInnerContentLabel" runat="server" /></div>
 <div><telerik:RadCodeBlock ID="rdbScripts" runat="server" /></div>
 <div><telerik:RadAjaxLoadingPanel ID="ralpConfiguration" runat="server" /></div>
-<div><fenriza:InsertControl ID="EditAccountFooter" runat="server" /></div>
+<div><fenriza:InsertControl ID="EditAccountFooter" runat="server" FileName="EditAccountFooter.html" /></div>
 </asp:Content>

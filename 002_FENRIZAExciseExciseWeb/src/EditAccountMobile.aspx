@@ -5,7 +5,7 @@
 <%@ Register Src="~/RentalPropertyEditMobile.ascx" TagPrefix="uc" TagName="RentalPropertyEditMobile" %>
 <%@ Register Src="~/simplenoteeditor.ascx" TagPrefix="uc" TagName="SimpleNoteEditor" %>
 <asp:Content ID="Content1" ContentPlaceHolderID="ContentPlaceHolder1" runat="server">
-<div><fenriza:InsertControl ID="InsertControl1" runat="server" /></div>
+<div><fenriza:InsertControl ID="InsertControl1" runat="server" FileName="EditAccountHeader.html" /></div>
 <div><asp:Label ID="lblUserMessage" runat="server" /></div>
 <div><div id="AccountModifiedDiv" runat="server"></div></div>
 <div><asp:Label ID="lblAccountModified" runat="server" /></div>
@@ -58,7 +58,7 @@
 <div><asp:Button ID="btnSave" runat="server" Text="Save" /></div>
 <div><asp:Button ID="btnCancel" runat="server" Text="Cancel" /></div>
 <div><asp:Button ID="btnDelete" runat="server" Text="Delete" /></div>
-<div><fenriza:InsertControl ID="EditAccountFooter" runat="server" /></div>
+<div><fenriza:InsertControl ID="EditAccountFooter" runat="server" FileName="EditAccountFooter.html" /></div>
 <asp:Panel ID="pnlEditRequiredFields" runat="server"> </asp:Panel>
 <div><asp:Label ID="lblEditRequiredFields" runat="server" /></div>
 <div><input type="hidden" id="ExtraDataInput" runat="server" /></div>

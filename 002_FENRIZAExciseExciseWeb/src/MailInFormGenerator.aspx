@@ -10,10 +10,10 @@
 </head>
 <body id="PageBody" runat="server">
 <form id="form1" runat="server">
-<div><fenriza:InsertControl ID="MailFormHeader" runat="server" /></div>
+<div><fenriza:InsertControl ID="MailFormHeader" runat="server" FileName="MailFormHeader.html" /></div>
 <div><asp:Label ID="lblFormGenerated" runat="server" /></div>
 <div><asp:PlaceHolder ID="phReturns" runat="server" /></div>
-<table id="tblTotal" runat="server"><tr><td><div><asp:Label ID="lblTotal" runat="server" /></div><div><fenriza:InsertControl ID="MailFormFooter" runat="server" /></div></td></tr></table>
+<table id="tblTotal" runat="server"><tr><td><div><asp:Label ID="lblTotal" runat="server" /></div><div><fenriza:InsertControl ID="MailFormFooter" runat="server" FileName="MailFormFooter.html" /></div></td></tr></table>
 </form>
 </body>
 </html>

@@ -1,6 +1,6 @@
 <%@ Control Language="C#" AutoEventWireup="false" Inherits="FENRIZA.Excise.ExciseWeb.PendingConfirmDisplay" %>
 <div><asp:Label ID="lblPendingPayment" runat="server" /></div>
-<div><fenriza:InsertControl ID="PendingPaymentDetailHeader" runat="server" /></div>
+<div><fenriza:InsertControl ID="PendingPaymentDetailHeader" runat="server" FileName="PendingPaymentDetailHeader.html" /></div>
 <div><span id="lblError" runat="server"></span></div>
 <table id="PendingDetailTopTable" runat="server"><tr><td><div><asp:Label ID="lblConfirmationNumber" runat="server" /></div></td></tr></table>
 <div><asp:ImageButton ID="imgViewHistory" runat="server" AlternateText="View History" /></div>

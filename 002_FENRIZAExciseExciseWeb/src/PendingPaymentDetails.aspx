@@ -4,6 +4,6 @@
 <asp:Content ID="Content1" ContentPlaceHolderID="ContentPlaceHolder1" runat="server">
 <div><span id="lblError" runat="server"></span></div>
 <div><uc:PendingConfirmDisplay ID="PendingConfirmDisplay1" runat="server" /></div>
-<div><fenriza:InsertControl ID="PendingPaymentDetailFooter" runat="server" /></div>
+<div><fenriza:InsertControl ID="PendingPaymentDetailFooter" runat="server" FileName="PendingPaymentDetailFooter.html" /></div>
 <div><uc:JumpToAccount ID="JumpToAccount1" runat="server" /></div>
 </asp:Content>

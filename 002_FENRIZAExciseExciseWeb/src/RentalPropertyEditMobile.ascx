@@ -26,7 +26,7 @@
 <div id="trOwnerBusinessType" runat="server"><div><asp:DropDownList ID="dllOwnerBusinessType" runat="server" /></div></div>
 <div id="trTID" runat="server"><div><asp:Label ID="lblTIDValidator" runat="server" /></div><div><asp:TextBox ID="txtTID" runat="server" /></div><div><asp:RequiredFieldValidator ID="txtTIDValidator" runat="server" ControlToValidate="txtTID" ErrorMessage="*">*</asp:RequiredFieldValidator></div></div>
 <div id="trSalesTaxNumber" runat="server"><div><asp:Label ID="lblSalesTaxNumberValidator" runat="server" /></div><div><asp:TextBox ID="txtSalesTaxNumber" runat="server" /></div><div><asp:RequiredFieldValidator ID="txtSalesTaxNumberValidator" runat="server" ControlToValidate="txtSalesTaxNumber" ErrorMessage="*">*</asp:RequiredFieldValidator></div></div>
-<div id="trPurchaseDate" runat="server"><div><asp:Label ID="lblPurchaseDateValidator" runat="server" /></div><div><input type="date" id="rdpPurchaseDate" runat="server" /></div><div><asp:RequiredFieldValidator ID="rdpPurchaseDateValidator" runat="server" ControlToValidate="rdpPurchaseDate" ErrorMessage="*">*</asp:RequiredFieldValidator></div></div>
+<div id="trPurchaseDate" runat="server"><div><asp:Label ID="lblPurchaseDateValidator" runat="server" /></div><div><input type="text" id="rdpPurchaseDate" runat="server" /></div><div><asp:RequiredFieldValidator ID="rdpPurchaseDateValidator" runat="server" ControlToValidate="rdpPurchaseDate" ErrorMessage="*">*</asp:RequiredFieldValidator></div></div>
 <div><div id="htrCorrespondence" runat="server"></div></div>
 <div><asp:CheckBox ID="chkEmail" runat="server" Text="Email" /></div>
 <div><asp:CheckBox ID="chkPrint" runat="server" Text="Print" /></div>

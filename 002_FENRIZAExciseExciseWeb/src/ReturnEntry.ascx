@@ -54,7 +54,7 @@
 <div><igtxt:WebCurrencyEdit ID="txtTotalAmountDue" runat="server" /></div>
 <div><igtxt:WebCurrencyEdit ID="txtTotalAmountDueDifference" runat="server" /></div>
 <table><tr><td id="colReturnMessage" runat="server"></td></tr></table>
-<div><fenriza:InsertControl ID="InsReturnMessage" runat="server" /></div>
+<div><fenriza:InsertControl ID="InsReturnMessage" runat="server" FileName="ReturnMessage.html" /></div>
 <asp:Panel ID="inpblOtherPartyAlsoFilingGrossReceipts" runat="server"><div><asp:CheckBox ID="chkOtherPartyAlsoFilingGrossReceipts" runat="server" Text="Other Party Also Filing Gross Receipts" /></div></asp:Panel>
 <div><uc:GridPaymentsForReturnMobile ID="GridPaymentsForReturn1" runat="server" /></div>
 <asp:Panel ID="pnlReturnSnapshots" runat="server"><div><asp:Repeater ID="RepeaterReturnSnapshots1" runat="server" /></div></asp:Panel>

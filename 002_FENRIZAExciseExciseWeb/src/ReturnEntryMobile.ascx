@@ -15,7 +15,7 @@
 <asp:Panel ID="pnlSubAccountSwitch" runat="server"><div><asp:CheckBox ID="chkUseSubAccounts" runat="server" AutoPostBack="true" Text="Use Sub Accounts" /></div></asp:Panel>
 <div><uc:SubReturnControl ID="SubReturnControl1" runat="server" /></div>
 <div><div id="colReturnMessage" runat="server"></div></div>
-<div><fenriza:InsertControl ID="InsReturnMessage" runat="server" /></div>
+<div><fenriza:InsertControl ID="InsReturnMessage" runat="server" FileName="ReturnMessage.html" /></div>
 <div><div id="MainReturnHolderCell" runat="server"></div></div>
 <div><asp:Table ID="MainReturnTable" runat="server" /></div>
 <div><asp:Label ID="lblPaperCoupon" runat="server" /></div>

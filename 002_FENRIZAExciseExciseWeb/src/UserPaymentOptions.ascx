@@ -1,10 +1,10 @@
 <%@ Control Language="C#" AutoEventWireup="false" Inherits="FENRIZA.Excise.ExciseWeb.UserPaymentOptions" %>
 <div><asp:Literal ID="errorMessage" runat="server" /></div>
 <table id="tblPaymentOptions" runat="server"><tr><td></td></tr></table>
-<table><tr id="trPayNowOnline" runat="server"><td><div><asp:HyperLink ID="hlPayLater" runat="server" Text="Pay Later" /></div><div><fenriza:InsertControl ID="PayLaterInstructions" runat="server" /></div></td></tr></table>
-<table><tr id="trOnLine" runat="server"><td><div><asp:Label ID="PayNowInstructionsLinkLabel" runat="server" /></div><div><fenriza:InsertControl ID="PayNowInstructions" runat="server" /></div></td></tr></table>
+<table><tr id="trPayNowOnline" runat="server"><td><div><asp:HyperLink ID="hlPayLater" runat="server" Text="Pay Later" /></div><div><fenriza:InsertControl ID="PayLaterInstructions" runat="server" FileName="PayLaterInstructions.html" /></div></td></tr></table>
+<table><tr id="trOnLine" runat="server"><td><div><asp:Label ID="PayNowInstructionsLinkLabel" runat="server" /></div><div><fenriza:InsertControl ID="PayNowInstructions" runat="server" FileName="PayNowInstructions.html" /></div></td></tr></table>
 <table><tr id="trOnLineExternalAPI" runat="server"><td><div><asp:Button ID="PayNowInstructionsLinkExternalAPI" runat="server" Text="Pay Now Instructions Link External API" /></div></td></tr></table>
-<table><tr id="trByMail" runat="server"><td><div><asp:Label ID="PayOnLineInstructionsLinkLabel" runat="server" /></div><div><fenriza:InsertControl ID="PayByMailinstructions" runat="server" /></div><div><asp:ValidationSummary ID="ValidationSummary1" runat="server" /></div></td></tr></table>
+<table><tr id="trByMail" runat="server"><td><div><asp:Label ID="PayOnLineInstructionsLinkLabel" runat="server" /></div><div><fenriza:InsertControl ID="PayByMailinstructions" runat="server" FileName="PayByMailInstructions.html" /></div><div><asp:ValidationSummary ID="ValidationSummary1" runat="server" /></div></td></tr></table>
 <div><div id="paymentTypeSelect" runat="server"></div></div>
 <table id="tblPaymentEntry" runat="server"><tr><td></td></tr></table>
 <table><tr id="trPaymentMethodCreditCard" runat="server"><td></td></tr></table>

@@ -1,0 +1,1 @@
+<%@ Application Language="C#" Inherits="FENRIZA.Excise.ExciseWeb.Global_asax" %>
