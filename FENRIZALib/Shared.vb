@@ -36,10 +36,10 @@ Namespace FENRIZALib
                 Case "csv" : Return "text/csv"
                 Case "htm", "html" : Return "text/html"
                 Case "xml" : Return "text/xml"
-                Case "doc" : Return "application/msword"
-                Case "docx" : Return "application/vnd.openxmlformats-officedocument.wordprocessingml.document"
-                Case "xls" : Return "application/vnd.ms-excel"
-                Case "xlsx" : Return "application/vnd.openxmlformats-officedocument.spreadsheetml.sheet"
+                ' The callers keep the type in tblDocument.MimeType (50 characters), so docx and xlsx
+                ' get the types of doc and xls, the formats cDocument.AttachFile stores them as.
+                Case "doc", "docx" : Return "application/msword"
+                Case "xls", "xlsx" : Return "application/vnd.ms-excel"
                 Case "msg" : Return "application/vnd.ms-outlook"
                 Case "rtf" : Return "application/rtf"
                 Case "zip" : Return "application/zip"

@@ -17,6 +17,9 @@ Namespace FENRIZA.SharedRemoting
         Protected Friend _DB As FENRIZADataBase
         Private _ParentItem As FENRIZABaseClassItem
         Private _LoadOnDemandMode As Boolean
+        ' The last Load's query and parameters, which Refresh runs again.
+        Private _LoadSQL As String
+        Private _LoadParams As List(Of KeyValuePair(Of String, Object))
 
         Public Sub New()
             MyBase.New()
@@ -177,6 +180,11 @@ Namespace FENRIZA.SharedRemoting
         ''' LoadOnDemandMode the items are kept and rows not yet in the collection are added.
         ''' </summary>
         Public Overridable Function Load(ByVal cmd As DbCommand) As Integer
+            _LoadSQL = cmd.CommandText
+            _LoadParams = New List(Of KeyValuePair(Of String, Object))
+            For Each p As DbParameter In cmd.Parameters
+                _LoadParams.Add(New KeyValuePair(Of String, Object)(p.ParameterName, p.Value))
+            Next
             Dim dt As DataTable = _DB.ExecuteDataSet(cmd).Tables(0)
             If Not _LoadOnDemandMode Then MyBase.ClearItems()
             AddRows(dt)
@@ -217,11 +225,24 @@ Namespace FENRIZA.SharedRemoting
             Next
         End Sub
 
-        ''' <summary>Re-reads every item from its row.</summary>
+        ''' <summary>Re-reads every item from its row, then adds the rows the last Load's query gives that are not items yet.</summary>
         Public Overridable Sub Refresh()
             For Each oItem As T In MyBase.Items.ToList()
                 oItem.Refresh()
             Next
+            If _LoadSQL Is Nothing Then Return
+            Using cmd As DbCommand = _DB.GetCommand(_LoadSQL)
+                For Each p As KeyValuePair(Of String, Object) In _LoadParams
+                    cmd.Parameters.Add(_DB.Param(p.Key, p.Value))
+                Next
+                For Each row As DataRow In _DB.ExecuteDataSet(cmd).Tables(0).Rows
+                    Dim oItem As T = CreateItem()
+                    oItem.FillFromRow(row)
+                    If FindByID(oItem.ID) IsNot Nothing Then Continue For
+                    oItem._ParentCollection = Me
+                    MyBase.Items.Add(oItem)
+                Next
+            End Using
         End Sub
 
         Public Sub RefreshItems()
@@ -376,11 +397,12 @@ Namespace FENRIZA.SharedRemoting
 
 #Region " DataTable and DataView "
 
-        ''' <summary>The items' DB columns as a DataTable (unset dates as DBNull).</summary>
+        ''' <summary>The items' DB columns as a DataTable (unset dates as DBNull); items marked deleted are left out.</summary>
         Public Function GetDataTable() As DataTable
             Dim dt As DataTable = Map.CreateDataTable()
             If dt.TableName = "" Then dt.TableName = GetTableName()
             For Each oItem As T In MyBase.Items
+                If oItem.IsDeleted Then Continue For
                 Dim row As DataRow = dt.NewRow()
                 For Each col As ColumnMap In Map.Columns
                     row(col.ColumnName) = ClassMap.ToDataValue(col.Descriptor.GetValue(oItem))

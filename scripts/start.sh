@@ -68,6 +68,8 @@ if alive "$DATA/start.pid"; then
 fi
 
 mkdir -p "$DATA/nginx" "$DATA/mail" "$DATA/tmp" "$SITE/uploads"
+# Paths the code writes as C:\temp\… land under .data/tmp (MONO_IOMAP maps the backslashes, not the drive).
+mkdir -p "$DATA/tmp/C:/temp"
 echo $$ >"$DATA/start.pid"
 stopping=0
 on_exit() {

@@ -710,7 +710,7 @@ Public Class cAccount
             ' Sorts the cached collection in place by RentalPropertyID, so the lowest-ID property
             ' supplies the address. The result is "N/A" when there are no properties.
             RentalProperties.Sort("RentalPropertyID")
-            p = RentalProperties(0)
+            p = RentalProperties.Items(0)
             returnAddr = p.PropertyFullAddress
             Return returnAddr
         End Get
@@ -725,7 +725,7 @@ Public Class cAccount
             End If
             ' Same lowest-ID rule and in-place sort as PropertyFullAddress.
             RentalProperties.Sort("RentalPropertyID")
-            p = RentalProperties(0)
+            p = RentalProperties.Items(0)
             returnAddr = p.OwnerFullAddress
             Return returnAddr
         End Get
@@ -736,7 +736,7 @@ Public Class cAccount
         If RentalProperties.Count > 0 Then
             ' Same lowest-ID rule, and the result is Nothing when the account has no properties.
             RentalProperties.Sort("RentalPropertyID")
-            p = RentalProperties(0)
+            p = RentalProperties.Items(0)
             Return p
         End If
         Return Nothing

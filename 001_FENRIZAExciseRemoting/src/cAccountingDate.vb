@@ -270,7 +270,7 @@ Public Class cAccountingDate
             sbLine.Remove(0, sbLine.Length())
             sbLine.Append("9")
             sbLine.Append("000001")
-            sbLine.Append(Format(iFCBC.ToString(), "000000"))
+            sbLine.Append(Format(iFCBC, "000000"))
             sbLine.Append(Format(iCount, "00000000"))
             sbLine.Append(StringUtils.FormatToLength(Format(lCountyRT, "0000000000"), 10))
             sbLine.Append(StringUtils.FormatToLength(FormatPaymentAmount(dTotalPayments.ToString(), 12), 12))
@@ -512,7 +512,7 @@ Public Class cAccountingDate
             sbLine.Remove(0, sbLine.Length())
             sbLine.Append("9")
             sbLine.Append("000001")
-            sbLine.Append(Format(iFCBC.ToString(), "000000"))
+            sbLine.Append(Format(iFCBC, "000000"))
             sbLine.Append(Format(iCount, "00000000"))
             sbLine.Append(StringUtils.FormatToLength(Format(lCountyRT, "0000000000"), 10))
             ' Holds the twelve-digit debit total, which is reused as the Total Debits line in

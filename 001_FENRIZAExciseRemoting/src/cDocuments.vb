@@ -297,7 +297,7 @@ Public Class cDocument
             ' pages queries the database again. PageCount goes through here too.
             If _Images Is Nothing OrElse _Images.Count() = 0 Then
                 _Images = New cImages(_DB, GlobalClass)
-                _Images.LoadImagesFor(Me)
+                _Images.LoadByDocumentID(Me.ID)
                 ' ParentItem is set after loading. cImages.CreateNew reads it to default the
                 ' new page's SourceID and SourceTable.
                 _Images.ParentItem = Me
@@ -352,7 +352,7 @@ Public Class cDocument
                 Me.Images.DeleteAllItemsInCollection(True)
                 Me.Images.Save()
             End If
-            If Me.ID < 0 Then
+            If Me.ID <= 0 Then
                 Me.Save()
             End If
 
@@ -473,9 +473,9 @@ Public Class cDocument
                 Me.Images.Save()
             End If
             infoMessages.Add($"Me.ID={ID} ")
-            ' A negative ID is treated as not yet saved. Saving first gives the document the
+            ' An ID of 0 or less is treated as not yet saved. Saving first gives the document the
             ' ID that each page stores in DocumentID.
-            If Me.ID < 0 Then
+            If Me.ID <= 0 Then
                 Me.Save()
             End If
             infoMessages.Add($"Me.ID={ID} ")

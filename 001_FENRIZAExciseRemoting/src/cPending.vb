@@ -43,6 +43,11 @@ Public Class cPendingPayment
 	<ComponentModel.ListBindable(True)>
 	Public ReadOnly Property PendingAllocations As cPendingAllocations
 		Get
+			If ID > 0 AndAlso _PendingAllocations.Count = 0 Then
+				Dim loCmd As System.Data.Common.DbCommand = _DB.GetCommand("SELECT * FROM tblPendingAllocation WITH(NOLOCK) WHERE PendingPaymentID = @PendingPaymentID")
+				loCmd.Parameters.Add(_DB.Param("@PendingPaymentID", ID))
+				_PendingAllocations.Load(loCmd)
+			End If
 			Return _PendingAllocations
 		End Get
 	End Property

@@ -76,7 +76,7 @@ Imports FENRIZA.SharedRemoting.Attributes
         Get
             Dim blResult As Boolean = False
 
-            Select Case UserType.Trim()
+            Select Case UserType.Trim().ToLower()
                 Case "admin", "administratorcashcreditmanager"
                     blResult = True
                 Case Else

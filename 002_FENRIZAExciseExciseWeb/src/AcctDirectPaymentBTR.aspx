@@ -7,7 +7,7 @@
 <div><asp:Button ID="AddItemType" runat="server" OnClick="AddItemType_Click" Text="Add Item Type" /></div>
 <div><asp:Button ID="RemoveItemType" runat="server" OnClick="RemoveItemType_Click" Text="Remove Item Type" /></div>
 <div><asp:HiddenField ID="ItemTypeIndex" runat="server" /></div>
-<div><asp:DropDownList ID="cbItemType" runat="server" /></div>
+<div><asp:DropDownList ID="cbItemType" runat="server" DataTextField="Name" DataValueField="AccountID" /></div>
 <div><asp:TextBox ID="txtAccountNumber" runat="server" /></div>
 <div><asp:TextBox ID="txtReceiptComment" runat="server" /></div>
 <div><igtxt:WebCurrencyEdit ID="txtAmountDue" runat="server" /></div>

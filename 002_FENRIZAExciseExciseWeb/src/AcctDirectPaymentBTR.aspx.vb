@@ -803,6 +803,8 @@ Public Class AcctDirectPaymentBTR
         Else
             tPaymentAllocation.Status = "REVERSAL"
         End If
+        tPaymentAllocation.PaymentID = tPayment.PaymentID
+        tPaymentAllocation.Save()
     End Sub
 
     Protected Sub ChangePaymentType_Click(ByVal sender As Object, ByVal e As EventArgs)

@@ -4,11 +4,11 @@
 <div><asp:CheckBox ID="chkMakeDefault" runat="server" Text="Make Default" /></div>
 <div><asp:TextBox ID="txtBankName" runat="server" /></div>
 <table><tr id="trPaymentType" runat="server"><td></td></tr></table>
-<div><asp:RadioButton ID="radECheck" runat="server" Text="ECheck" /></div>
-<div><asp:RadioButton ID="radACH" runat="server" Text="ACH" /></div>
+<div><asp:RadioButton ID="radECheck" runat="server" GroupName="PaymentType" Text="ECheck" /></div>
+<div><asp:RadioButton ID="radACH" runat="server" GroupName="PaymentType" Text="ACH" /></div>
 <div><asp:TextBox ID="txtAccountHolderName" runat="server" /></div>
-<table><tr id="trAccountType" runat="server"><td><div><asp:RadioButton ID="radChecking" runat="server" Text="Checking" /></div></td></tr></table>
-<div><asp:RadioButton ID="radSavings" runat="server" Text="Savings" /></div>
+<table><tr id="trAccountType" runat="server"><td><div><asp:RadioButton ID="radChecking" runat="server" GroupName="AccountType" Text="Checking" /></div></td></tr></table>
+<div><asp:RadioButton ID="radSavings" runat="server" GroupName="AccountType" Text="Savings" /></div>
 <div><asp:TextBox ID="txtCheckRoutingNumber" runat="server" /></div>
 <div><asp:TextBox ID="txtCheckAccountNumber" runat="server" /></div>
 <div><asp:CompareValidator ID="CompareValidator1" runat="server" ControlToValidate="txtReenterAccount" ControlToCompare="txtCheckAccountNumber" ErrorMessage="*">*</asp:CompareValidator></div>

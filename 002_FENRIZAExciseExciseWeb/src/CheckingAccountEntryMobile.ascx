@@ -2,12 +2,12 @@
 <div><div id="divError" runat="server"></div></div>
 <div><asp:CheckBox ID="chkMakeDefault" runat="server" Text="Make Default" /></div>
 <div id="trPaymentType" runat="server"></div>
-<div><asp:RadioButton ID="radECheck" runat="server" Text="ECheck" /></div>
-<div><asp:RadioButton ID="radACH" runat="server" Text="ACH" /></div>
+<div><asp:RadioButton ID="radECheck" runat="server" GroupName="PaymentType" Text="ECheck" /></div>
+<div><asp:RadioButton ID="radACH" runat="server" GroupName="PaymentType" Text="ACH" /></div>
 <div><asp:TextBox ID="txtBankName" runat="server" /></div>
 <div><asp:TextBox ID="txtAccountHolderName" runat="server" /></div>
-<div id="trAccountType" runat="server"><div><asp:RadioButton ID="radChecking" runat="server" Text="Checking" /></div></div>
-<div><asp:RadioButton ID="radSavings" runat="server" Text="Savings" /></div>
+<div id="trAccountType" runat="server"><div><asp:RadioButton ID="radChecking" runat="server" GroupName="AccountType" Text="Checking" /></div></div>
+<div><asp:RadioButton ID="radSavings" runat="server" GroupName="AccountType" Text="Savings" /></div>
 <div><asp:Image ID="Image1" runat="server" /></div>
 <div><asp:TextBox ID="txtCheckRoutingNumber" runat="server" /></div>
 <div><asp:TextBox ID="txtCheckAccountNumber" runat="server" /></div>

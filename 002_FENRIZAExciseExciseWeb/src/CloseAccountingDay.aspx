@@ -1,6 +1,6 @@
 <%@ Page Language="C#" AutoEventWireup="false" MasterPageFile="~/ExciseMaster.Master" Inherits="FENRIZA.Excise.ExciseWeb.CloseAccountingDay" %>
 <asp:Content ID="Content1" ContentPlaceHolderID="ContentPlaceHolder1" runat="server">
-<div><asp:Label ID="LabelRequiredFieldValidator" runat="server" /></div>
+<div><asp:Label ID="LabelRequiredFieldValidator" runat="server" Visible="false" ForeColor="Red" Text="An ACH settlement date is required." /></div>
 <asp:Panel ID="pnlResults" runat="server"><div><asp:Label ID="lblNewAccountingDate" runat="server" /></div><div><asp:Literal ID="litResults2" runat="server" /></div><div><asp:Label ID="lblAccountingDay" runat="server" /></div><div><telerik:RadDatePicker ID="wdcNextDayTelerik" runat="server" /></div><div><asp:Label ID="lblCloseAccountStatus" runat="server" /></div><div><asp:Button ID="btnCloseAccount" runat="server" Text="Close Account" /></div><div><asp:Label ID="idPendingHoverText" runat="server" /></div><div><asp:Label ID="lblTotalDebits" runat="server" /></div><div><asp:Label ID="lblACHinstructions" runat="server" /></div><div><asp:DropDownList ID="ddlAccountingDateID" runat="server" /></div><div><asp:Button ID="btnDisplayFile" runat="server" Text="Display File" /></div><div><asp:Button ID="btnSendACHfile" runat="server" Text="Send ACHfile" /></div></asp:Panel>
 <div><asp:Label ID="lblAchSendMessage" runat="server" /></div>
 <div><asp:Button ID="btnRecreateACHFile" runat="server" Text="Recreate ACHFile" /></div>

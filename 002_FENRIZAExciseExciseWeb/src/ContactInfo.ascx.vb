@@ -474,6 +474,8 @@ Partial Class Controls_ContactInfo
         pUserClass.ContactName = ContactName
         If Not UserType Is Nothing Then
             pUserClass.UserType = UserType
+        ElseIf pUserClass.UserType = String.Empty Then
+            pUserClass.UserType = "Owner"
         End If
         pUserClass.SecurityQuestion = SecurityQuestion
         pUserClass.SecurityAnswer = SecurityAnswer
@@ -482,7 +484,7 @@ Partial Class Controls_ContactInfo
             pUserClass.Active = UserActive
         End If
         pUserClass.CorrespondencePreference = CorrespondenceSettings
-        If ddlRoles.Enabled Then
+        If ddlRoles.Enabled OrElse pUserClass.RoleID = 0 Then
             Dim sRole As String = ddlRoles.SelectedValue
             If sRole.ToLower().Contains("admin") Then
                 pUserClass.RoleID = 1

@@ -16,16 +16,16 @@
 <div><asp:Label ID="lblPassword1validator" runat="server" /></div>
 <div><asp:TextBox ID="txtPassword1" runat="server" TextMode="Password" /></div>
 <div><asp:CustomValidator ID="Password1Validator" runat="server" ControlToValidate="txtPassword1" ErrorMessage="*">*</asp:CustomValidator></div>
-<div><asp:RequiredFieldValidator ID="txtPassword1Validator" runat="server" ControlToValidate="txtPassword1" ErrorMessage="*">*</asp:RequiredFieldValidator></div>
+<div><asp:RequiredFieldValidator ID="txtPassword1Validator" runat="server" Enabled="false" ControlToValidate="txtPassword1" ErrorMessage="*">*</asp:RequiredFieldValidator></div>
 <div><asp:Label ID="lblPassword2" runat="server" /></div>
 <div><asp:Label ID="lblPassword2Validator" runat="server" /></div>
 <div><asp:TextBox ID="txtPassword2" runat="server" TextMode="Password" /></div>
-<div><asp:RequiredFieldValidator ID="txtPassword2Validator" runat="server" ControlToValidate="txtPassword2" ErrorMessage="*">*</asp:RequiredFieldValidator></div>
+<div><asp:RequiredFieldValidator ID="txtPassword2Validator" runat="server" Enabled="false" ControlToValidate="txtPassword2" ErrorMessage="*">*</asp:RequiredFieldValidator></div>
 <div><asp:Label ID="lblSelectRole" runat="server" /></div>
 <div><asp:Label ID="lblDDLRoles" runat="server" /></div>
 <div><asp:DropDownList ID="ddlRoles" runat="server" /></div>
 <div><asp:RequiredFieldValidator ID="reqDDLRoles" runat="server" ControlToValidate="ddlRoles" ErrorMessage="*">*</asp:RequiredFieldValidator></div>
-<div id="trAccountType" runat="server"><div><asp:Label ID="lblUserType" runat="server" /></div><div><asp:RadioButtonList ID="rdblUserType" runat="server" /></div><div><asp:RequiredFieldValidator ID="rdblUserTypevalidator" runat="server" ControlToValidate="rdblUserType" ErrorMessage="*">*</asp:RequiredFieldValidator></div></div>
+<div id="trAccountType" runat="server"><div><asp:Label ID="lblUserType" runat="server" /></div><div><asp:RadioButtonList ID="rdblUserType" runat="server"><asp:ListItem Value="OWN" Text="Owner / Taxpayer" /><asp:ListItem Value="MNG" Text="Management Company" /></asp:RadioButtonList></div><div><asp:RequiredFieldValidator ID="rdblUserTypevalidator" runat="server" ControlToValidate="rdblUserType" ErrorMessage="*">*</asp:RequiredFieldValidator></div></div>
 <div id="trUserName" runat="server"><div><asp:Label ID="lblUserNamevalidator" runat="server" /></div><div><asp:TextBox ID="txtUserName" runat="server" /></div><div><asp:RequiredFieldValidator ID="txtUserNameValidator" runat="server" ControlToValidate="txtUserName" ErrorMessage="*">*</asp:RequiredFieldValidator></div></div>
 <div id="trContactName" runat="server"><div><asp:Label ID="lblContactNamevalidator" runat="server" /></div><div><asp:TextBox ID="txtContactName" runat="server" /></div><div><asp:RequiredFieldValidator ID="txtContactNameValidator" runat="server" ControlToValidate="txtContactName" ErrorMessage="*">*</asp:RequiredFieldValidator></div></div>
 <div id="trPhone" runat="server"><div><asp:Label ID="lblPhonevalidator" runat="server" /></div><div><asp:TextBox ID="txtPhone" runat="server" /></div><div><asp:RequiredFieldValidator ID="txtPhoneValidator" runat="server" ControlToValidate="txtPhone" ErrorMessage="*">*</asp:RequiredFieldValidator></div></div>

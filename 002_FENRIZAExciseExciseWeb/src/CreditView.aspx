@@ -7,7 +7,7 @@
 <div id="divError" runat="server"></div>
 <div><asp:Label ID="lblRightsWarning" runat="server" /></div>
 <asp:Panel ID="pnlModify" runat="server"><div><asp:Label ID="lblCurrentCredit" runat="server" /></div></asp:Panel>
-<table><tr id="TransferCredit" runat="server"><td><div><telerik:RadNumericTextBox ID="rneAmount" runat="server" /></div><div><telerik:RadComboBox ID="rcboManagedAccounts" runat="server" /></div><div><asp:TextBox ID="txtTransferReason" runat="server" /></div><div><asp:Button ID="btnTransfer" runat="server" Text="Transfer" /></div></td></tr></table>
+<table><tr id="TransferCredit" runat="server"><td><div><telerik:RadNumericTextBox ID="rneAmount" runat="server" /></div><div><telerik:RadComboBox ID="rcboManagedAccounts" runat="server" EnableLoadOnDemand="true" DataTextField="AccountID" DataValueField="AccountID" /></div><div><asp:TextBox ID="txtTransferReason" runat="server" /></div><div><asp:Button ID="btnTransfer" runat="server" Text="Transfer" /></div></td></tr></table>
 <table><tr id="trTransferError" runat="server"><td><asp:Label ID="lblTransferError" runat="server" /></td></tr></table>
 <table><tr id="AdjustCredit" runat="server"><td><div><telerik:RadNumericTextBox ID="rneAdjustAmount" runat="server" /></div><div><asp:TextBox ID="txtAdjustReason" runat="server" /></div><div><asp:Button ID="btnAdjust" runat="server" Text="Adjust" /></div></td></tr></table>
 <table><tr id="trAdjustError" runat="server"><td><asp:Label ID="lblAdjustError" runat="server" /><div><asp:CheckBox ID="chkLockCredit" runat="server" AutoPostBack="true" Text="Lock Credit" /></div></td></tr></table>

@@ -36,13 +36,13 @@
 <table><tr id="tr1" runat="server"><td><div><asp:Label ID="Label1" runat="server" /></div><div><telerik:RadDatePicker ID="wdcStatusDate" runat="server" /></div><div><telerik:RadDatePicker ID="wdcStatusDateLevelChange" runat="server" /></div></td></tr></table>
 <table><tr id="trAdminOnlySuspectAccount" runat="server"><td><div><asp:Label ID="lblSuspectAcct" runat="server" /></div><div><asp:CheckBox ID="chkSuspect" runat="server" Text="Suspect" /></div></td></tr></table>
 <table><tr id="trAdminOnlyFutureCloseDate" runat="server"><td><div><asp:Label ID="lblFutureCloseDate" runat="server" /></div><div><telerik:RadDatePicker ID="wdcCloseEffectiveDate" runat="server" /></div></td></tr></table>
-<table><tr id="trDescription" runat="server"><td><asp:Label ID="lbltxtDescription" runat="server" /> <asp:TextBox ID="txtDescription" runat="server" /> <asp:RequiredFieldValidator ID="txtDescriptionvalidator" runat="server" ControlToValidate="txtDescription" ErrorMessage="*">*</asp:RequiredFieldValidator></td></tr></table>
+<table><tr id="trDescription" runat="server"><td><asp:Label ID="lbltxtDescription" runat="server" /> <asp:TextBox ID="txtDescription" runat="server" /> <asp:RequiredFieldValidator ID="txtDescriptionvalidator" runat="server" Enabled="false" ControlToValidate="txtDescription" ErrorMessage="*">*</asp:RequiredFieldValidator></td></tr></table>
 <table><tr id="trAdminOnlyCommunity" runat="server"><td><div><asp:Label ID="lblAccouuntCommunity" runat="server" /></div></td></tr></table>
 <div><asp:DropDownList ID="ddlCommunity" runat="server" /></div>
 <table><tr id="trFirstRentalActivity" runat="server"><td></td></tr></table>
 <div><asp:Label ID="lblFirstRentalDateActivityvalidator" runat="server" /></div>
 <div><telerik:RadDatePicker ID="rdpFirstRentalDateActivity" runat="server" /></div>
-<div><asp:CustomValidator ID="rdpFirstRentalDateActivityvalidator" runat="server" ControlToValidate="rdpFirstRentalDateActivity" ErrorMessage="*">*</asp:CustomValidator></div>
+<div><asp:CustomValidator ID="rdpFirstRentalDateActivityvalidator" runat="server" Enabled="false" ControlToValidate="rdpFirstRentalDateActivity" ErrorMessage="*">*</asp:CustomValidator></div>
 <div><asp:RequiredFieldValidator ID="rfvFirstRentalDate" runat="server" ControlToValidate="rdpFirstRentalDateActivity" ErrorMessage="*">*</asp:RequiredFieldValidator></div>
 <div><asp:Button ID="btnMarkInactive" runat="server" Text="Mark Inactive" /></div>
 <div><asp:Label ID="lblAutoGenerateUseFirstRentalDate" runat="server" /></div>

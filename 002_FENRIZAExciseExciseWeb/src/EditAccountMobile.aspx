@@ -31,12 +31,12 @@
 <div><asp:Label ID="lbltxtDescription" runat="server" /></div>
 <div><asp:Label ID="lblDescriptionValidator" runat="server" /></div>
 <div><asp:TextBox ID="txtDescription" runat="server" /></div>
-<div><asp:RequiredFieldValidator ID="txtDescriptionvalidator" runat="server" ControlToValidate="txtDescription" ErrorMessage="*">*</asp:RequiredFieldValidator></div>
+<div><asp:RequiredFieldValidator ID="txtDescriptionvalidator" runat="server" Enabled="false" ControlToValidate="txtDescription" ErrorMessage="*">*</asp:RequiredFieldValidator></div>
 <div id="trAdminOnlyCommunity" runat="server"><div><asp:Label ID="lblAccouuntCommunity" runat="server" /></div></div>
 <div><asp:DropDownList ID="ddlCommunity" runat="server" /></div>
 <div><asp:Label ID="lblFirstRentalDateActivityvalidator" runat="server" /></div>
 <div><telerik:RadDatePicker ID="rdpFirstRentalDateActivity" runat="server" /></div>
-<div><asp:CustomValidator ID="rdpFirstRentalDateActivityvalidator" runat="server" ControlToValidate="rdpFirstRentalDateActivity" ErrorMessage="*">*</asp:CustomValidator></div>
+<div><asp:CustomValidator ID="rdpFirstRentalDateActivityvalidator" runat="server" Enabled="false" ControlToValidate="rdpFirstRentalDateActivity" ErrorMessage="*">*</asp:CustomValidator></div>
 <div><asp:RequiredFieldValidator ID="rfvFirstRentalDate" runat="server" ControlToValidate="rdpFirstRentalDateActivity" ErrorMessage="*">*</asp:RequiredFieldValidator></div>
 <div><asp:Button ID="btnMarkInactive" runat="server" Text="Mark Inactive" /></div>
 <div><asp:Label ID="lblAutoGenerateUseFirstRentalDate" runat="server" /></div>

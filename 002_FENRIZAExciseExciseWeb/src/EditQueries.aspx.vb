@@ -136,19 +136,19 @@ Public Class EditQueries
 
 #Region "GRDSubItems Events and Methods" 'grdSubItems_ events use nomenclature
     Protected Sub grdSubItems_RowDeleting(sender As Object, e As GridViewDeleteEventArgs) Handles grdSubItems.RowDeleting
-        Dim QF As cQueryFields = Globals.Queries.Items(0).QueryFields
-        Dim QZ As cQueryField = QF.GetByID(grvItems.DataKeys(e.RowIndex).Value.ToString)
+        Dim QF As cQueryFields = Globals.Queries.GetByID(CInt(grvItems.DataKeys(grvItems.EditIndex).Value)).QueryFields
+        Dim QZ As cQueryField = QF.GetByID(grdSubItems.DataKeys(e.RowIndex).Value.ToString)
         QZ.Delete(True)
         FillSubGrid(CInt(grvItems.DataKeys(grvItems.EditIndex).Value))
     End Sub
 
     Protected Sub grdSubItems_RowUpdating(sender As Object, e As GridViewUpdateEventArgs) Handles grdSubItems.RowUpdating
-        Dim QF As cQueryFields = Globals.Queries.Items(0).QueryFields
-        Dim QZ As cQueryField = QF.GetByID(grvItems.DataKeys(e.RowIndex).Value.ToString)
-        QZ = QF.GetByID(grvItems.DataKeys(e.RowIndex).Value)
-        QZ.FieldName = CType(grvItems.Rows(e.RowIndex).Cells(2).Controls(0), TextBox).Text
-        QZ.FieldQuestion = CType(grvItems.Rows(e.RowIndex).Cells(3).Controls(0), TextBox).Text
-        QZ.FieldType = CType(grvItems.Rows(e.RowIndex).Cells(4).Controls(0), TextBox).Text
+        Dim QF As cQueryFields = Globals.Queries.GetByID(CInt(grvItems.DataKeys(grvItems.EditIndex).Value)).QueryFields
+        Dim QZ As cQueryField = QF.GetByID(grdSubItems.DataKeys(e.RowIndex).Value.ToString)
+        QZ = QF.GetByID(grdSubItems.DataKeys(e.RowIndex).Value)
+        QZ.FieldName = CType(grdSubItems.Rows(e.RowIndex).Cells(2).Controls(0), TextBox).Text
+        QZ.FieldQuestion = CType(grdSubItems.Rows(e.RowIndex).Cells(3).Controls(0), TextBox).Text
+        QZ.FieldType = CType(grdSubItems.Rows(e.RowIndex).Cells(4).Controls(0), TextBox).Text
         QZ.Save(FENRIZALib.FENRIZATime.Now())
         LastGlobalLoadTime = FENRIZALib.FENRIZATime.Now()
         grdSubItems.EditIndex = -1

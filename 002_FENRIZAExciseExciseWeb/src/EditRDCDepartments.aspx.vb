@@ -60,6 +60,7 @@ Public Class EditRDCDepartments
         returnItem.RenewalMonth = 0
         returnItem.NeedsReturns = False
         returnItem.Active = True
+        returnItem.Save()
 
         'set the grid to edit mode
         grvItems.EditIndex = grvItems.Rows.Count

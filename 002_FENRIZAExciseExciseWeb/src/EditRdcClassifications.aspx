@@ -2,7 +2,7 @@
 <%@ Register Src="~/AdminEditorNav.ascx" TagPrefix="uc" TagName="AdminEditorNav" %>
 <asp:Content ID="Content1" ContentPlaceHolderID="ContentPlaceHolder1" runat="server">
 <div><uc:AdminEditorNav ID="AdminEditorNav1" runat="server" /></div>
-<asp:GridView ID="grvItems" runat="server" AutoGenerateColumns="false" DataKeyNames="RDCClassificationId"><Columns><asp:CommandField ShowEditButton="true" ShowDeleteButton="true" /><asp:BoundField DataField="RDCClassificationId" HeaderText="ID" ReadOnly="true" /><asp:BoundField DataField="Code" HeaderText="Code" /><asp:BoundField DataField="Description" HeaderText="Description" /><asp:BoundField DataField="Acitve" HeaderText="Acitve" /></Columns></asp:GridView>
+<asp:GridView ID="grvItems" runat="server" AutoGenerateColumns="false" DataKeyNames="RDCClassificationId"><Columns><asp:CommandField ShowEditButton="true" /><asp:BoundField DataField="RDCClassificationId" HeaderText="ID" ReadOnly="true" /><asp:BoundField DataField="Code" HeaderText="Code" /><asp:BoundField DataField="Description" HeaderText="Description" /><asp:BoundField DataField="Acitve" HeaderText="Acitve" /></Columns></asp:GridView>
 <div><asp:Label ID="lblCurrentMode" runat="server" /></div>
 <div><asp:Button ID="btnCreateNew" runat="server" Text="Create New" /></div>
 </asp:Content>

@@ -1391,7 +1391,7 @@ Public Module ExciseWebGlobal
                     If loTempUser.IsEulaAccepted = False Then
                         If mobile = False Then
                             HttpContext.Current.Response.Redirect("~/EULA.aspx?x=" & lpSecureString.ToString, False)
-                            Return ""
+                            Return "EULA"
                         Else
                             Return "EULA"
                         End If

@@ -8,5 +8,13 @@
 <div><span id="spanAttach" runat="server"></span></div>
 <div><asp:HyperLink ID="hlAttachFile" runat="server" Text="Attach File" /></div>
 <div><asp:LinkButton ID="lbRefresh" runat="server" Text="Refresh" /></div>
-<div><asp:GridView ID="dgdImages" runat="server" /></div>
+<div><asp:GridView ID="dgdImages" runat="server" AutoGenerateColumns="false">
+<Columns>
+<asp:HyperLinkField HeaderText="Document" DataTextField="DocumentDescription" SortExpression="DocumentDescription" DataNavigateUrlFields="DocumentID" DataNavigateUrlFormatString="~/ShowPDF.aspx?ID={0}" Target="_blank" />
+<asp:BoundField HeaderText="Type" DataField="DocumentType" SortExpression="DocumentType" />
+<asp:BoundField HeaderText="Pages" DataField="PageCount" />
+<asp:BoundField HeaderText="Added" DataField="CreateDate" SortExpression="CreateDate" />
+<asp:CommandField ShowDeleteButton="true" />
+</Columns>
+</asp:GridView></div>
 <div><telerik:RadCodeBlock ID="Codeblock1" runat="server" /></div>

@@ -143,8 +143,7 @@ Public Class ImportProperties1
                 Dim xls As System.Data.OleDb.OleDbConnection = Nothing
                 Try
                     _fileJustUploaded = file.FileName
-                    xls = New System.Data.OleDb.OleDbConnection(_cn)
-                    Using dal As New OleDb.OleDbDataAdapter("select * from [sheet1$] order by [property name] ", xls)
+                    Using dal As New ExcelSheetAdapter("select * from [sheet1$] order by [property name] ", _cn)
 
                         Try
                             dal.Fill(xlsDataset)

@@ -137,10 +137,9 @@ Public Class ImportSuspectAccounts
                     _fileJustUploaded = _input.FileName
 
                     'http://www.codeproject.com/KB/aspnet/ASPNET20WebControls.aspx#_Toc182119557
-                    _OleDbConnection = New System.Data.OleDb.OleDbConnection(_ConnectionString)
 
                     ' The "$" suffix addresses a whole worksheet, which must be named Sheet1.
-                    Dim _OleDbDataAdapater = New System.Data.OleDb.OleDbDataAdapter("select * from [sheet1$]", _OleDbConnection)
+                    Dim _OleDbDataAdapater = New ExcelSheetAdapter("select * from [sheet1$]", _ConnectionString)
                     Try
                         _OleDbDataAdapater.Fill(_dataset)
                     Catch ex As Exception

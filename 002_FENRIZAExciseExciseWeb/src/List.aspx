@@ -3,7 +3,7 @@
 <asp:Content ID="Content1" ContentPlaceHolderID="ContentPlaceHolder1" runat="server">
 <table><tr id="QueryRow" runat="server"><td></td></tr></table>
 <div><asp:Label ID="lblQuery" runat="server" /></div>
-<div><asp:DropDownList ID="ddlQuery" runat="server" AutoPostBack="true" /></div>
+<div><asp:DropDownList ID="ddlQuery" runat="server" AutoPostBack="true" DataTextField="Description" DataValueField="QueryID" /></div>
 <table><tr id="SearchParamRow" runat="server"><td></td></tr></table>
 <div><uc:controls_SearchParameters ID="SearchParameters1" runat="server" /></div>
 <div><asp:Label ID="LabelMssg" runat="server" /></div>

@@ -70,6 +70,7 @@ Partial Public Class List
         Else
 
             SearchParameters1.QueryID = Convert.ToInt32(ddlQuery.SelectedValue)
+            CheckForParameters()
 
         End If
     End Sub

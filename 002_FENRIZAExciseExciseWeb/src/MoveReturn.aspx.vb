@@ -150,7 +150,7 @@ Public Class MoveReturn
     End Function
 
     Protected Sub btnCancel_Click(sender As Object, e As EventArgs) Handles btnCancel.Click
-        Response.Redirect("../Return.aspx?id=" & CStr(_ActiveReturn.ReturnID))
+        Response.Redirect("../Return.aspx?returnid=" & CStr(_ActiveReturn.ReturnID))
     End Sub
 
 End Class

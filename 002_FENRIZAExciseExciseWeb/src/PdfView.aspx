@@ -8,7 +8,7 @@
 </head>
 <body>
 <form id="form1" runat="server">
-<div><div id="pdfframe" runat="server"></div></div>
+<div><iframe id="pdfframe" name="pdfframe" runat="server" width="100%" height="800"></iframe></div>
 </form>
 </body>
 </html>

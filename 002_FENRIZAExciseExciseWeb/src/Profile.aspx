@@ -7,7 +7,7 @@
 <div><asp:Label ID="idLblErrorProfile" runat="server" /></div>
 <div><asp:Label ID="lblLastAccountAdded" runat="server" /></div>
 <div><span id="lblInfoSave" runat="server"></span></div>
-<div><div id="divError" runat="server"></div></div>
+<div><div id="divError" runat="server" visible="false"></div></div>
 <asp:Panel ID="pnlErrorText" runat="server"> </asp:Panel>
 <div><asp:Label ID="lblErrorText" runat="server" /></div>
 <div><asp:HyperLink ID="hlBankInfo" runat="server" Text="Bank Info" /></div>

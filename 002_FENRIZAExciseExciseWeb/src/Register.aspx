@@ -1,4 +1,4 @@
-<%@ Page Language="C#" AutoEventWireup="false" MasterPageFile="~/ExciseMaster.Master" Inherits="FENRIZA.Excise.ExciseWeb.Register" %>
+<%@ Page Language="C#" AutoEventWireup="false" EnableEventValidation="false" MasterPageFile="~/ExciseMaster.Master" Inherits="FENRIZA.Excise.ExciseWeb.Register" %>
 <%@ Register Src="~/ContactInfo.ascx" TagPrefix="uc" TagName="Controls_ContactInfo" %>
 <asp:Content ID="Content1" ContentPlaceHolderID="ContentPlaceHolder1" runat="server">
 <div><fenriza:InsertControl ID="icRegisterHeader" runat="server" FileName="RegisterHeader.html" /></div>

@@ -19,15 +19,14 @@
 <div><asp:Label ID="lblPostmarkDateForDistribution" runat="server" /></div>
 <div><telerik:RadDatePicker ID="rdpDistributionDate" runat="server" /></div>
 <asp:Panel ID="pnlSelectAccountsToPay" runat="server"> </asp:Panel>
-<asp:Repeater ID="Repeater1" runat="server"><ItemTemplate><div><asp:HiddenField ID="lblId" runat="server" Value='<%# Eval("FeeID") %>' /> <asp:Label ID="lblYear" runat="server" Text='<%# Eval("returnyear") %>' /> <asp:Label ID="lblRptDescLicense" runat="server" Text='<%# Eval("DepartmentOrClassificationDescription") %>' /> <igtxt:WebCurrencyEdit ID="txtFeeAmountCol" runat="server" Text='<%# Eval("FeeAmount") %>' /> <igtxt:WebCurrencyEdit ID="txtPenaltyAmountCol" runat="server" Text='<%# Eval("Penalty") %>' /></div></ItemTemplate></asp:Repeater>
-<asp:Repeater ID="Repeater2" runat="server"><ItemTemplate><div><%# Eval("FeeDescription") %> <%# Eval("FeeAmount") %> <asp:Button ID="RemoveFeeButton" runat="server" Text="Remove" OnClick="RemoveFeeButton_Click" CommandArgument='<%# Eval("FeeID") %>' /></div></ItemTemplate><FooterTemplate><asp:Label ID="lblTotalRpt2" runat="server" /><asp:HiddenField ID="hdnTotalRepeater2" runat="server" /></FooterTemplate></asp:Repeater>
-<div><div id="additionalFeesSection" runat="server"></div></div>
-<div><div id="addFeeSection" runat="server"></div></div>
+<asp:Repeater ID="Repeater1" runat="server"><ItemTemplate><div><asp:HiddenField ID="lblId" runat="server" Value='<%# Eval("RentalPropertyId") %>' /> <asp:Label ID="lblYear" runat="server" Text='<%# Eval("returnyear") %>' /> <asp:Label ID="lblRptDescLicense" runat="server" Text='<%# Eval("DepartmentOrClassificationDescription") %>' /> <igtxt:WebCurrencyEdit ID="txtFeeAmountCol" runat="server" Text='<%# Eval("FeeAmount") %>' /> <igtxt:WebCurrencyEdit ID="txtPenaltyAmountCol" runat="server" Text='<%# Eval("Penalty") %>' /> <asp:Button ID="RemoveFeeButton" runat="server" Text="Remove" OnClick="RemoveFeeButton_Click" CommandArgument='<%# Eval("FeeID") %>' Visible='<%# (bool)Eval("ExtraFee") %>' /></div></ItemTemplate></asp:Repeater>
+<div id="additionalFeesSection" runat="server"><asp:Repeater ID="Repeater2" runat="server"><ItemTemplate><div><%# Eval("FeeDescription") %> <%# Eval("FeeAmount") %> <asp:Button ID="RemoveFeeButton" runat="server" Text="Remove" OnClick="RemoveFeeButton_Click" CommandArgument='<%# Eval("FeeID") %>' /></div></ItemTemplate><FooterTemplate><asp:Label ID="lblTotalRpt2" runat="server" /><asp:HiddenField ID="hdnTotalRepeater2" runat="server" /></FooterTemplate></asp:Repeater></div>
+<div id="addFeeSection" runat="server">
 <div><asp:DropDownList ID="FeesDropDown" runat="server" /></div>
 <div><igtxt:WebCurrencyEdit ID="FeesTextBox" runat="server" /></div>
 <div><asp:Button ID="AddFeeButton" runat="server" OnClick="AddFeeButton_Click" Text="Add Fee Button" /></div>
-<div><div id="penaltyAmountSection" runat="server"></div></div>
-<div><igtxt:WebCurrencyEdit ID="txtPenaltyAmount" runat="server" /></div>
+</div>
+<div id="penaltyAmountSection" runat="server"><igtxt:WebCurrencyEdit ID="txtPenaltyAmount" runat="server" /></div>
 <div><igtxt:WebCurrencyEdit ID="txtTotalTaxAmountDue" runat="server" /></div>
 <div><igtxt:WebCurrencyEdit ID="txtTotalPriorPayments" runat="server" /></div>
 <div><igtxt:WebCurrencyEdit ID="txtTotalAmountDue" runat="server" /></div>

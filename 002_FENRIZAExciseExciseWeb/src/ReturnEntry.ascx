@@ -4,14 +4,14 @@
 <%@ Register Src="~/SubReturnControl.ascx" TagPrefix="uc" TagName="SubReturnControl" %>
 <div><uc:PropertyAccountPicker ID="PropertyAccount" runat="server" /></div>
 <div><asp:HiddenField ID="hfAmendMode" runat="server" /></div>
-<div><asp:RadioButton ID="RBMailInPayment" runat="server" Text="RBMail In Payment" /></div>
-<div><asp:RadioButton ID="RBPayOnline" runat="server" Text="RBPay Online" /></div>
+<div><asp:RadioButton ID="RBMailInPayment" runat="server" GroupName="MailInOrOnline" Text="RBMail In Payment" /></div>
+<div><asp:RadioButton ID="RBPayOnline" runat="server" GroupName="MailInOrOnline" Text="RBPay Online" /></div>
 <div><asp:Label ID="lblMailInPaymentMessage" runat="server" /></div>
 <div><asp:FileUpload ID="FileUploadSubAccountsUploadTempFile" runat="server" /></div>
 <div><uc:SubReturnControl ID="SubReturnControl1" runat="server" /></div>
 <div><asp:ImageButton ID="imgViewHistory" runat="server" AlternateText="View History" /></div>
-<div><igtxt:WebCurrencyEdit ID="txtGrossRentalReceipts" runat="server" /></div>
-<div><igtxt:WebCurrencyEdit ID="txtExemptRentalReceipts" runat="server" /></div>
+<div><igtxt:WebCurrencyEdit ID="txtGrossRentalReceipts" runat="server"><ClientSideEvents ValueChange="recalcValues" /></igtxt:WebCurrencyEdit></div>
+<div><igtxt:WebCurrencyEdit ID="txtExemptRentalReceipts" runat="server"><ClientSideEvents ValueChange="recalcValues" /></igtxt:WebCurrencyEdit></div>
 <div><asp:Repeater ID="repeaterAllocations1" runat="server" /></div>
 <div><asp:Literal ID="ltlJavascriptOnLoadHolder" runat="server" /></div>
 <div><telerik:RadWindowManager ID="RadWindowManager1" runat="server" /></div>
@@ -59,7 +59,56 @@
 <div><uc:GridPaymentsForReturnMobile ID="GridPaymentsForReturn1" runat="server" /></div>
 <asp:Panel ID="pnlReturnSnapshots" runat="server"><div><asp:Repeater ID="RepeaterReturnSnapshots1" runat="server" /></div></asp:Panel>
 <asp:Panel ID="panelAllocations" runat="server"> </asp:Panel>
-<asp:Panel ID="pnlJavaScript" runat="server"> </asp:Panel>
+<asp:Panel ID="pnlJavaScript" runat="server"><script type="text/javascript">
+<%= RatesScript %>
+function retNum(id) { var e = igedit_getById(id); return e ? e.getNumber() : 0; }
+function retSet(id, v) { var e = igedit_getById(id); if (e) e.setNumber(v); }
+function retChecked(id) { var c = document.getElementById(id); return c != null && c.checked; }
+function retRound(v) { return Math.round(v * 100 + (v >= 0 ? 1e-7 : -1e-7)) / 100; }
+function retDate(s, iso) { var p = String(s).split(iso ? "-" : "/"); return iso ? new Date(+p[0], p[1] - 1, +p[2]) : new Date(+p[2], p[0] - 1, +p[1]); }
+function retInterest(principal, start, stop) {
+  if (principal <= 0 || stop <= start) return 0;
+  var total = 0, i = -1, d = new Date(start.getFullYear(), start.getMonth(), 1), days;
+  while (true) {
+    var last = new Date(d.getFullYear(), d.getMonth() + 1, 0);
+    var from = i < 0 ? start.getDate() : 0;
+    var end = (d.getFullYear() == stop.getFullYear() && d.getMonth() == stop.getMonth());
+    days = (end ? stop.getDate() : last.getDate()) - from;
+    total += principal * days * GetPerDiemRateForMonthAfterDueDate(i);
+    if (end) break;
+    d = new Date(d.getFullYear(), d.getMonth() + 1, 1); i++;
+  }
+  return retRound(total);
+}
+function recalcValues() {
+  var txtGrossRentalReceipts = igedit_getById('<%= txtGrossRentalReceipts.ClientID %>'), txtExemptRentalReceipts = igedit_getById('<%= txtExemptRentalReceipts.ClientID %>');
+  <%= SubReturnScript %>
+  var gross = txtGrossRentalReceipts.getNumber(), exempt = txtExemptRentalReceipts.getNumber();
+  if (exempt > gross) exempt = gross;
+  var taxable = gross - exempt;
+  retSet('<%= txtTaxableRentalReceipts.ClientID %>', taxable);
+  var tax = retRound(taxable * <%= TaxRate %>);
+  if (retChecked('<%= chkOverrideTotalTax.ClientID %>') && retNum('<%= txtTotalTax.ClientID %>') >= tax) tax = retNum('<%= txtTotalTax.ClientID %>');
+  retSet('<%= txtTotalTax.ClientID %>', tax);
+  var asOfBox = document.getElementById('<%= rdpPostMarkDate.ClientID %>'), now = new Date();
+  var asOf = asOfBox && asOfBox.value ? retDate(asOfBox.value, true) : new Date(now.getFullYear(), now.getMonth(), now.getDate());
+  var due = retDate('<%= DueDate %>', false), pastDue = asOf > due;
+  var keep = retChecked('<%= chkKeepCollectionAllowance.ClientID %>');
+  var allowance = (pastDue && !keep) || retChecked('<%= RBMailInPayment.ClientID %>') ? 0 : Math.min(retRound(tax * <%= AllowanceRate %>), <%= AllowanceMax %>);
+  retSet('<%= txtCollectionAllowance.ClientID %>', allowance);
+  var penalty = retNum('<%= txtPlusPenalty.ClientID %>'), interest = retNum('<%= txtPlusInterest.ClientID %>');
+  if (!<%= HasPayments %>) {
+    penalty = 0; interest = 0;
+    if (pastDue && !retChecked('<%= chkWaive.ClientID %>')) penalty = Math.max(retRound((tax - (keep ? allowance : 0)) * <%= PenaltyStatute_213_21_b_a %>), <%= MinPenaltyAmount %>);
+    if (pastDue && !retChecked('<%= chkWaiveInterest.ClientID %>')) interest = retInterest(tax - allowance, due, asOf);
+    retSet('<%= txtPlusPenalty.ClientID %>', penalty);
+    retSet('<%= txtPlusInterest.ClientID %>', interest);
+  }
+  retSet('<%= txtTotalAmountDue.ClientID %>', retRound(tax - allowance + penalty + interest + retNum('<%= txtFee1.ClientID %>') + retNum('<%= txtFee2.ClientID %>') + retNum('<%= txtFee3.ClientID %>')));
+}
+function recalcValuesAdmin() { recalcValues(); }
+function CalcCheckChanged(checked) { recalcValues(); }
+</script></asp:Panel>
 <asp:Panel ID="pnlBottomHalf" runat="server"> </asp:Panel>
 <div><asp:Label ID="lblAmendMode" runat="server" /></div>
 <div id="divHasScheduledPayments" runat="server"><div><asp:HyperLink ID="hlScheduledPayments" runat="server" Text="Scheduled Payments" /></div><div><asp:TextBox ID="txtPenaltyPaid" runat="server" /></div><div><asp:TextBox ID="txtInterestAndFeesPaid" runat="server" /></div><div><asp:TextBox ID="txtPaymentModeIPTorTPI" runat="server" /></div></div>

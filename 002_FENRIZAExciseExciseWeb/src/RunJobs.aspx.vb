@@ -208,6 +208,7 @@ Partial Public Class RunJobs
 				loBatchLog.Save()
 
 				loBatchLog.Conduct()
+				loBatchLog.Finished(False)
 
 				AddLogLine("Finished Running " & loJob.Name)
 

@@ -10,6 +10,7 @@
 <form id="aspnetForm" runat="server">
 <div><asp:TextBox ID="txtDescription" runat="server" /></div>
 <div><asp:TextBox ID="txtReturnToUrl" runat="server" /></div>
+<input type="hidden" id="scanUploadUrl" value="SaveScantoDB.aspx?userkey=<%= UserKey %>" />
 </form>
 </body>
 </html>

@@ -15,6 +15,7 @@
 <div><asp:Button ID="idScan" runat="server" Text="Scan" /></div>
 <div><asp:Button ID="idSave" runat="server" Text="Save" /></div>
 <div><asp:TextBox ID="TextBoxErrors" runat="server" /></div>
+<input type="hidden" id="scanUploadUrl" value="SaveScantoDB.aspx?userkey=<%= UserKey %>" />
 </form>
 </body>
 </html>

@@ -16,6 +16,7 @@
 <div><input type="checkbox" id="ADF" runat="server" /></div>
 <div><input type="checkbox" id="ShowUI" runat="server" /></div>
 <div><select id="Resolution" runat="server"></select></div>
+<input type="hidden" id="scanUploadUrl" value="SaveScantoDB.aspx?userkey=<%= UserKey %>" />
 </form>
 </body>
 </html>

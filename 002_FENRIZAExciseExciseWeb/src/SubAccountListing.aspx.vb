@@ -108,7 +108,7 @@ Public Class SubAccountListing
 						.Save()
 						.Dispose()
 					End With
-					ManagedAccount.Delete()
+					ManagedAccount.Delete(True)
 					ManagedAccount.Dispose()
 					Me.ManagerAccount.ResetManagementProperties()
 					radGridSubAccountListing.Rebind()

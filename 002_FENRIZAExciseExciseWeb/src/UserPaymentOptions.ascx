@@ -8,7 +8,7 @@
 <div><div id="paymentTypeSelect" runat="server"></div></div>
 <table id="tblPaymentEntry" runat="server"><tr><td></td></tr></table>
 <table><tr id="trPaymentMethodCreditCard" runat="server"><td></td></tr></table>
-<table><tr id="trCreditCardInfo" runat="server"><td></td></tr></table>
+<table><tr id="trCreditCardInfo" runat="server"><td><div><asp:Button ID="btnSubmitCreditCard" runat="server" Text="Submit Credit Card" /></div></td></tr></table>
 <table><tr id="trConvenienceFeeDescriptionCreditCard" runat="server"><td><div><asp:Label ID="lblFeeDescriptionCreditCard" runat="server" /></div></td></tr></table>
 <div><asp:DropDownList ID="cbPinPad" runat="server" /></div>
 <div><asp:RadioButton ID="rdoCreditDebitCredit" runat="server" Text="Credit Debit Credit" /></div>
@@ -26,9 +26,9 @@
 <div><asp:TextBox ID="CardPhone" runat="server" /></div>
 <div><asp:TextBox ID="CardEmail" runat="server" /></div>
 <table><tr id="trPaymentMethodECheck" runat="server"><td></td></tr></table>
-<table><tr id="trCheckInfo" runat="server"><td></td></tr></table>
+<table><tr id="trCheckInfo" runat="server"><td><div><asp:Button ID="btnSubmitCheck" runat="server" Text="Submit Check" /></div></td></tr></table>
 <table><tr id="trSelectPaymentAccount" runat="server"><td><div><asp:RadioButton ID="radSelectAccount" runat="server" Text="Select Account" /></div><div><asp:DropDownList ID="ddlAccounts" runat="server" /></div><div><asp:HyperLink ID="hlEditAccounts" runat="server" Text="Edit Accounts" /></div><div><asp:RadioButton ID="radAddNewAccount" runat="server" Text="Add New Account" /></div></td></tr></table>
 <table><tr id="trSchedule" runat="server"><td><div><igsch:WebDateChooser ID="rdpScheduleDate" runat="server" /></div></td></tr></table>
 <table id="tablePayNowCheck" runat="server"><tr><td><div><asp:CheckBox ID="chkSavePaymentInfo" runat="server" Text="Save Payment Info" /></div><div><asp:TextBox ID="txtBankName" runat="server" /></div><div><asp:TextBox ID="txtAccountHolderName" runat="server" /></div></td></tr></table>
 <table><tr id="trAccountType" runat="server"><td><div><asp:RadioButton ID="radChecking" runat="server" Text="Checking" /></div><div><asp:RadioButton ID="radSavings" runat="server" Text="Savings" /></div><div><asp:TextBox ID="txtCheckRoutingNumber" runat="server" /></div><div><asp:TextBox ID="txtCheckAccountNumber" runat="server" /></div><div><asp:CompareValidator ID="CompareValidator1" runat="server" ControlToValidate="txtReenterAccount" ControlToCompare="txtCheckAccountNumber" ErrorMessage="*">*</asp:CompareValidator></div><div><asp:TextBox ID="txtReenterAccount" runat="server" /></div><div><asp:Image ID="imgCheckHelp" runat="server" /></div><div><asp:TextBox ID="txtCheckNumber" runat="server" /></div></td></tr></table>
-<table><tr id="trConvenienceFeeDescription" runat="server"><td><div><asp:Label ID="lblFeeDescription" runat="server" /></div><div><asp:Button ID="btnSubmitCheck" runat="server" Text="Submit Check" /></div><div><asp:Button ID="btnSubmitCreditCard" runat="server" Text="Submit Credit Card" /></div></td></tr></table>
+<table><tr id="trConvenienceFeeDescription" runat="server"><td><div><asp:Label ID="lblFeeDescription" runat="server" /></div></td></tr></table>

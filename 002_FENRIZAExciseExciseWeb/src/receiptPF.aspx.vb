@@ -11,7 +11,7 @@ Public Class receiptPf
 	Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
 		Dim DL As ExciseDataLayer = ExciseWebGlobal.GetDataLayer()
 
-		If Request.QueryString("Auth") Is Nothing = False AndAlso Request.QueryString("Auth") = "<RECEIPT_LINK_AUTH_TOKEN>" Then
+		If Request.QueryString("Auth") Is Nothing = False AndAlso Request.QueryString("Auth") = "RECEIPT_AUTH_KEY_PLACEHOLDER" Then
 			ReceiptDisplay1.AlwaysShow = True
 		Else
 			If DL.CurrentUser.IsAnon = True Then
@@ -29,7 +29,7 @@ Public Class receiptPf
 	Private Sub receiptPf_PreInit(sender As Object, e As EventArgs) Handles Me.PreInit
 		Dim DL As ExciseDataLayer = ExciseWebGlobal.GetDataLayer()
 
-		If Request.QueryString("Auth") Is Nothing = False AndAlso Request.QueryString("Auth") = "<RECEIPT_LINK_AUTH_TOKEN>" Then
+		If Request.QueryString("Auth") Is Nothing = False AndAlso Request.QueryString("Auth") = "RECEIPT_AUTH_KEY_PLACEHOLDER" Then
 			ReceiptDisplay1.AlwaysShow = True
 		Else
 			If DL.CurrentUser.IsAnon = True Then

@@ -69,6 +69,7 @@ Public Class Rise
                 Response.ContentType = "text/plain"
                 Response.Write(data)
                 Response.Flush()
+                Response.Close()
                 Response.End()
             Else
                 litOutput.Text = "OUTPUT: " & vbCrLf & data

@@ -3,7 +3,7 @@ Imports System.Net.Mail
 
 Namespace FENRIZA.Shared.Utilities
 
-    ''' <summary>One mail message, sent over SMTP with the server settings it carries.</summary>
+    ''' <summary>One mail message, sent over SMTP with the server settings it carries (without a server, the config file's mailSettings).</summary>
     Public Class SendEmail
 
         Public Sub New()
@@ -47,7 +47,7 @@ Namespace FENRIZA.Shared.Utilities
                     Next
                 End If
 
-                Using client As New SmtpClient(EmailSmtpServer, If(EmailSmtpPort > 0, EmailSmtpPort, 25))
+                Using client As SmtpClient = If(String.IsNullOrEmpty(EmailSmtpServer), New SmtpClient(), New SmtpClient(EmailSmtpServer, If(EmailSmtpPort > 0, EmailSmtpPort, 25)))
                     client.DeliveryMethod = SmtpDeliveryMethod.Network
                     If Tsl IsNot Nothing Then
                         client.EnableSsl = Tsl.UseTls OrElse Tsl.SmtpSsl

@@ -12,8 +12,8 @@ namespace PaymentServers;
 
 public static class Gateway
 {
-    /// <summary>Off until POST /standin/approvals?on=true: a valid payment is then declined with DeclinedText.</summary>
-    public static volatile bool Approve;
+    /// <summary>On until POST /standin/approvals?on=false: a valid payment is then declined with DeclinedText.</summary>
+    public static volatile bool Approve = true;
     public const string DeclinedText = "Declined: approvals are off in the payment stand-in";
 
     public static string RecordDir = ".data/payments";

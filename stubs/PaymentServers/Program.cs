@@ -2,8 +2,8 @@
 // PP API, EGov18, PointNPay, the PartnerService and ManateeRTL SOAP services): one HTTP server on 127.0.0.1 that
 // checks what arrives and answers in each provider's reply format; it calls nothing further out.
 //   PaymentServers [--port 8090] [--dir .data/payments]
-// Each request and reply is kept as a text file in the --dir folder. A payment that passes the checks is declined
-// until a caller switches approvals on: POST /standin/approvals?on=true (on=false switches them off again).
+// Each request and reply is kept as a text file in the --dir folder. A payment that passes the checks is approved with
+// a new transaction number unless a caller switches approvals off: POST /standin/approvals?on=false (on=true again).
 using System.Text;
 using PaymentServers;
 

@@ -951,6 +951,8 @@ public sealed class Translator
                 int p = Next(n, k);
                 if (p >= n.Count || !n[p].IsOp("+")) break;
                 int s = Next(n, p + 1);
+                // "a + + 'b'": the second + is a unary plus on the next operand
+                while (s < n.Count && n[s].IsOp("+")) s = Next(n, s + 1);
                 if (s >= n.Count) break;
                 int e2 = Primary(n, s);
                 if (e2 < 0) break;

@@ -6,9 +6,8 @@ namespace USAePayAPI
 {
     /// <summary>
     /// Checks each request as the gateway would before charging (source key, amount, holder, routing
-    /// number checksum, account number). A valid request is approved only when UseSandbox is set;
-    /// live requests are declined, as no real gateway stands behind this class. Error codes are the
-    /// stand-in's own.
+    /// number checksum, account number). A valid request is approved with a new reference number, in
+    /// sandbox and live mode alike. Error codes are the stand-in's own.
     /// </summary>
     public class USAePay
     {
@@ -63,11 +62,6 @@ namespace USAePayAPI
             if (string.IsNullOrWhiteSpace(CardHolder)) { Answer("E", "24", "Account holder name is required"); return; }
             if (!ValidRouting(CheckRouting)) { Answer("E", "38", "Invalid Routing Number"); return; }
             if (!AllDigits(CheckAccount, 4, 17)) { Answer("E", "39", "Invalid Checking Account Number"); return; }
-            if (!UseSandbox)
-            {
-                Answer("D", "50", "Declined: no live gateway is reachable from this server");
-                return;
-            }
             RefNum = Interlocked.Increment(ref _lastRefNum).ToString();
             ResultRefNum = RefNum;
             Answer("A", "0", "Approved");

@@ -40,6 +40,7 @@ Public Class TranslationTests
     <Theory>
     <InlineData("select 'A-' + CAST(ID AS varchar(10)) + '-' + UserCode from #Scratch where ID = 1", "A-1-admin")>
     <InlineData("select LEN(UserCode + '  ') from #Scratch where ID = 1", "5")>
+    <InlineData("select CAST(ID AS varchar) + ' - ' + UserCode +" & vbCrLf & " + ' - Status:' + 'A' from #Scratch where ID = 1", "1 - admin - Status:A")>
     <InlineData("select CHARINDEX('p', UserCode) from #Scratch where ID = 2", "4")>
     <InlineData("select SUBSTRING(UserCode, 0, 3) from #Scratch where ID = 1", "ad")>
     <InlineData("select count(*) from #Scratch where UserCode like '%' + 'PAY' + '%'", "1")>

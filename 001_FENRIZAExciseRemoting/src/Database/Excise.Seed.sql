@@ -997,3 +997,107 @@ GO
 INSERT INTO [tblRentalProperty] ([AccountID], [RentalPropertyName], [Status], [OwnerUserID], [RentalPropertyAddress1], [RentalPropertyCity], [RentalPropertyState], [RentalPropertyZip], [BusinessType], [OwnerName], [NumberUnits], [FirstRentalDateActivity])
 SELECT a.AccountID, 'Beach House', 'A', a.UserID, '100 Beach Road', 'Example City', 'FL', '32001', 'HOUSE', 'Test Taxpayer', 1, '2025-01-01T00:00:00' FROM tblAccount a INNER JOIN tblUser u ON u.UserID = a.UserID WHERE u.UserCode = 'taxpayer'
 GO
+-- issue 12: online payments go through a provider whose stand-in runs here (stubs/PaymentServers, PaymentExpress XML API):
+-- card and e-check allowed, live requests (not the test-mode shortcut), and a 2.5% card convenience fee, the fee the
+-- stand-in charges for cards.
+UPDATE [tblSetting] SET [SettingValue] = 'true' WHERE [SettingKey] IN ('CreditPaymentAllowed', 'CheckPaymentAllowed')
+GO
+UPDATE [tblSetting] SET [SettingValue] = 'false' WHERE [SettingKey] IN ('CreditCardTestMode', 'ECheckTestMode')
+GO
+UPDATE [tblSetting] SET [SettingValue] = 'ProcessPAYMENTEXPRESSTransaction' WHERE [SettingKey] IN ('CreditPaymentProvider', 'ECheckPaymentProvider')
+GO
+UPDATE [tblSetting] SET [SettingValue] = 'http://127.0.0.1:8090/paymentexpress' WHERE [SettingKey] = 'PaymentWebserviceURL'
+GO
+UPDATE [tblSetting] SET [SettingValue] = '2.5' WHERE [SettingKey] = 'CreditCardConvenienceFee'
+GO
+UPDATE [tblSetting] SET [SettingValue] = 'A convenience fee of 2.5% of the payment is charged by the card payment vendor.' WHERE [SettingKey] = 'CreditCardConvenienceNotice'
+GO
+-- issue 16: letter templates for SendLetter (HTML templates filled from the fields of
+-- cGlobal.GetStandardCorrespondenceFieldCollection: %%tblUser_...%%, settings, %%CurrentDate%%), correspondence
+-- switched on, and the labels report (cr/Labels.rpt) for ShowLabels.
+INSERT INTO [tblLetterTemplate] ([TemplateKey], [TemplateDescription], [TemplateHTML], [ReportFileName], [Subject], [HeaderImageUrl], [QuerySQL], [QueryFields], [SendMethods], [AutoSendDelay], [MembershipGroup], [AttachedForms], [ReportFileNameRTF], [EmailRtfAsPdf], [ReportFileNameRTFGreetingsFile], [HtmlVersion])
+VALUES ('RETURNREMINDER', 'Return reminder', '<html><body><p>%%CurrentDate%%</p><p>Dear %%tblUser_UserName%%,</p><p>Our records show that a tourist development tax return for your account is due. Please file it by the 20th of the month.</p><p>%%tblSetting_CountyName%%</p></body></html>', '', 'Your tax return is due', 'letterheader.png', '', '', 'EMAIL,PRINT', -1, '1', '', '', 0, '', '0')
+GO
+INSERT INTO [tblLetterTemplate] ([TemplateKey], [TemplateDescription], [TemplateHTML], [ReportFileName], [Subject], [HeaderImageUrl], [QuerySQL], [QueryFields], [SendMethods], [AutoSendDelay], [MembershipGroup], [AttachedForms], [ReportFileNameRTF], [EmailRtfAsPdf], [ReportFileNameRTFGreetingsFile], [HtmlVersion])
+VALUES ('WELCOME', 'Welcome letter', '<html><body><p>%%CurrentDate%%</p><p>Dear %%tblUser_UserName%%,</p><p>Welcome. Your account is registered; returns are filed monthly online.</p><p>%%tblUser_FullAddress%%</p></body></html>', '', 'Welcome', 'letterheader.png', '', '', 'EMAIL', -1, '1', '', '', 0, '', '0')
+GO
+UPDATE [tblSetting] SET [SettingValue] = 'true' WHERE [SettingKey] = 'EnableCorrespondence'
+GO
+UPDATE [tblSetting] SET [SettingValue] = 'Labels' WHERE [SettingKey] = 'LabelReportFile'
+GO
+-- issue 15: the query close of day builds the ACH file from (cAccountingDate.ProcessACH: key ProcessACH, type DoNOTChange;
+-- @AccountInfoKey and @DateOfPayments-1/+1 are spliced in as quoted text), the close-out report group (ShowReportGroup
+-- g=Closeout: StartDate and EndDate are the day), reports for Reports.aspx filtered by membership group (1 =
+-- administrators, 2 = staff), a list for List.aspx, and the batch jobs of RunJobs.aspx (CodeRule = a cBatchLog method).
+INSERT INTO [tblQuery] ([QueryKey], [Description], [QueryType], [MembershipGroup], [QueryText], [QueryGroup], [QueryGroupOrder], [QueryLayout], [ColumnControl])
+VALUES ('ProcessACH', 'ACH and e-check payments of the accounting day for the ACH file', 'DoNOTChange', '1', 'SELECT tblPayment.PaymentID, tblPayment.PaymentType, tblPayment.PaymentAmount, tblPayment.ReferenceNumber, tblPayment.CashierDate, tblAccountInfo.AccountType, tblAccountInfo.BankName, tblAccountInfo.AccountHolderName, tblAccountInfo.ABARouting, CONVERT(VARCHAR(50), DecryptByPassPhrase(@AccountInfoKey, tblAccountInfo.AccountNumber)) AS AccountNumber FROM tblAccountInfo INNER JOIN tblPayment ON tblAccountInfo.AccountInfoID = tblPayment.AccountInfoID WHERE tblPayment.CashierDate > @DateOfPaymentsMinusOne AND tblPayment.CashierDate < @DateOfPaymentsPlusOne AND (tblPayment.PaymentType = ''ACH'' OR tblPayment.PaymentType = ''ECHECK'') AND tblPayment.Status = ''OK'' ORDER BY tblPayment.PaymentID', '', 9999, '', '')
+GO
+INSERT INTO [tblQuery] ([QueryKey], [Description], [QueryType], [MembershipGroup], [QueryText], [QueryGroup], [QueryGroupOrder], [QueryLayout], [ColumnControl])
+VALUES ('CloseoutPayments', 'Payments of the day', 'Report', '1', 'SELECT p.PaymentID, p.PaymentType, p.PaymentAmount, p.ReferenceNumber, p.Status, p.CashierDate FROM tblPayment p WITH(NOLOCK) WHERE p.CashierDate >= @StartDate AND p.CashierDate < DATEADD(day, 1, @EndDate) ORDER BY p.PaymentID', 'Closeout', 1, '', '')
+GO
+INSERT INTO [tblQuery] ([QueryKey], [Description], [QueryType], [MembershipGroup], [QueryText], [QueryGroup], [QueryGroupOrder], [QueryLayout], [ColumnControl])
+VALUES ('CloseoutPaymentTotals', 'Payment totals of the day by type', 'Report', '1', 'SELECT p.PaymentType, COUNT(*) AS Payments, SUM(p.PaymentAmount) AS Total FROM tblPayment p WITH(NOLOCK) WHERE p.Status = ''OK'' AND p.CashierDate >= @StartDate AND p.CashierDate < DATEADD(day, 1, @EndDate) GROUP BY p.PaymentType ORDER BY p.PaymentType', 'Closeout', 2, '', '')
+GO
+INSERT INTO [tblQuery] ([QueryKey], [Description], [QueryType], [MembershipGroup], [QueryText], [QueryGroup], [QueryGroupOrder], [QueryLayout], [ColumnControl])
+VALUES ('AccountsByStatus', 'Accounts by status', 'Report', '1,2', 'SELECT a.AccountID, a.Name, a.Status, a.Community, a.AvailableCredit FROM tblAccount a WITH(NOLOCK) WHERE a.Status = @Status ORDER BY a.AccountID', '', 9999, '', '')
+GO
+INSERT INTO [tblQuery] ([QueryKey], [Description], [QueryType], [MembershipGroup], [QueryText], [QueryGroup], [QueryGroupOrder], [QueryLayout], [ColumnControl])
+VALUES ('StaffPendingPayments', 'Scheduled payments still pending', 'Report', '2', 'SELECT pp.PendingPaymentID, pp.PaymentType, pp.Amount, pp.ScheduledDate FROM tblPendingPayment pp WITH(NOLOCK) WHERE pp.Status = ''PENDING'' ORDER BY pp.ScheduledDate', '', 9999, '', '')
+GO
+INSERT INTO [tblQuery] ([QueryKey], [Description], [QueryType], [MembershipGroup], [QueryText], [QueryGroup], [QueryGroupOrder], [QueryLayout], [ColumnControl])
+VALUES ('AccountList', 'Accounts', 'List', '1,2', 'SELECT a.AccountID, a.Name, a.Status, a.Community FROM tblAccount a WITH(NOLOCK) WHERE a.Status = @Status ORDER BY a.AccountID', '', 9999, '', '')
+GO
+INSERT INTO [tblQueryField] ([QueryID], [FieldName], [FieldQuestion], [FieldType], [Required], [WebAppControl], [WinAppControl], [FieldDefault], [WildCardSearch])
+SELECT q.QueryID, 'StartDate', 'Start date', 'date', 1, '', '', '', 0 FROM tblQuery q WHERE q.QueryKey IN ('CloseoutPayments', 'CloseoutPaymentTotals')
+GO
+INSERT INTO [tblQueryField] ([QueryID], [FieldName], [FieldQuestion], [FieldType], [Required], [WebAppControl], [WinAppControl], [FieldDefault], [WildCardSearch])
+SELECT q.QueryID, 'EndDate', 'End date', 'date', 1, '', '', '', 0 FROM tblQuery q WHERE q.QueryKey IN ('CloseoutPayments', 'CloseoutPaymentTotals')
+GO
+INSERT INTO [tblQueryField] ([QueryID], [FieldName], [FieldQuestion], [FieldType], [Required], [WebAppControl], [WinAppControl], [FieldDefault], [WildCardSearch])
+SELECT q.QueryID, 'Status', 'Account status (A, N, C; blank for all)', 'string', 0, '', '', '', 0 FROM tblQuery q WHERE q.QueryKey IN ('AccountsByStatus', 'AccountList')
+GO
+INSERT INTO [tblBatchJobDef] ([Name], [CodeRule], [Description], [SpecialScheduleRule], [DayOfMonth], [Month], [DayOfWeek], [Hour], [Minute], [Enabled], [CommandText], [MembershipGroup])
+VALUES ('Return Reminders', 'AutoLetter', 'Return reminder letters for accounts with a return due', '', '*', '*', '*', '6', '0', 1, 'RETURNREMINDER', '1')
+GO
+INSERT INTO [tblBatchJobDef] ([Name], [CodeRule], [Description], [SpecialScheduleRule], [DayOfMonth], [Month], [DayOfWeek], [Hour], [Minute], [Enabled], [CommandText], [MembershipGroup])
+VALUES ('Update Returns', 'UpdateReturns', 'Create the future returns of every active account', '', '1', '*', '*', '2', '0', 1, '', '1')
+GO
+INSERT INTO [tblBatchJobDef] ([Name], [CodeRule], [Description], [SpecialScheduleRule], [DayOfMonth], [Month], [DayOfWeek], [Hour], [Minute], [Enabled], [CommandText], [MembershipGroup])
+VALUES ('Update Account Status', 'UpdateAccountStatus', 'Close accounts whose status change date has come', '', '*', '*', '*', '3', '0', 1, '', '1')
+GO
+-- issue 15: ACH is on, with the county's ACH header (the first tblACHinfo row, read by cAccountingDate.ProcessACH; the
+-- routing and tax numbers are examples), and the clerks' address that receives the close-of-day mails.
+INSERT INTO [tblACHinfo] ([DestinationBankName], [DestinationBankLocation], [DestinationBankRoutingID], [ImmediateOriginRTID], [OriginName], [CountyName], [CountyTaxID], [CompanyEntryDescription], [ACHFileName], [EncryptionMethod])
+VALUES ('FIRST EXAMPLE BANK', 'Example City, FL', '061000104', '1596000001', 'EXAMPLE COUNTY', 'EXAMPLE COUNTY', '1596000001', 'TAXES', 'ACHfile.txt', '')
+GO
+UPDATE [tblSetting] SET [SettingValue] = 'true' WHERE [SettingKey] = 'ACHAllow'
+GO
+UPDATE [tblSetting] SET [SettingValue] = 'clerk@excise.test' WHERE [SettingKey] = 'ClerksEmailAddressForExcise'
+GO
+-- issue 12: the multi-item cashier screen (AcctDirectPaymentBTR) takes its item types from the accounts whose
+-- Description names a revenue group (cAccounts.LoadItemTypeAccounts) and its locations from the cashierlocation lookups.
+INSERT INTO [tblAccount] ([Name], [Description], [PaymentFrequency], [FilingPreference], [Status], [Community], [UserID], [OwnerUserID], [FirstReturnDate], [FirstRentalDateActivity], [NumberUnits], [StatusDate])
+SELECT 'General Revenue', 'Vellelor Revenue', 'M', 'OC', 'A', 'MAIN', UserID, UserID, '2025-01-01T00:00:00', '2025-01-01T00:00:00', 0, getdate() FROM tblUser WHERE UserCode = 'admin'
+GO
+INSERT INTO [tblAccount] ([Name], [Description], [PaymentFrequency], [FilingPreference], [Status], [Community], [UserID], [OwnerUserID], [FirstReturnDate], [FirstRentalDateActivity], [NumberUnits], [StatusDate])
+SELECT 'Business Tax Receipt', 'Vellelor Revenue', 'M', 'OC', 'A', 'MAIN', UserID, UserID, '2025-01-01T00:00:00', '2025-01-01T00:00:00', 0, getdate() FROM tblUser WHERE UserCode = 'admin'
+GO
+INSERT INTO [tblLookup] ([Code], [Description], [ProgramGroup], [DisplayOrder]) VALUES ('MAIN', 'Main Office', 'cashierlocation', 1)
+GO
+-- issue 15: the master account the suspect-account spreadsheet is imported into (ImportSuspectAccounts.aspx loads
+-- AccountID 22629, fixed in the page), held by the administrator.
+SET IDENTITY_INSERT [tblAccount] ON
+GO
+INSERT INTO [tblAccount] ([AccountID], [Name], [Description], [PaymentFrequency], [FilingPreference], [Status], [Community], [UserID], [OwnerUserID], [FirstReturnDate], [FirstRentalDateActivity], [NumberUnits], [StatusDate])
+SELECT 22629, 'Suspect Accounts', 'Properties imported as suspected unregistered rentals', 'M', 'OC', 'N', 'MAIN', UserID, UserID, '2025-01-01T00:00:00', '2025-01-01T00:00:00', 0, getdate() FROM tblUser WHERE UserCode = 'admin'
+GO
+SET IDENTITY_INSERT [tblAccount] OFF
+GO
+-- issue 17: the query behind the field-defaults popup (PopupForms/GridResults.aspx?obj=editreq&s1=<page>&tbl=0&edit=tblFieldDefault,
+-- opened from Register, Profile and EditAccount): the first three columns are the read-only key, table and field.
+INSERT INTO [tblQuery] ([QueryKey], [Description], [QueryType], [QueryText], [QueryGroup])
+VALUES ('editreq', 'Field defaults of a page', 'GridResults', 'SELECT FieldDefaultID, TableName, FieldName, IsRequired, FieldReadOnly, FieldVisible, AdminOnly FROM tblFieldDefault WITH(NOLOCK) WHERE pPageName = @s1 ORDER BY TableName, FieldName', 'Admin')
+GO
+INSERT INTO [tblQueryField] ([QueryID], [FieldName], [FieldQuestion], [FieldType], [Required], [WildCardSearch])
+SELECT [QueryID], 's1', 'Page', 'String', 0, 0 FROM [tblQuery] WHERE [QueryKey] = 'editreq'
+GO

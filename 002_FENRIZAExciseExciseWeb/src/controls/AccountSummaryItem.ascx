@@ -19,7 +19,7 @@
 <div><asp:Image ID="imgAddReturn" runat="server" /></div>
 <div><asp:HyperLink ID="hlCreditHistory" runat="server" Text="Credit History" /></div>
 <div><asp:Image ID="imgCreditHistory" runat="server" /></div>
-<div><asp:Image ID="AccountNotesCountImage" runat="server" /></div>
+<div><asp:Image ID="AccountNotesCountImage" runat="server" Visible="false" /></div>
 <div><asp:Label ID="lblAccountName" runat="server" /></div>
 <div><asp:HyperLink ID="hlShowForm" runat="server" Text="Show Form" /></div>
 <div><asp:Literal ID="litPropAddress" runat="server" /></div>
@@ -42,8 +42,8 @@
 <div><asp:Label ID="lblDueBy" runat="server" /></div>
 <table><tr><td id="thManagerHeader" runat="server"></td></tr></table>
 <div><asp:PlaceHolder ID="ReturnSummaryItems" runat="server" /></div>
-<div><asp:HyperLink ID="PrintAccountSummaryHyperlink" runat="server" Text="Print Account Summary Hyperlink" /></div>
-<div><asp:Label ID="lblNoOutstandingReturns" runat="server" /></div>
+<div><asp:HyperLink ID="PrintAccountSummaryHyperlink" runat="server" Visible="false" Text="Print Account Summary Hyperlink" /></div>
+<div><asp:Label ID="lblNoOutstandingReturns" runat="server" Visible="false" /></div>
 <asp:Panel ID="pnlPayments" runat="server"> </asp:Panel>
 <table><tr id="trIDReturnHasCreditLine" runat="server"><td><div><asp:Label ID="lblPayments" runat="server" /></div><div><asp:Label ID="lblPriorCreditAvailable" runat="server" /></div><div><asp:Label ID="lblPriorCreditAmount" runat="server" /></div></td></tr></table>
 <table><tr id="trPaymentFreqHeader" runat="server"><td></td></tr></table>

@@ -1,0 +1,219 @@
+Imports FENRIZA.Excise.Remoting
+
+' Issue 15: closing the accounting day (job 24) and the saved report queries (job 26), through the 001 classes
+' CloseAccountingDay.aspx, ShowCR.aspx and ShowReportGroup.aspx call, on an accounting day, taxpayer, account,
+' bank accounts and payments each test makes.
+<Collection("Database")>
+Public Class CloseDayJobTests
+    Implements IDisposable
+
+    Private ReadOnly _dl As New ExciseDataLayer(True, DatabaseFixture.ConnectionString)
+    Private ReadOnly _days As New List(Of cAccountingDate)
+
+    Public Sub New()
+        _dl.SettingsGroup = "Default"
+    End Sub
+
+    ' A day of its own years ahead, so no one else's payments fall on it.
+    Private Function NewDay() As cAccountingDate
+        Dim days As New cAccountingDates(_dl.DataBase, _dl.Globals)
+        Dim d As Date
+        Do
+            d = New Date(2040, 1, 1).AddDays(New Random().Next(0, 7300))
+        Loop While days.DoesAccountingDateExist(d)
+        Dim day As cAccountingDate = days.CreateNewAccountingDate(d)
+        days.Save()
+        _days.Add(day)
+        Return day
+    End Function
+
+    ' The days go again, so the close-out list and the open-day lookup never see them.
+    Public Sub Dispose() Implements IDisposable.Dispose
+        For Each day As cAccountingDate In _days
+            day.Delete(True)
+        Next
+    End Sub
+
+    Private Function NewAccount() As cAccount
+        Dim u As New cUser(_dl.DataBase, _dl.Globals)
+        u.UserCode = "j15" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        u.UserName = "Close Day Test"
+        u.UserType = "Owner"
+        u.Save()
+        Dim a As cAccount = _dl.CF.NewcAccount()
+        a.Name = "Close day test " & u.UserCode
+        a.UserID = u.UserID
+        a.OwnerUserID = u.UserID
+        a.Status = "A"
+        a.PaymentFrequency = "M"
+        a.Save()
+        Return a
+    End Function
+
+    Private Function NewBankAccount(userID As Integer, type As String, routing As String, number As String) As cAccountInfo
+        Dim ai As New cAccountInfo(_dl.DataBase, _dl.Globals)
+        ai.UserID = userID
+        ai.PaymentType = "ACH"
+        ai.AccountType = type
+        ai.BankName = "Test Bank"
+        ai.AccountHolderName = "Close Day Test"
+        ai.ABARouting = routing
+        ai.Status = "A"
+        ai.Save()
+        ai.SetEncryptedData(number)
+        Return ai
+    End Function
+
+    Private Sub NewPayment(day As cAccountingDate, type As String, amount As Decimal, status As String, accountInfoID As Integer)
+        Dim p As cPayment = _dl.CF.NewcPayment()
+        p.PaymentType = type
+        p.PaymentAmount = amount
+        p.Status = status
+        p.PaymentSource = "M"
+        p.PostedDate = day.PrimaryDate
+        p.CashierDate = day.PrimaryDate
+        p.AccountingDateID = day.ID
+        p.AccountInfoID = accountInfoID
+        p.Save()
+    End Sub
+
+    ' The close as CloseAccountingDay runs it for a day: a scheduled ACH payment becomes a payment of the day
+    ' (ApplyPaymentNow, per pending payment), and the ACH file holds one entry per ACH or e-check payment of the
+    ' day with status OK, with the batch and file control totals worked out from them. Checks and voids stay out.
+    <Fact>
+    Public Sub CloseDay_PendingAchBecomesPaymentAndAchFileTotalsAreRight()
+        Dim day As cAccountingDate = NewDay()
+        Dim acct As cAccount = NewAccount()
+        Dim checking = NewBankAccount(acct.UserID, "CHECKING", "111000025", "123456789")
+        Dim savings = NewBankAccount(acct.UserID, "SAVINGS", "021000021", "987654321012")
+        Dim r As cReturn = acct.CreateNewReturn(2026, 1, "R")
+        r.GrossReceipts = 1000D
+        r.TaxableReceipts = 1000D
+        r.SubmittedDate = Now
+        r.Save()
+
+        Dim pp As New cPendingPayment(_dl.DataBase, _dl.Globals)
+        pp.PaymentType = "ACH"
+        pp.Amount = 40.25D
+        pp.Status = "PENDING"
+        pp.ScheduledDate = day.PrimaryDate
+        pp.AsOfDate = Now.Date
+        pp.AccountInfoID = checking.ID
+        pp.PaymentSource = "E"
+        pp.Save()
+        pp.AddAllocation(40.25D, r.ID)
+        pp.Save()
+        Dim paid As cPayment = pp.ApplyPaymentNow(day)
+        Assert.Equal(40.25D, paid.PaymentAmount)
+        Assert.Equal(day.PrimaryDate, paid.CashierDate)
+
+        NewPayment(day, "ECHECK", 15.1D, "OK", savings.ID)
+        NewPayment(day, "CHECK", 99D, "OK", checking.ID)
+        NewPayment(day, "ACH", 70D, "VOID", checking.ID)
+
+        Assert.Equal(55.35D, day.ProcessACH(day.PrimaryDate, day.PrimaryDate.AddDays(1)))
+        Dim lines As String() = day.GetEncryptedData().Split({vbCrLf, vbLf}, StringSplitOptions.None)
+        Assert.All(lines, Sub(l) Assert.Equal(94, l.Length))
+        Assert.Equal(10, lines.Length)
+        Dim entries = lines.Where(Function(l) l.StartsWith("6")).ToArray()
+        Assert.Equal(2, entries.Length)
+        Assert.StartsWith("627111000025123456789        0000004025", entries(0))
+        Assert.StartsWith("637021000021987654321012     0000001510", entries(1))
+        ' Batch control: entry count, hash of the first eight routing digits (11100002 + 02100002), debit total.
+        Dim batch As String = lines.Single(Function(l) l.StartsWith("8"))
+        Assert.Equal("000002" & "0013200004" & "000000005535", batch.Substring(4, 28))
+        ' File control: one batch, one block of ten records, two entries, the same hash and total.
+        Dim fileControl As String = lines.Single(Function(l) l.StartsWith("9000001"))
+        Assert.Equal("9000001000001" & "00000002" & "0013200004" & "000000005535", fileControl.Substring(0, 43))
+    End Sub
+
+    <Fact>
+    Public Sub AchFile_DayWithoutPayments_StoresNotice()
+        Dim day As cAccountingDate = NewDay()
+        Assert.Equal(0D, day.ProcessACH(day.PrimaryDate))
+        Assert.Equal("No NACHA records for this day (" & day.PrimaryDate.ToShortDateString() & ")!", day.GetEncryptedData())
+    End Sub
+
+    ' Only an OPEN day closes; a closed day stays as it is.
+    <Theory>
+    <InlineData("OPEN", True)>
+    <InlineData("CLOSED", False)>
+    Public Sub CloseDayNow_ClosesOnlyAnOpenDay(status As String, closes As Boolean)
+        Dim day As cAccountingDate = NewDay()
+        day.Status = status
+        day.Save()
+        Assert.Equal(closes, day.CloseDayNow())
+        Dim again As New cAccountingDate(_dl.DataBase, _dl.Globals)
+        again.Load(day.ID)
+        Assert.Equal("CLOSED", again.Status)
+        Assert.Equal(closes, again.EndTime > Date.MinValue)
+    End Sub
+
+    <Fact>
+    Public Sub NewAccountingDate_ForADateThatExists_Throws()
+        Dim day As cAccountingDate = NewDay()
+        Dim days As New cAccountingDates(_dl.DataBase, _dl.Globals)
+        Assert.Throws(Of ApplicationException)(Function() days.CreateNewAccountingDate(day.PrimaryDate.AddHours(10)))
+    End Sub
+
+    ' Report queries (seeded): a required field left blank stops the report; an optional one left blank drops its
+    ' criterion, so accounts of every status are listed.
+    <Theory>
+    <InlineData("CloseoutPayments", "StartDate||||EndDate||1/1/2040")>
+    <InlineData("AccountsByStatus", "Status||*")>
+    Public Sub ReportQuery_BlankField(queryKey As String, fieldList As String)
+        Dim q As cQuery = _dl.Globals.Queries.GetByQueryKey(queryKey, "Report")
+        Dim fields As New FENRIZALib.FieldsCollection
+        fields.FromDelimitedList(fieldList, "||")
+        If q.QueryFields.Cast(Of cQueryField)().Any(Function(f) f.Required) Then
+            Assert.Throws(Of FENRIZALib.FieldRequiredException)(Function() q.RunQuery(fields, "test"))
+        Else
+            Dim statuses As New HashSet(Of String)
+            For Each row As DataRow In q.RunQuery(fields, "test").Tables(0).Rows
+                statuses.Add(row("Status").ToString())
+            Next
+            Assert.True(statuses.Count > 1)
+        End If
+    End Sub
+
+End Class
+
+' Issue 15, job 25: a batch job run as RunJobs.aspx runs it (a tblBatchLog row, Conduct, Finished): the method
+' CodeRule names runs only while an enabled job definition has that CodeRule.
+<Collection("Database")>
+Public Class RunJobTests
+
+    Private ReadOnly _dl As New ExciseDataLayer(True, DatabaseFixture.ConnectionString)
+
+    Public Sub New()
+        _dl.SettingsGroup = "Default"
+    End Sub
+
+    <Theory>
+    <InlineData("UpdateAccountStatus", False, "SUCCESS", 0)>
+    <InlineData("J15NotAMethod", True, "FAILED", 1)>
+    <InlineData("J15NoDefinition", False, "INPROGRESS", 0)>
+    Public Sub Conduct_RunsTheCodeRuleOfAnEnabledJob(codeRule As String, addDefinition As Boolean, status As String, errors As Integer)
+        Dim def As cBatchJobDef = Nothing
+        If addDefinition Then
+            def = New cBatchJobDef(_dl.DataBase, _dl.Globals)
+            def.Name = codeRule
+            def.CodeRule = codeRule
+            def.Enabled = True
+            def.Save()
+        End If
+        Dim log As New cBatchLog(_dl.DataBase, _dl.Globals)
+        log.ScheduledDate = Now
+        log.CodeRule = codeRule
+        log.Save()
+        Assert.Equal(errors, log.Conduct())
+        log.Finished(False)
+
+        Dim again As New cBatchLog(_dl.DataBase, _dl.Globals)
+        again.Load(log.ID)
+        Assert.Equal(status, again.Status)
+        Assert.True(again.FinishTime > Date.MinValue)
+        If def IsNot Nothing Then def.Delete(True)
+    End Sub
+
+End Class

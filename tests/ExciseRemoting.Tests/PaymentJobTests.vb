@@ -1,0 +1,132 @@
+Imports FENRIZA.Excise.Remoting
+
+' Issue 12: payments, their allocations to returns, scheduled (pending) payments and reversals, through the 001
+' classes the payment pages call, on a taxpayer, account and returns each test makes.
+<Collection("Database")>
+Public Class PaymentJobTests
+
+    Private ReadOnly _dl As New ExciseDataLayer(True, DatabaseFixture.ConnectionString)
+
+    Public Sub New()
+        _dl.SettingsGroup = "Default"
+    End Sub
+
+    Private Function NewReturn(account As cAccount, month As Integer, gross As Decimal) As cReturn
+        Dim r As cReturn = account.CreateNewReturn(2026, month, "R")
+        r.GrossReceipts = gross
+        r.TaxableReceipts = gross
+        r.SubmittedDate = Now
+        r.Save()
+        ' As AdminPayment shows it: worked out as of today (penalty and interest included).
+        r.AsOfDate = Now
+        r.CalcFromExemptandGross(False, False, False)
+        r.RecalcBalance(True, False, False)
+        Return r
+    End Function
+
+    ' A taxpayer of the test's own, so the seeded taxpayer's pages stay as they are.
+    Private Function NewAccount() As cAccount
+        Dim u As New cUser(_dl.DataBase, _dl.Globals)
+        u.UserCode = "paytest" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        u.UserName = "Payment Test"
+        u.UserType = "Owner"
+        u.Save()
+        Dim a As cAccount = _dl.CF.NewcAccount()
+        a.Name = "Payment test " & u.UserCode
+        a.UserID = u.UserID
+        a.OwnerUserID = u.UserID
+        a.Status = "A"
+        a.PaymentFrequency = "M"
+        a.Save()
+        Return a
+    End Function
+
+    ' Job 21 as AdminPayment posts a check: each return gets what was entered for it, the return is paid off, and
+    ' the amount past its balance stays on the return as overpaid.
+    <Fact>
+    Public Sub CheckPayment_PaysReturnsAndLeavesOverageAsOverpaid()
+        Dim acct = NewAccount()
+        Dim first = NewReturn(acct, 1, 1000D)
+        Dim second = NewReturn(acct, 2, 2000D)
+        Dim due1 = first.Balance, due2 = second.Balance
+        Assert.True(due1 > 0 AndAlso due2 > 0)
+
+        Dim p As cPayment = _dl.CF.NewcPayment()
+        p.PaymentAmount = due1 + due2 + 10D
+        p.PaymentType = "CHECK"
+        p.PaymentSource = "M"
+        p.Status = "OK"
+        p.PostedDate = Now
+        p.AccountingDateID = _dl.CurrentAccountingDateID
+        p.CashierDate = _dl.CurrentAccountingDate.PrimaryDate
+        p.Save()
+        p.AddPaymentAllocation(due1, first, "", Nothing)
+        p.AddPaymentAllocation(due2 + 10D, second, "", Nothing)
+
+        Dim r1 = _dl.CF.NewcReturn() : r1.Load(first.ID)
+        Dim r2 = _dl.CF.NewcReturn() : r2.Load(second.ID)
+        Assert.Equal(0D, r1.Balance)
+        Assert.Equal("P", r1.Status)
+        Assert.Equal(due2, r2.TotalPaid)
+        Assert.Equal(10D, r2.OverPaid)
+    End Sub
+
+    ' Job 23 (EditPayment): a void or NSF marks the payment and puts the return's balance back.
+    <Theory>
+    <InlineData(False, "VOID")>
+    <InlineData(True, "NSF")>
+    Public Sub Reversal_MarksPaymentAndRestoresBalance(nsf As Boolean, status As String)
+        Dim acct = NewAccount()
+        Dim ret = NewReturn(acct, 3, 1500D)
+        Dim due = ret.Balance
+        Dim p As cPayment = _dl.CF.NewcPayment()
+        p.PaymentAmount = due
+        p.PaymentType = "CHECK"
+        p.PaymentSource = "M"
+        p.Status = "OK"
+        p.PostedDate = Now
+        p.AccountingDateID = _dl.CurrentAccountingDateID
+        p.CashierDate = _dl.CurrentAccountingDate.PrimaryDate
+        p.Save()
+        p.AddPaymentAllocation(due, ret, "", Nothing)
+
+        Dim again As cPayment = _dl.CF.NewcPayment()
+        again.Load(p.ID)
+        again.MakeVoidPayment(nsf, False)
+
+        Dim reloaded = _dl.CF.NewcPayment() : reloaded.Load(p.ID)
+        Assert.Equal(status, reloaded.Status)
+        Dim r = _dl.CF.NewcReturn() : r.Load(ret.ID)
+        Assert.Equal(due, r.Balance)
+    End Sub
+
+    ' Job 12 (PendingPaymentDetails, the close of day): a scheduled payment read back brings its allocations.
+    <Fact>
+    Public Sub PendingPayment_LoadsItsAllocations()
+        Dim acct = NewAccount()
+        Dim ret = NewReturn(acct, 4, 500D)
+        Dim pp As New cPendingPayment(_dl.DataBase, _dl.Globals)
+        pp.PaymentType = "ECHECK"
+        pp.Amount = 12.5D
+        pp.Status = "PENDING"
+        pp.ScheduledDate = Now.Date
+        pp.PaymentSource = "E"
+        pp.Save()
+        pp.AddAllocation(12.5D, ret.ID)
+
+        Dim loaded As New cPendingPayment(_dl.DataBase, _dl.Globals)
+        loaded.Load(pp.ID)
+        Assert.Equal(1, loaded.PendingAllocations.Count)
+        Assert.Equal(12.5D, loaded.PendingAllocations.TotalPaymentAmount())
+    End Sub
+
+    ' AdminPayment calls the e-check provider at once only for providers that settle later (a scheduled payment).
+    <Theory>
+    <InlineData("ProcessPAYMENTEXPRESSTransaction", True)>
+    <InlineData("processpaysimpletransaction", True)>
+    <InlineData("ProcessManateeRTL", False)>
+    Public Sub RequiresDelayedAction_ByProviderName(provider As String, expected As Boolean)
+        Assert.Equal(expected, PaymentProviders.RequiresDelayedAction(provider))
+    End Sub
+
+End Class

@@ -1,0 +1,90 @@
+Imports System.IO
+Imports System.IO.Compression
+Imports FENRIZA.Excise.ExciseWeb
+Imports FENRIZA.Excise.Remoting
+
+' Issue 15, job 25: the property import as ImportProperties1.aspx (and ImportSuspectAccounts.aspx) joins it: the
+' uploaded sheet is read with the page's own query and connection string, then the account's rental properties
+' import it. On an account the test makes.
+<Collection("Database")>
+Public Class ImportJobTests
+
+    Private ReadOnly _dl As New ExciseDataLayer(True, DatabaseFixture.ConnectionString)
+
+    Public Sub New()
+        _dl.SettingsGroup = "Default"
+    End Sub
+
+    ' A one-sheet workbook: a header row, then the rows given (24 columns, values as text).
+    Private Shared Function WriteSheet(rows As String()()) As String
+        Dim path As String = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".xlsx")
+        Dim header As String() = Enumerable.Range(1, 24).Select(Function(i) If(i = 2, "Property Name", "Column" & i)).ToArray()
+        Dim all As New List(Of String()) From {header}
+        all.AddRange(rows)
+        Dim sheet As New Text.StringBuilder("<?xml version=""1.0""?><worksheet xmlns=""http://schemas.openxmlformats.org/spreadsheetml/2006/main""><sheetData>")
+        For r As Integer = 0 To all.Count - 1
+            sheet.Append($"<row r=""{r + 1}"">")
+            For c As Integer = 0 To all(r).Length - 1
+                If all(r)(c) <> "" Then sheet.Append($"<c r=""{ChrW(65 + c)}{r + 1}"" t=""inlineStr""><is><t>{Security.SecurityElement.Escape(all(r)(c))}</t></is></c>")
+            Next
+            sheet.Append("</row>")
+        Next
+        sheet.Append("</sheetData></worksheet>")
+        Dim parts As New Dictionary(Of String, String) From {
+            {"[Content_Types].xml", "<?xml version=""1.0""?><Types xmlns=""http://schemas.openxmlformats.org/package/2006/content-types""><Default Extension=""rels"" ContentType=""application/vnd.openxmlformats-package.relationships+xml""/><Default Extension=""xml"" ContentType=""application/xml""/><Override PartName=""/xl/workbook.xml"" ContentType=""application/vnd.openxmlformats-officedocument.spreadsheetml.sheet.main+xml""/><Override PartName=""/xl/worksheets/sheet1.xml"" ContentType=""application/vnd.openxmlformats-officedocument.spreadsheetml.worksheet+xml""/></Types>"},
+            {"_rels/.rels", "<?xml version=""1.0""?><Relationships xmlns=""http://schemas.openxmlformats.org/package/2006/relationships""><Relationship Id=""rId1"" Type=""http://schemas.openxmlformats.org/officeDocument/2006/relationships/officeDocument"" Target=""xl/workbook.xml""/></Relationships>"},
+            {"xl/workbook.xml", "<?xml version=""1.0""?><workbook xmlns=""http://schemas.openxmlformats.org/spreadsheetml/2006/main"" xmlns:r=""http://schemas.openxmlformats.org/officeDocument/2006/relationships""><sheets><sheet name=""Sheet1"" sheetId=""1"" r:id=""rId1""/></sheets></workbook>"},
+            {"xl/_rels/workbook.xml.rels", "<?xml version=""1.0""?><Relationships xmlns=""http://schemas.openxmlformats.org/package/2006/relationships""><Relationship Id=""rId1"" Type=""http://schemas.openxmlformats.org/officeDocument/2006/relationships/worksheet"" Target=""worksheets/sheet1.xml""/></Relationships>"},
+            {"xl/worksheets/sheet1.xml", sheet.ToString()}}
+        Using zip As ZipArchive = ZipFile.Open(path, ZipArchiveMode.Create)
+            For Each part In parts
+                Using w As New StreamWriter(zip.CreateEntry(part.Key).Open())
+                    w.Write(part.Value)
+                End Using
+            Next
+        End Using
+        Return path
+    End Function
+
+    Private Shared Function Row(name As String, address As String) As String()
+        Dim cells(23) As String
+        For i As Integer = 0 To 23 : cells(i) = "" : Next
+        cells(1) = name : cells(2) = address : cells(4) = "Example City" : cells(5) = "FL" : cells(22) = "2"
+        Return cells
+    End Function
+
+    ' Rows come in property-name order (the page's "order by [property name]"); a row with the required name left
+    ' blank stops the whole import with the row named.
+    <Theory>
+    <InlineData("Zeta Cottage|Alpha Bungalow", "", "Alpha Bungalow|Zeta Cottage")>
+    <InlineData("Gamma House|", "On/Near Row# 2 Column Property Name (B) is blank.", "")>
+    Public Sub PropertySheet_ImportsIntoTheAccount(names As String, expectedError As String, expectedSaved As String)
+        Dim u As New cUser(_dl.DataBase, _dl.Globals)
+        u.UserCode = "j15imp" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        u.UserName = "Import Test"
+        u.UserType = "Owner"
+        u.Save()
+        Dim acct As cAccount = _dl.CF.NewcAccount()
+        acct.Name = "Import test " & u.UserCode
+        acct.UserID = u.UserID
+        acct.OwnerUserID = u.UserID
+        acct.Status = "A"
+        acct.Save()
+
+        Dim file As String = WriteSheet(names.Split("|"c).Select(Function(n, i) Row(n, (i + 1) & " Palm Ave")).ToArray())
+        Dim cn As String = "Provider=Microsoft.ACE.OLEDB.12.0;Data Source=""" & file & """;Extended Properties=""Excel 8.0;HDR=YES"";"
+        Dim ds As New DataSet
+        Using dal As New ExcelSheetAdapter("select * from [sheet1$] order by [property name] ", cn)
+            dal.Fill(ds)
+        End Using
+        Dim errors As New Text.StringBuilder
+        acct.RentalProperties.ExcelDatasetImport24(ds, errors, False)
+
+        Assert.StartsWith(expectedError, errors.ToString())
+        Dim saved As New cRentalProperties(_dl.DataBase, _dl.Globals)
+        saved.LoadByAccountIDCustom(acct.AccountID)
+        Assert.Equal(expectedSaved, String.Join("|", saved.Cast(Of cRentalProperty)().OrderBy(Function(p) p.RentalPropertyID).Select(Function(p) p.RentalPropertyName)))
+        IO.File.Delete(file)
+    End Sub
+
+End Class

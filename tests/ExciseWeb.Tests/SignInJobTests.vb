@@ -1,0 +1,157 @@
+Imports System.Web
+Imports System.Web.SessionState
+Imports FENRIZA.Excise.ExciseWeb
+Imports FENRIZA.Excise.Remoting
+
+' Issue 9: sign-in (Login, BTRLogin), the first page per kind of user and the forgotten password,
+' through ExciseWebGlobal.ExciseLoginUser as Login.aspx calls it, on users made here.
+<Collection("Database")>
+Public Class SignInJobTests
+
+    Private Shared Function NewUser(pbHashed As Boolean, pbEula As Boolean, Optional psType As String = "Owner") As cUser
+        Dim dl As New ExciseDataLayer(True, DatabaseFixture.ConnectionString)
+        Dim u As New cUser(dl.DataBase, dl.Globals)
+        u.UserCode = "j9t" & Guid.NewGuid.ToString("N").Substring(0, 10)
+        u.UserName = "Sign In Test"
+        u.EMailAddress = u.UserCode & "@example.org"
+        u.UserType = psType
+        u.RoleID = 2
+        u.Active = True
+        u.UserStatus = "A"
+        If pbHashed Then
+            u.UserGUID = 4711
+            u.Password = New FENRIZA.Shared.Utilities.Password("Secret2026", 4711).ComputeSaltedHash_DratarelExcise()
+        Else
+            u.Password = "Secret2026"
+        End If
+        If pbEula Then u.EULAAcceptDate = Date.Now
+        u.Save()
+        Return u
+    End Function
+
+    ' The site's folder and virtual root, as the host would give them (Server.MapPath, Response.Redirect).
+    Private Shared ReadOnly SiteFolder As String = FindSite()
+
+    Private Shared Function FindSite() As String
+        Dim dir = New IO.DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
+        Do Until IO.File.Exists(IO.Path.Combine(dir.FullName, "002_FENRIZAExciseExciseWeb", "src", "web.config"))
+            dir = dir.Parent
+        Loop
+        Dim sSite As String = IO.Path.Combine(dir.FullName, "002_FENRIZAExciseExciseWeb", "src") & IO.Path.DirectorySeparatorChar
+        AppDomain.CurrentDomain.SetData(".appVPath", "/")
+        AppDomain.CurrentDomain.SetData(".appPath", sSite)
+        Return sSite
+    End Function
+
+    Private Class SiteRequest
+        Inherits Hosting.SimpleWorkerRequest
+        Public Sub New()
+            MyBase.New("/", SiteFolder, "Login.aspx", "", New IO.StringWriter())
+        End Sub
+        Public Overrides Function MapPath(path As String) As String
+            Return SiteFolder
+        End Function
+    End Class
+
+    ' A request to Login.aspx with a session, the data layer the site would use, and no redirect yet.
+    Private Shared Function SignIn(pUser As cUser, psPassword As String, pbHashed As Boolean, psPage As String, ByRef psRedirect As String) As String
+        Dim ctx As New HttpContext(New SiteRequest())
+        SessionStateUtility.AddHttpSessionStateToContext(ctx, New HttpSessionStateContainer("j9", New SessionStateItemCollection(), New HttpStaticObjectsCollection(), 20, True, HttpCookieMode.UseCookies, SessionStateMode.InProc, False))
+        HttpContext.Current = ctx
+        Dim dl As New ExciseDataLayer(True, DatabaseFixture.ConnectionString) With {.SettingsGroup = "Default"}
+        ' The anonymous data layer the site keeps for the request (ExciseWebGlobal.GetDataLayer).
+        ctx.Items("DL_Main") = New ExciseDataLayer(True, DatabaseFixture.ConnectionString)
+        Try
+            Dim sResult As String = ExciseWebGlobal.ExciseLoginUser(pUser.UserCode, psPassword, pbHashed, dl, False, False, psPage)
+            psRedirect = If(ctx.Response.RedirectLocation, "")
+            Return sResult
+        Finally
+            HttpContext.Current = Nothing
+        End Try
+    End Function
+
+    Private Shared Function Scalar(psSql As String, pUser As cUser) As Object
+        Dim dl As New ExciseDataLayer(True, DatabaseFixture.ConnectionString)
+        Dim cmd = dl.DataBase.GetCommand(psSql)
+        cmd.Parameters.Add(dl.DataBase.Param("UserID", pUser.UserID))
+        Return dl.DataBase.ExecuteScalar(cmd)
+    End Function
+
+    <Fact>
+    Public Sub SignIn_CompleteTaxpayer_CountsLoginAndWritesHistory()
+        Dim u = NewUser(True, True)
+        Dim sRedirect As String = Nothing
+        Assert.Equal("", SignIn(u, "Secret2026", False, "", sRedirect))
+        Assert.Equal("", sRedirect)
+        Assert.Equal(1, CInt(Scalar("SELECT LoginCount FROM tblUser WHERE UserID = @UserID", u)))
+        Assert.Equal(0, CInt(Scalar("SELECT COUNT(*) FROM tblLoginHistory WHERE UserId = @UserID AND LoginFailed = 1", u)))
+        Assert.Equal(1, CInt(Scalar("SELECT COUNT(*) FROM tblLoginHistory WHERE UserId = @UserID AND LoginFailed = 0", u)))
+    End Sub
+
+    <Fact>
+    Public Sub SignIn_WrongPassword_FailsAndWritesFailedHistory()
+        Dim u = NewUser(True, True)
+        Dim sRedirect As String = Nothing
+        Assert.StartsWith("Login failed.", SignIn(u, "Wrong2026", False, "", sRedirect))
+        Assert.Equal(1, CInt(Scalar("SELECT COUNT(*) FROM tblLoginHistory WHERE UserId = @UserID AND LoginFailed = 1", u)))
+        Assert.Equal(0, CInt(Scalar("SELECT ISNULL(LoginCount, 0) FROM tblUser WHERE UserID = @UserID", u)))
+    End Sub
+
+    ' A temporary (unhashed) password sends the taxpayer to UpdateProfile, a missing EULA to EULA;
+    ' both return a text so that the caller's own redirect to the home page does not replace them.
+    <Theory>
+    <InlineData(False, False, "PROFILE", "UpdateProfile.aspx?x=")>
+    <InlineData(True, False, "EULA", "EULA.aspx?x=")>
+    Public Sub SignIn_IncompleteTaxpayer_GoesToProfileOrEula(hashed As Boolean, eula As Boolean, expected As String, page As String)
+        Dim u = NewUser(hashed, eula)
+        Dim sRedirect As String = Nothing
+        Assert.Equal(expected, SignIn(u, "Secret2026", False, "", sRedirect))
+        Assert.Contains(page, sRedirect)
+        Assert.Equal(0, CInt(Scalar("SELECT ISNULL(LoginCount, 0) FROM tblUser WHERE UserID = @UserID", u)))
+    End Sub
+
+    ' BTRLogin signs in with the stored hash (no password typed); staff need no EULA.
+    <Theory>
+    <InlineData("Owner", "btrlogin")>
+    <InlineData("Admin", "")>
+    Public Sub SignIn_WithStoredHash_BtrLookupAndStaff(type As String, page As String)
+        Dim u = NewUser(True, type <> "Admin", type)
+        Dim sRedirect As String = Nothing
+        Assert.Equal("", SignIn(u, u.Password, True, page, sRedirect))
+        Assert.Equal(1, CInt(Scalar("SELECT LoginCount FROM tblUser WHERE UserID = @UserID", u)))
+    End Sub
+
+    ' Register.aspx with AutoGenerateNewAccounts: the new taxpayer's first account, named after the
+    ' user, with the setting's new-account status (N), or I for a user registered inactive.
+    <Theory>
+    <InlineData(True, "N")>
+    <InlineData(False, "I")>
+    Public Sub Register_AutoAccountForNewUser(active As Boolean, status As String)
+        Dim u = NewUser(False, False)
+        Dim dl As New ExciseDataLayer(True, DatabaseFixture.ConnectionString) With {.SettingsGroup = "Default"}
+        u.Active = active
+        Dim acct As cAccount = dl.CF.NewcAccounts.CreateNew
+        acct.CreateDefaultAccountForUser(u)
+        acct.Save()
+        Assert.Equal(u.UserID, CInt(Scalar("SELECT UserID FROM tblAccount WHERE AccountID = " & acct.ID, u)))
+        Assert.Equal(status, CStr(Scalar("SELECT Status FROM tblAccount WHERE UserID = @UserID", u)))
+        Assert.Equal("Sign In Test", CStr(Scalar("SELECT Name FROM tblAccount WHERE UserID = @UserID", u)))
+    End Sub
+
+    ' ForgotPassword's new password: a fresh salt and hash; the new one signs in, the old one no more.
+    <Fact>
+    Public Sub ForgottenPassword_NewHashSignsIn()
+        Dim u = NewUser(True, True)
+        Dim dl As New ExciseDataLayer(True, DatabaseFixture.ConnectionString)
+        Dim iSalt As Integer = FENRIZA.Shared.Utilities.Password.CreateRandomSalt()
+        Dim cmd = dl.DataBase.GetCommand("UPDATE tblUser SET Password = @Password, UserGUID = @UserGUID WHERE UserID = @UserID")
+        cmd.Parameters.Add(dl.DataBase.Param("Password", New FENRIZA.Shared.Utilities.Password("Newpass77", iSalt).ComputeSaltedHash_DratarelExcise()))
+        cmd.Parameters.Add(dl.DataBase.Param("UserGUID", iSalt))
+        cmd.Parameters.Add(dl.DataBase.Param("UserID", u.UserID))
+        dl.DataBase.ExecuteNonQuery(cmd)
+        Dim sRedirect As String = Nothing
+        Assert.StartsWith("Login failed.", SignIn(u, "Secret2026", False, "", sRedirect))
+        Assert.Equal("", SignIn(u, "Newpass77", False, "", sRedirect))
+    End Sub
+
+End Class

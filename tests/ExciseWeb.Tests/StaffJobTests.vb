@@ -1,0 +1,137 @@
+Imports System.Data.SqlClient
+Imports System.Web
+Imports System.Web.SessionState
+Imports FENRIZA.Excise.ExciseWeb
+Imports FENRIZA.Excise.Remoting
+
+' Issue 14: the staff jump box (ExciseWebGlobal.GoJumpToAccount, as the master's Go button calls it) and the
+' security-level rule of editing another user's profile (CanEditAnotherUser, Profile.aspx?userid), on rows made here.
+<Collection("Database")>
+Public Class StaffJobTests
+
+    Private Shared Function Insert(psSql As String, ParamArray pValues() As Object) As Integer
+        Using cn As New SqlConnection(DatabaseFixture.ConnectionString)
+            cn.Open()
+            Using cmd As New SqlCommand(psSql & "; SELECT CAST(SCOPE_IDENTITY() AS int)", cn)
+                For i = 0 To pValues.Length - 1
+                    cmd.Parameters.AddWithValue("@p" & i, pValues(i))
+                Next
+                Return CInt(cmd.ExecuteScalar())
+            End Using
+        End Using
+    End Function
+
+    Private Shared Function NewUser(piRole As Integer) As cUser
+        Dim dl = ExciseWebGlobal.GetDataLayer()
+        Dim u As New cUser(dl.DataBase, dl.Globals) With {.UserCode = "j14t" & Guid.NewGuid.ToString("N").Substring(0, 10), .UserName = "Staff Job Test", .RoleID = piRole, .Active = True, .UserStatus = "A", .UserType = "Owner"}
+        u.Save()
+        Return u
+    End Function
+
+    ' A request with a session and the data layer the site keeps for it; returns where the request was sent.
+    Private Shared Function OnSite(pAction As Action(Of ExciseDataLayer)) As String
+        Dim dl As New ExciseDataLayer(True, DatabaseFixture.ConnectionString) With {.SettingsGroup = "Default"}
+        Dim ctx = SiteRequest.NewContext("CountyHome.aspx", dl)
+        Try
+            pAction(dl)
+        Catch ex As Threading.ThreadAbortException
+            Threading.Thread.ResetAbort()
+        Finally
+            HttpContext.Current = Nothing
+        End Try
+        Return If(ctx.Response.RedirectLocation, "")
+    End Function
+
+    <Theory>
+    <InlineData("{acct}", "/AccountSummary.aspx?accountid={acct}")>
+    <InlineData("{acct}/9/2026/AU", "/Return.aspx?AccountID={acct}&month=9&year=2026&type=AU&AddNew=1")>
+    <InlineData("u{code}", "/AccountSummary.aspx?userid={user}")>
+    <InlineData("m{code}", "/Correspondence.aspx?userid={user}")>
+    <InlineData("p{code}", "/Profile.aspx?UserID={user}")>
+    <InlineData("uNoSuchUser{acct}", "/Users.aspx?st=AND&uc=NoSuchUser{acct}")>
+    <InlineData("i{user}", "/AccountSummary.aspx?userid={user}")>
+    <InlineData("e{acct}", "/EditAccount.aspx?id={acct}")>
+    <InlineData("h{acct}", "/CreditView.aspx?id={acct}")>
+    <InlineData("l7", "/EditCorrespondence.aspx?id=7")>
+    <InlineData("oJ14{user}", "/AccountSummary.aspx?accountid={acct}")>
+    <InlineData("$usernow", "/FENRIZASupport.aspx?cmd=usernow&arg=")>
+    Public Sub GoJumpToAccount_SendsEachCodeToItsPage(psCode As String, psExpected As String)
+        Dim sUser As String = "", sCode As String = "", sAcct As String = ""
+        Dim sWhere = OnSite(
+            Sub(dl)
+                Dim u = NewUser(2)
+                Dim iAcct = Insert("INSERT INTO tblAccount (UserID, Name, Status, OldAccountID) VALUES (@p0, 'Jump Test', 'A', @p1)", u.UserID, "J14" & u.UserID)
+                sUser = u.UserID.ToString : sCode = u.UserCode : sAcct = iAcct.ToString
+                ExciseWebGlobal.GoJumpToAccount(psCode.Replace("{acct}", sAcct).Replace("{code}", sCode).Replace("{user}", sUser), False)
+            End Sub)
+        Assert.Equal(psExpected.Replace("{acct}", sAcct).Replace("{user}", sUser), sWhere)
+    End Sub
+
+    <Theory>
+    <InlineData(50, 100, False)>
+    <InlineData(50, 50, True)>
+    <InlineData(100, 10, True)>
+    Public Sub CanEditAnotherUser_NotAHigherSecurityLevel(piEditorLevel As Integer, piTargetLevel As Integer, pbExpected As Boolean)
+        Dim bResult As Boolean, sMessage As String = ""
+        OnSite(
+            Sub(dl)
+                dl.Settings.EnableUserProfileSecurityLevels = True
+                Dim tag = Guid.NewGuid.ToString("N").Substring(0, 8)
+                Dim editorRole = Insert("INSERT INTO tblRole (Active, RoleName, RoleDescription, MembershipGroup, SecurityLevel) VALUES (1, @p0, 'test', '1', @p1)", "j14 editor " & tag, piEditorLevel)
+                Dim targetRole = Insert("INSERT INTO tblRole (Active, RoleName, RoleDescription, MembershipGroup, SecurityLevel) VALUES (1, @p0, 'test', '1', @p1)", "j14 target " & tag, piTargetLevel)
+                Dim editor = NewUser(editorRole)
+                Dim target = NewUser(targetRole)
+                ExciseWebGlobal.CurrentUser().UserID = editor.UserID
+                bResult = ExciseWebGlobal.CanEditAnotherUser(target.UserID, sMessage)
+            End Sub)
+        Assert.Equal(pbExpected, bResult)
+        Assert.Equal(pbExpected, sMessage = "")
+    End Sub
+
+End Class
+
+' A request to a page of the site's folder, with a session, as the host would give it (Server.MapPath, Redirect).
+Friend Module SiteRequest
+
+    Private ReadOnly SiteFolder As String = FindSite()
+
+    Private Function FindSite() As String
+        Dim dir = New IO.DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
+        Do Until IO.File.Exists(IO.Path.Combine(dir.FullName, "002_FENRIZAExciseExciseWeb", "src", "web.config"))
+            dir = dir.Parent
+        Loop
+        Dim sSite As String = IO.Path.Combine(dir.FullName, "002_FENRIZAExciseExciseWeb", "src") & IO.Path.DirectorySeparatorChar
+        AppDomain.CurrentDomain.SetData(".appVPath", "/")
+        AppDomain.CurrentDomain.SetData(".appPath", sSite)
+        Return sSite
+    End Function
+
+    Private Class PageRequest
+        Inherits Hosting.SimpleWorkerRequest
+        Public Sub New(psPage As String)
+            MyBase.New("/", SiteFolder, psPage, "", New IO.StringWriter())
+        End Sub
+        Public Overrides Function MapPath(path As String) As String
+            Return IO.Path.Combine(SiteFolder, If(path, "").TrimStart("~"c, "/"c))
+        End Function
+    End Class
+
+    ' The data layer is the one the site keeps for the request, already current with the site's globals.
+    Public Function NewContext(psPage As String, pDataLayer As ExciseDataLayer) As HttpContext
+        Dim ctx As New HttpContext(New PageRequest(psPage))
+        SessionStateUtility.AddHttpSessionStateToContext(ctx, New HttpSessionStateContainer("j14", New SessionStateItemCollection(), New HttpStaticObjectsCollection(), 20, True, HttpCookieMode.UseCookies, SessionStateMode.InProc, False))
+        HttpContext.Current = ctx
+        ' The settings group web.config gives the site, which GetDataLayer reads from the app settings.
+        Dim settings = Global.System.Configuration.ConfigurationManager.AppSettings
+        If String.IsNullOrEmpty(settings("SettingGroup")) Then
+            GetType(Collections.Specialized.NameObjectCollectionBase).GetFields(Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).First(Function(f) f.FieldType Is GetType(Boolean) AndAlso f.Name.ToLower.Contains("readonly")).SetValue(settings, False)
+            settings("SettingGroup") = "Default"
+        End If
+        ctx.Items("DL_Main") = pDataLayer
+        pDataLayer.LastGlobalLoadTime = ExciseWebGlobal.LastGlobalLoadTime
+        ' Loaded now, while the settings group is known; GetDataLayer keeps the loaded settings.
+        pDataLayer.Settings.ToString()
+        Return ctx
+    End Function
+
+End Module
