@@ -27,9 +27,19 @@ Public Class CloseDayJobTests
         Return day
     End Function
 
-    ' The days go again, so the close-out list and the open-day lookup never see them.
+    ' The days and their payments go again, so the close-out list, the open-day lookup and later ACH files never
+    ' see them.
     Public Sub Dispose() Implements IDisposable.Dispose
         For Each day As cAccountingDate In _days
+            For Each sql As String In {"DELETE FROM tblPaymentAllocation WHERE PaymentID IN (SELECT PaymentID FROM tblPayment WHERE AccountingDateID = @id)",
+                                       "DELETE FROM tblPayment WHERE AccountingDateID = @id",
+                                       "DELETE FROM tblPendingAllocation WHERE PendingPaymentID IN (SELECT PendingPaymentID FROM tblPendingPayment WHERE ScheduledDate = @day)",
+                                       "DELETE FROM tblPendingPayment WHERE ScheduledDate = @day"}
+                Dim cmd As Data.Common.DbCommand = _dl.DataBase.GetCommand(sql)
+                cmd.Parameters.Add(_dl.DataBase.Param("id", day.ID))
+                cmd.Parameters.Add(_dl.DataBase.Param("day", day.PrimaryDate))
+                _dl.DataBase.ExecuteNonQuery(cmd)
+            Next
             day.Delete(True)
         Next
     End Sub
