@@ -3,7 +3,5 @@
 <div><asp:Label ID="lblActiveItem" runat="server" /></div>
 <div><asp:Label ID="lblTotalItems" runat="server" /></div>
 <div><asp:Button ID="btnNext" runat="server" Text="Next" /></div>
-<table><tr><td id="tblcolAdd" runat="server"></td></tr></table>
-<div><asp:Button ID="btnAdd" runat="server" Text="Add" /></div>
-<table><tr><td id="tblcolDelete" runat="server"></td></tr></table>
-<div><asp:Button ID="btnDelete" runat="server" Text="Delete" /></div>
+<table><tr><td id="tblcolAdd" runat="server"><asp:Button ID="btnAdd" runat="server" Text="Add" /></td></tr></table>
+<table><tr><td id="tblcolDelete" runat="server"><asp:Button ID="btnDelete" runat="server" Text="Delete" /></td></tr></table>

@@ -169,7 +169,7 @@ Public Class cLicense
                 If dctDepartmentOrClassificationReturn.ContainsKey(returnYearAndClassification.Key) AndAlso dl.Settings.CountyName.ToLower.Contains("volusia") = True Then
                     Continue For
                 End If
-                dctDepartmentOrClassificationReturn.Add(returnYearAndClassification.Key, returnYearAndClassification)
+                dctDepartmentOrClassificationReturn(returnYearAndClassification.Key) = returnYearAndClassification
 
                 rdcDepartment = DataLayerHelper.GetRDCDepartmentById(rentalProperty.RDCDepartmentId)
                 Dim rdcClassification As cRDCClassification = DataLayerHelper.GetRDCClassificationByDepartmentId(rentalProperty.RDCClassificationId)

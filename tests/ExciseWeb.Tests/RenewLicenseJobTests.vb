@@ -90,17 +90,19 @@ Public Class RenewLicenseJobTests
                 AddProperty(account, _Rental, _SmallClass, 4)
                 AddProperty(account, _Rental, _MidClass, 12)
                 AddProperty(account, _Rental, _LargeClass, 30)
-                Dim iReturn = AddLicenseReturn(account, 440)
+                AddProperty(account, _Rental, _SmallClass, 2)
+                Dim iReturn = AddLicenseReturn(account, 500)
 
                 Dim lines = New cLicense().PendingLicenseByAccountidListWithFeesCurrent(ExciseWebGlobal.GetDataLayer(), account.UserID, "LF", False, True)
-                ' (50 + 10) + (150 + 10) + (30 * 7 + 10), and 20% of each as penalty two months after 2026-09-30.
-                Assert.Equal({60D, 160D, 220D}, lines.Select(Function(x) x.FeeAmount).OrderBy(Function(x) x).ToArray())
-                Assert.Equal(88D, lines.Sum(Function(x) x.Penalty))
+                ' (50 + 10) twice (two properties of one classification), (150 + 10), (30 * 7 + 10), and 20% of each as
+                ' penalty two months after 2026-09-30.
+                Assert.Equal({60D, 60D, 160D, 220D}, lines.Select(Function(x) x.FeeAmount).OrderBy(Function(x) x).ToArray())
+                Assert.Equal(100D, lines.Sum(Function(x) x.Penalty))
 
                 Dim iPayment = cLicense.MakeLicensePayment(New CreditCardAdditionalInfo With {.HowToMakePayment = "CASH", .sbReceiptComment = New Text.StringBuilder()}, account.AccountID, lines)
-                Assert.Equal(528D, CDec(Scalar("SELECT PaymentAmount FROM tblPayment WHERE PaymentID = @p0", iPayment)))
+                Assert.Equal(600D, CDec(Scalar("SELECT PaymentAmount FROM tblPayment WHERE PaymentID = @p0", iPayment)))
                 Assert.Equal("P", CStr(Scalar("SELECT Status FROM tblReturn WHERE ReturnID = @p0", iReturn)))
-                Assert.Equal(528D, CDec(Scalar("SELECT TotalPaid FROM tblReturn WHERE ReturnID = @p0", iReturn)))
+                Assert.Equal(600D, CDec(Scalar("SELECT TotalPaid FROM tblReturn WHERE ReturnID = @p0", iReturn)))
             End Sub)
     End Sub
 

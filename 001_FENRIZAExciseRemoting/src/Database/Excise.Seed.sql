@@ -1101,3 +1101,18 @@ GO
 INSERT INTO [tblQueryField] ([QueryID], [FieldName], [FieldQuestion], [FieldType], [Required], [WildCardSearch])
 SELECT [QueryID], 's1', 'Page', 'String', 0, 0 FROM [tblQuery] WHERE [QueryKey] = 'editreq'
 GO
+-- issue 13: licence and certificate reports
+-- ShowCR.aspx?adlPrintLicense=<PrintLicenseReportAndQueryName>&UserId=n and ShowCR.aspx?adlCertificate=<TaxPayerCertificateReport>&userIdForReport=n
+-- find the query by QueryKey, pass UserID and load cr/<QueryKey>.rpt (the report stand-in exports the rows). The licence lists
+-- the user's accounts with their licence lines and the LF return of that licence year; the certificate the user's accounts.
+INSERT INTO [tblQuery] ([QueryKey], [Description], [QueryType], [MembershipGroup], [QueryText], [QueryGroup], [QueryGroupOrder], [QueryLayout], [ColumnControl])
+VALUES ('LicenseOnDemand', 'Business tax licence', 'Report', '1', 'SELECT a.AccountID, a.Name AS AccountName, a.Status AS AccountStatus, a.BtExemptionId, u.UserName, u.Address1, u.City, u.State, u.Zip, d.LicenseNumber, rp.RentalPropertyName, rp.RentalPropertyAddress1, d.DepartmentOrClassificationDescription AS Classification, d.NumberOfUnits, d.FeeAmount, d.Penalty, d.[Year] AS LicenseYear, d.LicenseBeginDate, r.TotalDue, r.TotalPaid FROM tblAccount a WITH(NOLOCK) INNER JOIN tblUser u WITH(NOLOCK) ON u.UserID = a.UserID LEFT JOIN tblLicenseStatusDetail d WITH(NOLOCK) ON d.Accountid = a.AccountID LEFT JOIN tblRentalProperty rp WITH(NOLOCK) ON rp.RentalPropertyID = d.RentalPropertyId LEFT JOIN tblReturn r WITH(NOLOCK) ON r.AccountID = a.AccountID AND r.ReturnType = ''LF'' AND r.ReturnYear = d.[Year] WHERE a.UserID = @UserID ORDER BY a.AccountID, d.LicenseNumber', '', 9999, '', '')
+GO
+INSERT INTO [tblQuery] ([QueryKey], [Description], [QueryType], [MembershipGroup], [QueryText], [QueryGroup], [QueryGroupOrder], [QueryLayout], [ColumnControl])
+VALUES ('TaxPayerCertificate', 'Tax payer certificate', 'Report', '1', 'SELECT u.UserID, u.UserName, u.Address1, u.City, u.State, u.Zip, a.AccountID, a.Name AS AccountName, a.Status AS AccountStatus, a.FirstReturnDate, c.DatePrinted FROM tblUser u WITH(NOLOCK) INNER JOIN tblAccount a WITH(NOLOCK) ON a.UserID = u.UserID LEFT JOIN tblTaxPayerCertificate c WITH(NOLOCK) ON c.UserID = u.UserID WHERE u.UserID = @UserID ORDER BY a.AccountID', '', 9999, '', '')
+GO
+INSERT INTO [tblQueryField] ([QueryID], [FieldName], [FieldQuestion], [FieldType], [Required], [WebAppControl], [WinAppControl], [FieldDefault], [WildCardSearch])
+SELECT q.QueryID, 'UserID', 'User', 'int', 1, '', '', '', 0 FROM tblQuery q WHERE q.QueryKey IN ('LicenseOnDemand', 'TaxPayerCertificate')
+GO
+UPDATE [tblSetting] SET [SettingValue] = 'TaxPayerCertificate' WHERE [SettingKey] = 'TaxPayerCertificateReport'
+GO
