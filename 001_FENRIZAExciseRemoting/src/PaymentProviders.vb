@@ -1403,7 +1403,7 @@ Public Class PaymentProviders
             Return Split("False|Transaction Type " & CInt(Me.UserPaymentMethod) & " not supported.||||", "|")
         End If
     End Function
-    Public Function ProcessManateeRTL(bolTestRequest As Boolean, decAmount As Decimal) As String()
+    Public Function ProcessManateeRTL(bolTestRequest As Boolean, decAmount As Decimal, Optional paymentOption As String = "", Optional uniquePaymentId As String = "") As String()
 
         Dim sPayment As New FENRIZA.[Shared].WelteZa.ManateeRTL
         Dim bolReturnValue As Boolean =
@@ -1416,6 +1416,7 @@ Public Class PaymentProviders
         If Settings.PaymentWebserviceURL.Trim = "" Then
             Throw New ApplicationException("No setting for PaymentWebserviceURL is database, cannot use payment")
         End If
+        sPayment.WSUrl = Settings.PaymentWebserviceURL
 
         If bolTestRequest Then
             Return Split("True|The *test* transaction was successful|" &

@@ -1018,11 +1018,11 @@ Partial Public Class AdminPaymentMobile
                 ElseIf UserPaymentOptions1.UserPaymentMethod = PaymentProviders.UserPaymentMethods.CreditCard Then
                     'This code Handles Credit Cards Submission
 
-                    Dim payMethod As System.Reflection.MethodInfo = pp.GetECheckMethod
+                    Dim payMethod As System.Reflection.MethodInfo = pp.GetCreditCardMethod
 
                     If Not payMethod Is Nothing Then
                         Try
-                            payMethod.Invoke(UserPaymentOptions1, payArgs)
+                            transactResults = CType(payMethod.Invoke(pp, payArgs), String())
                         Catch ex As Exception
                             sError = "Communication with payment provider failed.  " & ex.Message
                             cPaySimpleLog.PSException(sError)

@@ -387,7 +387,7 @@ Partial Public Class UserPaymentOptionsMobile
         If Not radAddNewAccount.Checked Then
             If ddlAccounts.SelectedValue <> "" AndAlso ddlAccounts.SelectedIndex > 0 Then
                 If _Selectedaccount Is Nothing Then _Selectedaccount = New cAccountInfo(DataLayer.DataBase, Globals)
-                _Selectedaccount.Load(ddlAccounts.SelectedValue)
+                _Selectedaccount.Load(CInt(ddlAccounts.SelectedValue))
                 Dim bOwnedAccount As Boolean
                 If Not IsEmployee() AndAlso CurrentUser.IsSubUser Then
                     bOwnedAccount = (_Selectedaccount.UserID = CurrentUser.ParentId)
