@@ -44,22 +44,6 @@ Public Class CloseDayJobTests
         Next
     End Sub
 
-    Private Function NewAccount() As cAccount
-        Dim u As New cUser(_dl.DataBase, _dl.Globals)
-        u.UserCode = "j15" & Guid.NewGuid().ToString("N").Substring(0, 8)
-        u.UserName = "Close Day Test"
-        u.UserType = "Owner"
-        u.Save()
-        Dim a As cAccount = _dl.CF.NewcAccount()
-        a.Name = "Close day test " & u.UserCode
-        a.UserID = u.UserID
-        a.OwnerUserID = u.UserID
-        a.Status = "A"
-        a.PaymentFrequency = "M"
-        a.Save()
-        Return a
-    End Function
-
     Private Function NewBankAccount(userID As Integer, type As String, routing As String, number As String) As cAccountInfo
         Dim ai As New cAccountInfo(_dl.DataBase, _dl.Globals)
         ai.UserID = userID
@@ -93,7 +77,7 @@ Public Class CloseDayJobTests
     <Fact>
     Public Sub CloseDay_PendingAchBecomesPaymentAndAchFileTotalsAreRight()
         Dim day As cAccountingDate = NewDay()
-        Dim acct As cAccount = NewAccount()
+        Dim acct As cAccount = NewAccount(_dl, "j15")
         Dim checking = NewBankAccount(acct.UserID, "CHECKING", "111000025", "123456789")
         Dim savings = NewBankAccount(acct.UserID, "SAVINGS", "021000021", "987654321012")
         Dim r As cReturn = acct.CreateNewReturn(2026, 1, "R")

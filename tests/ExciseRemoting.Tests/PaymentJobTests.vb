@@ -24,28 +24,11 @@ Public Class PaymentJobTests
         Return r
     End Function
 
-    ' A taxpayer of the test's own, so the seeded taxpayer's pages stay as they are.
-    Private Function NewAccount() As cAccount
-        Dim u As New cUser(_dl.DataBase, _dl.Globals)
-        u.UserCode = "paytest" & Guid.NewGuid().ToString("N").Substring(0, 8)
-        u.UserName = "Payment Test"
-        u.UserType = "Owner"
-        u.Save()
-        Dim a As cAccount = _dl.CF.NewcAccount()
-        a.Name = "Payment test " & u.UserCode
-        a.UserID = u.UserID
-        a.OwnerUserID = u.UserID
-        a.Status = "A"
-        a.PaymentFrequency = "M"
-        a.Save()
-        Return a
-    End Function
-
     ' Job 21 as AdminPayment posts a check: each return gets what was entered for it, the return is paid off, and
     ' the amount past its balance stays on the return as overpaid.
     <Fact>
     Public Sub CheckPayment_PaysReturnsAndLeavesOverageAsOverpaid()
-        Dim acct = NewAccount()
+        Dim acct = NewAccount(_dl, "paytest")
         Dim first = NewReturn(acct, 1, 1000D)
         Dim second = NewReturn(acct, 2, 2000D)
         Dim due1 = first.Balance, due2 = second.Balance
@@ -76,7 +59,7 @@ Public Class PaymentJobTests
     <InlineData(False, "VOID")>
     <InlineData(True, "NSF")>
     Public Sub Reversal_MarksPaymentAndRestoresBalance(nsf As Boolean, status As String)
-        Dim acct = NewAccount()
+        Dim acct = NewAccount(_dl, "paytest")
         Dim ret = NewReturn(acct, 3, 1500D)
         Dim due = ret.Balance
         Dim p As cPayment = _dl.CF.NewcPayment()
@@ -103,7 +86,7 @@ Public Class PaymentJobTests
     ' Job 12 (PendingPaymentDetails, the close of day): a scheduled payment read back brings its allocations.
     <Fact>
     Public Sub PendingPayment_LoadsItsAllocations()
-        Dim acct = NewAccount()
+        Dim acct = NewAccount(_dl, "paytest")
         Dim ret = NewReturn(acct, 4, 500D)
         Dim pp As New cPendingPayment(_dl.DataBase, _dl.Globals)
         pp.PaymentType = "ECHECK"
