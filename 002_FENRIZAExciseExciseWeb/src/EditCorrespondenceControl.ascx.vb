@@ -530,7 +530,7 @@ Partial Class EditCorrespondenceControl
         Me.hlPrint.NavigateUrl = "~/ShowCorrespondence.aspx?cor=" & psCorrespondence.ID
         Me.hlLabelPrint.NavigateUrl = "~/ShowLabels.aspx?cor=" & psCorrespondence.ID
 
-        Me.hlViewWord.NavigateUrl = "~/ShowCorrespondence.aspx?cor=" & psCorrespondence.ID & "&format=msword"
+        Me.hlViewWord.NavigateUrl = "~/ShowCorrespondence.aspx?cor=" & psCorrespondence.ID & "&format=btnmsword"
         Me.hlViewHTML.NavigateUrl = "~/ShowCorrespondence.aspx?cor=" & psCorrespondence.ID & "&format=html"
         Session("cor") = psCorrespondence.ID
         If psCorrespondence.SendMethods.ToLower.Contains("email") Then Me.chkEmail.Checked = True

@@ -210,4 +210,28 @@ Public Class RunJobTests
         If def IsNot Nothing Then def.Delete(True)
     End Sub
 
+    ' The seeded Return Reminders job (template RETURNREMINDER, cr/ReturnReminder.rpt): a letter for an account with
+    ' an unsubmitted return past its due date (October 2026, due 2026-11-20), none once that return is filed.
+    <Theory>
+    <InlineData("U", 1)>
+    <InlineData("E", 0)>
+    Public Sub ReturnReminders_LetterForAnAccountWithAReturnDue(source As String, letters As Integer)
+        Dim account = TestTaxpayers.NewAccount(_dl, "j25")
+        Dim r As cReturn = account.Returns.CreateNew
+        r.AccountID = account.AccountID : r.ReturnType = "R" : r.ReturnSource = source : r.Status = "A"
+        r.ReturnYear = 2026 : r.ReturnMonth = 10
+        r.Save()
+        Dim dir = New IO.DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
+        Do Until IO.Directory.Exists(IO.Path.Combine(dir.FullName, "002_FENRIZAExciseExciseWeb"))
+            dir = dir.Parent
+        Loop
+        _dl.Globals.BaseReportPath = IO.Path.Combine(dir.FullName, "002_FENRIZAExciseExciseWeb", "src", "cr") & "/"
+        Dim template As New cLetterTemplate(_dl.DataBase, _dl.Globals)
+        template.LoadByTemplateKey("RETURNREMINDER")
+
+        template.GenerateSplitByAccountNotices(New FENRIZALib.FieldsCollection, Now, account.AccountID)
+        Dim made = _dl.DataBase.ExecuteScalar("SELECT COUNT(*) FROM tblCorrespondence WHERE TemplateKey = 'RETURNREMINDER' AND AccountID = " & account.AccountID)
+        Assert.Equal(letters, CInt(made))
+    End Sub
+
 End Class

@@ -54,7 +54,7 @@ Public Class RenewLicenseJobTests
 
     Private Shared Function NewAccount(piExemption As Integer) As cAccount
         Dim dl = ExciseWebGlobal.GetDataLayer()
-        Dim u As New cUser(dl.DataBase, dl.Globals) With {.UserCode = "j13t" & Guid.NewGuid.ToString("N").Substring(0, 10), .UserName = "Licence Test", .RoleID = 2, .Active = True, .UserStatus = "A", .UserType = "Owner"}
+        Dim u As New cUser(dl.DataBase, dl.Globals) With {.UserCode = "j13t" & Guid.NewGuid.ToString("N").Substring(0, 10), .UserName = "Licence Test", .RoleID = 3, .Active = True, .UserStatus = "A", .UserType = "Owner"}
         u.Save()
         Dim iAccount = Insert("INSERT INTO tblAccount (UserID, Name, Status, BtExemptionId) VALUES (@p0, 'Licence Test', 'A', @p1)", u.UserID, piExemption)
         Return DataLayerHelper.GetAccount(iAccount)
@@ -103,6 +103,25 @@ Public Class RenewLicenseJobTests
                 Assert.Equal(600D, CDec(Scalar("SELECT PaymentAmount FROM tblPayment WHERE PaymentID = @p0", iPayment)))
                 Assert.Equal("P", CStr(Scalar("SELECT Status FROM tblReturn WHERE ReturnID = @p0", iReturn)))
                 Assert.Equal(600D, CDec(Scalar("SELECT TotalPaid FROM tblReturn WHERE ReturnID = @p0", iReturn)))
+            End Sub)
+    End Sub
+
+    ' RenewLicense.aspx's lines on the seeded licence setup (fee type LF, department RENT, classification APT and its
+    ' tiers): 4 units are 50 and 8 units 90, each with the base fee of 10, named by the LF fee type.
+    <Fact>
+    Public Sub RenewLicense_SeededSetup_LinesFromItsTiers()
+        WithSite(
+            Sub()
+                Dim iDepartment = CInt(Scalar("SELECT RDCDepartmentId FROM tblRDCDepartment WHERE Code = @p0", "RENT"))
+                Dim iClass = CInt(Scalar("SELECT RDCClassificationId FROM tblRDCClassification WHERE Code = @p0", "APT"))
+                Dim account = NewAccount(0)
+                AddProperty(account, iDepartment, iClass, 4)
+                AddProperty(account, iDepartment, iClass, 8)
+                AddLicenseReturn(account, 50)
+
+                Dim lines = New RenewLicense().GetCandidatesForNewLicense(account.UserID, ExciseWebGlobal.GetDataLayer(), "LF", True, 0)
+                Assert.Equal({60D, 100D}, lines.Select(Function(x) x.FeeAmount).OrderBy(Function(x) x).ToArray())
+                Assert.All(lines, Sub(x) Assert.Equal("Business tax licence fee", x.FeeDescription))
             End Sub)
     End Sub
 

@@ -15,7 +15,7 @@ Public Class SignInJobTests
         u.UserName = "Sign In Test"
         u.EMailAddress = u.UserCode & "@example.org"
         u.UserType = psType
-        u.RoleID = 2
+        u.RoleID = 3
         u.Active = True
         u.UserStatus = "A"
         If pbHashed Then
@@ -109,6 +109,38 @@ Public Class SignInJobTests
         Assert.Contains(page, sRedirect)
         Assert.Equal(0, CInt(Scalar("SELECT ISNULL(LoginCount, 0) FROM tblUser WHERE UserID = @UserID", u)))
     End Sub
+
+    ' BTRLogin's search, as an anonymous visitor runs it: the seeded taxpayer (role 3, the role the page's query keeps)
+    ' is found by owner name and by business name; an unknown owner lists nothing.
+    <Theory>
+    <InlineData("owner", "Test Tax", True)>
+    <InlineData("business", "Test Taxpayer Rentals", True)>
+    <InlineData("owner", "Nobody Known", False)>
+    Public Sub BtrSearch_FindsTheSeededTaxpayersAccount(field As String, value As String, found As Boolean)
+        Dim dl As New ExciseDataLayer(True, DatabaseFixture.ConnectionString) With {.SettingsGroup = "Default"}
+        Global.ExciseWeb.Tests.SiteRequest.NewContext("BTRLogin.aspx", dl)
+        Try
+            Dim names = New BtrSearchPage().Search(field, value)
+            Assert.Equal(found, names.Contains("Test Taxpayer Rentals"))
+            If Not found Then Assert.Empty(names)
+        Finally
+            HttpContext.Current = Nothing
+        End Try
+    End Sub
+
+    Private Class BtrSearchPage
+        Inherits BTRLogin
+        Public Function Search(field As String, value As String) As List(Of String)
+            txtAccountNumberFilter = New UI.WebControls.TextBox
+            txtBusinessAddressFilter = New UI.WebControls.TextBox
+            txtOwnerNameFilter = New UI.WebControls.TextBox With {.Text = If(field = "owner", value, "")}
+            txtBusinessNameFilter = New UI.WebControls.TextBox With {.Text = If(field = "business", value, "")}
+            Repeater1 = New UI.WebControls.Repeater
+            searchResultsSection = New UI.HtmlControls.HtmlGenericControl
+            GetUserIdSearchSQL()
+            Return CType(Repeater1.DataSource, IEnumerable(Of LoginResult)).Select(Function(x) x.AccountName).ToList()
+        End Function
+    End Class
 
     ' BTRLogin signs in with the stored hash (no password typed); staff need no EULA.
     <Theory>

@@ -59,7 +59,7 @@ Public Class StaffJobTests
         Dim sUser As String = "", sCode As String = "", sAcct As String = ""
         Dim sWhere = OnSite(
             Sub(dl)
-                Dim u = NewUser(2)
+                Dim u = NewUser(3)
                 Dim iAcct = Insert("INSERT INTO tblAccount (UserID, Name, Status, OldAccountID) VALUES (@p0, 'Jump Test', 'A', @p1)", u.UserID, "J14" & u.UserID)
                 sUser = u.UserID.ToString : sCode = u.UserCode : sAcct = iAcct.ToString
                 ExciseWebGlobal.GoJumpToAccount(psCode.Replace("{acct}", sAcct).Replace("{code}", sCode).Replace("{user}", sUser), False)

@@ -504,13 +504,14 @@ INSERT INTO [tblMembership] ([Active], [MembershipName], [MembershipDescription]
 GO
 INSERT INTO [tblMembership] ([Active], [MembershipName], [MembershipDescription]) VALUES (1, 'Taxpayers', 'Taxpayers and management companies')
 GO
--- Role 1 is the administrator role (EditRoles.aspx.vb skips it; settings DefaultEmployeeRole/DefaultTaxpayerRole/NewAccountRole name the others).
+-- Role 1 is the administrator role (EditRoles.aspx.vb skips it) and role 3 the taxpayers' (BTRLogin.aspx.vb keeps u.roleid = 3);
+-- settings DefaultEmployeeRole/DefaultTaxpayerRole/NewAccountRole name them.
 -- The Anonymous role gives the rights of visitors who are not logged in (ExciseWebGlobal.vb:372).
 INSERT INTO [tblRole] ([Active], [RoleName], [RoleDescription], [MembershipGroup], [SecurityLevel]) VALUES (1, 'Administrator', 'Administrators have every right', '1', 100)
 GO
-INSERT INTO [tblRole] ([Active], [RoleName], [RoleDescription], [MembershipGroup], [SecurityLevel]) VALUES (1, 'Taxpayer', 'Taxpayers and management companies', '4', 10)
-GO
 INSERT INTO [tblRole] ([Active], [RoleName], [RoleDescription], [MembershipGroup], [SecurityLevel]) VALUES (1, 'Anonymous', 'Visitors who are not logged in', '', 0)
+GO
+INSERT INTO [tblRole] ([Active], [RoleName], [RoleDescription], [MembershipGroup], [SecurityLevel]) VALUES (1, 'Taxpayer', 'Taxpayers and management companies', '4', 10)
 GO
 -- Every right name the code checks (CanAccess / OnlyCanAccess / CanView / HasRights, EditAccount_<account status>, RightsCustom.vb, the ladder).
 INSERT INTO [tblRight] ([RightDescription], [RightType], [RightName], [RightCategory]) VALUES ('Add Account', 'Boolean', 'AddAccount', 'Main')
@@ -1014,9 +1015,11 @@ UPDATE [tblSetting] SET [SettingValue] = 'A convenience fee of 2.5% of the payme
 GO
 -- issue 16: letter templates for SendLetter (HTML templates filled from the fields of
 -- cGlobal.GetStandardCorrespondenceFieldCollection: %%tblUser_...%%, settings, %%CurrentDate%%), correspondence
--- switched on, and the labels report (cr/Labels.rpt) for ShowLabels.
+-- switched on, and the labels report (cr/Labels.rpt) for ShowLabels. The Return Reminders batch job (RunJobs) makes a letter
+-- per account its QuerySQL lists, keyed by AccountID (cLetterTemplate.GenerateSplitByAccountNotices): accounts with an
+-- unsubmitted regular return past its due date; the report stand-in (cr/ReturnReminder.rpt) writes their rows.
 INSERT INTO [tblLetterTemplate] ([TemplateKey], [TemplateDescription], [TemplateHTML], [ReportFileName], [Subject], [HeaderImageUrl], [QuerySQL], [QueryFields], [SendMethods], [AutoSendDelay], [MembershipGroup], [AttachedForms], [ReportFileNameRTF], [EmailRtfAsPdf], [ReportFileNameRTFGreetingsFile], [HtmlVersion])
-VALUES ('RETURNREMINDER', 'Return reminder', '<html><body><p>%%CurrentDate%%</p><p>Dear %%tblUser_UserName%%,</p><p>Our records show that a tourist development tax return for your account is due. Please file it by the 20th of the month.</p><p>%%tblSetting_CountyName%%</p></body></html>', '', 'Your tax return is due', 'letterheader.png', '', '', 'EMAIL,PRINT', -1, '1', '', '', 0, '', '0')
+VALUES ('RETURNREMINDER', 'Return reminder', '<html><body><p>%%CurrentDate%%</p><p>Dear %%tblUser_UserName%%,</p><p>Our records show that a tourist development tax return for your account is due. Please file it by the 20th of the month.</p><p>%%tblSetting_CountyName%%</p></body></html>', 'ReturnReminder', 'Your tax return is due', 'letterheader.png', 'SELECT a.AccountID, a.Name AS AccountName, u.UserName, u.Address1, u.City, u.State, u.Zip, r.ReturnYear, r.ReturnMonth, p.DueDate FROM tblAccount a WITH(NOLOCK) INNER JOIN tblUser u WITH(NOLOCK) ON u.UserID = a.UserID INNER JOIN tblReturn r WITH(NOLOCK) ON r.AccountID = a.AccountID INNER JOIN tblPeriodRate p WITH(NOLOCK) ON p.ReturnYear = r.ReturnYear AND p.ReturnMonth = r.ReturnMonth WHERE a.Status = ''A'' AND r.ReturnType = ''R'' AND r.ReturnSource = ''U'' AND r.Status IN (''A'', ''B'') AND p.DueDate <= @EndDate %userlimit% %accountlimit% ORDER BY a.AccountID, r.ReturnYear, r.ReturnMonth', '', 'EMAIL,PRINT', -1, '1', '', '', 0, '', '0')
 GO
 INSERT INTO [tblLetterTemplate] ([TemplateKey], [TemplateDescription], [TemplateHTML], [ReportFileName], [Subject], [HeaderImageUrl], [QuerySQL], [QueryFields], [SendMethods], [AutoSendDelay], [MembershipGroup], [AttachedForms], [ReportFileNameRTF], [EmailRtfAsPdf], [ReportFileNameRTFGreetingsFile], [HtmlVersion])
 VALUES ('WELCOME', 'Welcome letter', '<html><body><p>%%CurrentDate%%</p><p>Dear %%tblUser_UserName%%,</p><p>Welcome. Your account is registered; returns are filed monthly online.</p><p>%%tblUser_FullAddress%%</p></body></html>', '', 'Welcome', 'letterheader.png', '', '', 'EMAIL', -1, '1', '', '', 0, '', '0')
@@ -1115,4 +1118,23 @@ INSERT INTO [tblQueryField] ([QueryID], [FieldName], [FieldQuestion], [FieldType
 SELECT q.QueryID, 'UserID', 'User', 'int', 1, '', '', '', 0 FROM tblQuery q WHERE q.QueryKey IN ('LicenseOnDemand', 'TaxPayerCertificate')
 GO
 UPDATE [tblSetting] SET [SettingValue] = 'TaxPayerCertificate' WHERE [SettingKey] = 'TaxPayerCertificateReport'
+GO
+-- issue 20: the plainest licence setup cLicense reads: fee type LF (GetFeeTypedescription looks the code up; ProgramControl
+-- LICENSEFEE makes it the licence fee line) and one rental department priced by the tiers of its classification
+-- (tblRDCDepartmentTierFee.Code = classification code): base fee 10, plus 50 up to 4 units, 90 up to 10, 150 up to 50.
+-- Return type LF lets staff create a licence-year return on AddReturn (ReturnPicker lists tblReturnType).
+INSERT INTO [tblReturnType] ([ReturnTypeKey], [Description], [CanAmend], [PublicView]) VALUES ('LF', 'Business tax licence', 0, 1)
+GO
+INSERT INTO [tblFeeType] ([FeeTypeCode], [FeeTypeDescription], [DefaultFeeAmount], [ProgramControl]) VALUES ('LF', 'Business tax licence fee', 0, 'LICENSEFEE')
+GO
+INSERT INTO [tblRDCDepartment] ([Code], [Description], [Active], [FeeAmount], [RatePerUnit], [RateType], [BaseFee]) VALUES ('RENT', 'Rental housing', 1, 0, 0, 'Tiered Flat', 10)
+GO
+INSERT INTO [tblRDCClassification] ([RDCDepartmentId], [Code], [Description], [Acitve], [OverrideDepartmentFeeActive], [OverrideFlatRate], [OverrideRatePerUnit], [OverrideRateType], [OverrideBaseFee])
+SELECT [RDCDepartmentId], 'APT', 'Apartments', 1, 0, 0, 0, '', 0 FROM [tblRDCDepartment] WHERE [Code] = 'RENT'
+GO
+INSERT INTO [tblRDCDepartmentTierFee] ([Code], [Description], [Active], [NumberOfUnits], [FeeAmount]) VALUES ('APT', 'Up to 4 units', 1, 4, 50)
+GO
+INSERT INTO [tblRDCDepartmentTierFee] ([Code], [Description], [Active], [NumberOfUnits], [FeeAmount]) VALUES ('APT', 'Up to 10 units', 1, 10, 90)
+GO
+INSERT INTO [tblRDCDepartmentTierFee] ([Code], [Description], [Active], [NumberOfUnits], [FeeAmount]) VALUES ('APT', 'Up to 50 units', 1, 50, 150)
 GO
