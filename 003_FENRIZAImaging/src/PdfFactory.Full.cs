@@ -14,7 +14,7 @@ namespace FENRIZA.Imaging
         {
             using (ImageXView view = new ImageXView())
             {
-                view.Image = ImageX.FromFile(this.ImageXpress, fileName, 0);
+                view.Image = ImageX.FromFile(this.ImageXpress, fileName, 1);
                 ProcessImagePage(view);
                 view.Image.Dispose();
             }
@@ -29,7 +29,7 @@ namespace FENRIZA.Imaging
         {
             using (ImageXView view = new ImageXView())
             {
-                view.Image = ImageX.FromStream(this.ImageXpress, stream, 0);
+                view.Image = ImageX.FromStream(this.ImageXpress, stream, 1);
                 ProcessImagePage(view);
                 view.Image.Dispose();
             }

@@ -239,8 +239,8 @@ namespace FENRIZA.Imaging
         {
             ImageXView view = null;
 
-            // Page indexes are zero-based here, 0 to numOfPages - 1.
-            for (int i = 0; i < numOfPages; i++)
+            // Page indexes are one-based here, 1 to numOfPages.
+            for (int i = 1; i <= numOfPages; i++)
             {
                 view = new ImageXView();
                 view.Image = ImageX.FromFile(this.ImageXpress, fileName, i);
@@ -267,7 +267,7 @@ namespace FENRIZA.Imaging
         private void PerformImageConversionPaged(Stream stream, int numOfPages)
         {
             ImageXView view = null;
-            for (int i = 0; i < numOfPages; i++)
+            for (int i = 1; i <= numOfPages; i++)
             {
                 view = new ImageXView();
                 // The same stream is reread for every page index, so it must remain open and

@@ -45,17 +45,17 @@ namespace Accusoft.ImagXpressSdk
             using (var image = Image.FromFile(fileName)) return PageCount(image);
         }
 
-        /// <summary>Loads one page; pageIndex counts from 0, as the callers loop.</summary>
-        public static ImageX FromFile(ImagXpress imagXpress, string fileName, int pageIndex)
+        /// <summary>Loads one page; pageNumber counts from 1.</summary>
+        public static ImageX FromFile(ImagXpress imagXpress, string fileName, int pageNumber)
         {
-            using (var image = Image.FromFile(fileName)) return FromPage(image, pageIndex);
+            using (var image = Image.FromFile(fileName)) return FromPage(image, pageNumber);
         }
 
-        /// <summary>Loads one page from the start of the stream; pageIndex counts from 0, as the callers loop.</summary>
-        public static ImageX FromStream(ImagXpress imagXpress, Stream stream, int pageIndex)
+        /// <summary>Loads one page from the start of the stream; pageNumber counts from 1.</summary>
+        public static ImageX FromStream(ImagXpress imagXpress, Stream stream, int pageNumber)
         {
             if (stream.CanSeek) stream.Position = 0;
-            using (var image = Image.FromStream(stream)) return FromPage(image, pageIndex);
+            using (var image = Image.FromStream(stream)) return FromPage(image, pageNumber);
         }
 
         private static int PageCount(Image image)
@@ -67,11 +67,11 @@ namespace Accusoft.ImagXpressSdk
             return 1;
         }
 
-        private static ImageX FromPage(Image image, int pageIndex)
+        private static ImageX FromPage(Image image, int pageNumber)
         {
             int pages = PageCount(image);
-            if (pageIndex < 0 || pageIndex >= pages) throw new ArgumentOutOfRangeException("pageIndex", "The image has " + pages + " page(s)");
-            if (pages > 1) image.SelectActiveFrame(FrameDimension.Page, pageIndex);
+            if (pageNumber < 1 || pageNumber > pages) throw new ArgumentOutOfRangeException("pageNumber", "The image has " + pages + " page(s)");
+            if (pages > 1) image.SelectActiveFrame(FrameDimension.Page, pageNumber - 1);
             var copy = new Bitmap(image);
             copy.SetResolution(image.HorizontalResolution, image.VerticalResolution);
             return new ImageX(copy);
