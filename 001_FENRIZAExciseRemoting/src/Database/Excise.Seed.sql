@@ -4,7 +4,7 @@
 -- Newest step of the upgrade ladder (AdminDefault.aspx.vb VersionTo9181); AppName is checked by ExciseDatalayer.SetDatabase.
 INSERT INTO [tblVersion] ([DBversion], [AppName], [VersionString]) VALUES (9181, 'excise', '9181')
 GO
--- Every key cSettings.2.vb registers (CheckForFields), in group Default (web.config appSetting SettingGroup).
+-- Every key cSettings.Defaults.vb registers (CheckForFields), in group Default (web.config appSetting SettingGroup).
 INSERT INTO [tblSetting] ([SettingGroup], [SettingCategory], [SettingKey], [SettingDescription], [SettingValue], [DefaultValue], [SettingDataType]) VALUES ('Default', 'System.Internal', 'AccountingDateID', 'Active Accounting Date ID', '0', '0', 'Int32')
 GO
 INSERT INTO [tblSetting] ([SettingGroup], [SettingCategory], [SettingKey], [SettingDescription], [SettingValue], [DefaultValue], [SettingDataType]) VALUES ('Default', 'Payments', 'ACHAllow', 'Turns on/off the ability to use ACH payments', 'false', 'false', 'Boolean')
