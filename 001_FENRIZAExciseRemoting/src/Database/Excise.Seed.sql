@@ -998,7 +998,7 @@ GO
 INSERT INTO [tblRentalProperty] ([AccountID], [RentalPropertyName], [Status], [OwnerUserID], [RentalPropertyAddress1], [RentalPropertyCity], [RentalPropertyState], [RentalPropertyZip], [BusinessType], [OwnerName], [NumberUnits], [FirstRentalDateActivity])
 SELECT a.AccountID, 'Beach House', 'A', a.UserID, '100 Beach Road', 'Example City', 'FL', '32001', 'HOUSE', 'Test Taxpayer', 1, '2025-01-01T00:00:00' FROM tblAccount a INNER JOIN tblUser u ON u.UserID = a.UserID WHERE u.UserCode = 'taxpayer'
 GO
--- issue 12: online payments go through a provider whose stand-in runs here (stubs/PaymentServers, PaymentExpress XML API):
+-- Online payments go through a provider whose stand-in runs here (stubs/PaymentServers, PaymentExpress XML API):
 -- card and e-check allowed, live requests (not the test-mode shortcut), and a 2.5% card convenience fee, the fee the
 -- stand-in charges for cards.
 UPDATE [tblSetting] SET [SettingValue] = 'true' WHERE [SettingKey] IN ('CreditPaymentAllowed', 'CheckPaymentAllowed')
@@ -1013,7 +1013,7 @@ UPDATE [tblSetting] SET [SettingValue] = '2.5' WHERE [SettingKey] = 'CreditCardC
 GO
 UPDATE [tblSetting] SET [SettingValue] = 'A convenience fee of 2.5% of the payment is charged by the card payment vendor.' WHERE [SettingKey] = 'CreditCardConvenienceNotice'
 GO
--- issue 16: letter templates for SendLetter (HTML templates filled from the fields of
+-- Letter templates for SendLetter (HTML templates filled from the fields of
 -- cGlobal.GetStandardCorrespondenceFieldCollection: %%tblUser_...%%, settings, %%CurrentDate%%), correspondence
 -- switched on, and the labels report (cr/Labels.rpt) for ShowLabels. The Return Reminders batch job (RunJobs) makes a letter
 -- per account its QuerySQL lists, keyed by AccountID (cLetterTemplate.GenerateSplitByAccountNotices): accounts with an
@@ -1028,7 +1028,7 @@ UPDATE [tblSetting] SET [SettingValue] = 'true' WHERE [SettingKey] = 'EnableCorr
 GO
 UPDATE [tblSetting] SET [SettingValue] = 'Labels' WHERE [SettingKey] = 'LabelReportFile'
 GO
--- issue 15: the query close of day builds the ACH file from (cAccountingDate.ProcessACH: key ProcessACH, type DoNOTChange;
+-- The query close of day builds the ACH file from (cAccountingDate.ProcessACH: key ProcessACH, type DoNOTChange;
 -- @AccountInfoKey and @DateOfPayments-1/+1 are spliced in as quoted text), the close-out report group (ShowReportGroup
 -- g=Closeout: StartDate and EndDate are the day), reports for Reports.aspx filtered by membership group (1 =
 -- administrators, 2 = staff), a list for List.aspx, and the batch jobs of RunJobs.aspx (CodeRule = a cBatchLog method).
@@ -1068,7 +1068,7 @@ GO
 INSERT INTO [tblBatchJobDef] ([Name], [CodeRule], [Description], [SpecialScheduleRule], [DayOfMonth], [Month], [DayOfWeek], [Hour], [Minute], [Enabled], [CommandText], [MembershipGroup])
 VALUES ('Update Account Status', 'UpdateAccountStatus', 'Close accounts whose status change date has come', '', '*', '*', '*', '3', '0', 1, '', '1')
 GO
--- issue 15: ACH is on, with the county's ACH header (the first tblACHinfo row, read by cAccountingDate.ProcessACH; the
+-- ACH is on, with the county's ACH header (the first tblACHinfo row, read by cAccountingDate.ProcessACH; the
 -- routing and tax numbers are examples), and the clerks' address that receives the close-of-day mails.
 INSERT INTO [tblACHinfo] ([DestinationBankName], [DestinationBankLocation], [DestinationBankRoutingID], [ImmediateOriginRTID], [OriginName], [CountyName], [CountyTaxID], [CompanyEntryDescription], [ACHFileName], [EncryptionMethod])
 VALUES ('FIRST EXAMPLE BANK', 'Example City, FL', '061000104', '1596000001', 'EXAMPLE COUNTY', 'EXAMPLE COUNTY', '1596000001', 'TAXES', 'ACHfile.txt', '')
@@ -1077,7 +1077,7 @@ UPDATE [tblSetting] SET [SettingValue] = 'true' WHERE [SettingKey] = 'ACHAllow'
 GO
 UPDATE [tblSetting] SET [SettingValue] = 'clerk@excise.test' WHERE [SettingKey] = 'ClerksEmailAddressForExcise'
 GO
--- issue 12: the multi-item cashier screen (AcctDirectPaymentBTR) takes its item types from the accounts whose
+-- The multi-item cashier screen (AcctDirectPaymentBTR) takes its item types from the accounts whose
 -- Description names a revenue group (cAccounts.LoadItemTypeAccounts) and its locations from the cashierlocation lookups.
 INSERT INTO [tblAccount] ([Name], [Description], [PaymentFrequency], [FilingPreference], [Status], [Community], [UserID], [OwnerUserID], [FirstReturnDate], [FirstRentalDateActivity], [NumberUnits], [StatusDate])
 SELECT 'General Revenue', 'Vellelor Revenue', 'M', 'OC', 'A', 'MAIN', UserID, UserID, '2025-01-01T00:00:00', '2025-01-01T00:00:00', 0, getdate() FROM tblUser WHERE UserCode = 'admin'
@@ -1087,7 +1087,7 @@ SELECT 'Business Tax Receipt', 'Vellelor Revenue', 'M', 'OC', 'A', 'MAIN', UserI
 GO
 INSERT INTO [tblLookup] ([Code], [Description], [ProgramGroup], [DisplayOrder]) VALUES ('MAIN', 'Main Office', 'cashierlocation', 1)
 GO
--- issue 15: the master account the suspect-account spreadsheet is imported into (ImportSuspectAccounts.aspx loads
+-- The master account the suspect-account spreadsheet is imported into (ImportSuspectAccounts.aspx loads
 -- AccountID 22629, fixed in the page), held by the administrator.
 SET IDENTITY_INSERT [tblAccount] ON
 GO
@@ -1096,7 +1096,7 @@ SELECT 22629, 'Suspect Accounts', 'Properties imported as suspected unregistered
 GO
 SET IDENTITY_INSERT [tblAccount] OFF
 GO
--- issue 17: the query behind the field-defaults popup (PopupForms/GridResults.aspx?obj=editreq&s1=<page>&tbl=0&edit=tblFieldDefault,
+-- The query behind the field-defaults popup (PopupForms/GridResults.aspx?obj=editreq&s1=<page>&tbl=0&edit=tblFieldDefault,
 -- opened from Register, Profile and EditAccount): the first three columns are the read-only key, table and field.
 INSERT INTO [tblQuery] ([QueryKey], [Description], [QueryType], [QueryText], [QueryGroup])
 VALUES ('editreq', 'Field defaults of a page', 'GridResults', 'SELECT FieldDefaultID, TableName, FieldName, IsRequired, FieldReadOnly, FieldVisible, AdminOnly FROM tblFieldDefault WITH(NOLOCK) WHERE pPageName = @s1 ORDER BY TableName, FieldName', 'Admin')
@@ -1104,7 +1104,7 @@ GO
 INSERT INTO [tblQueryField] ([QueryID], [FieldName], [FieldQuestion], [FieldType], [Required], [WildCardSearch])
 SELECT [QueryID], 's1', 'Page', 'String', 0, 0 FROM [tblQuery] WHERE [QueryKey] = 'editreq'
 GO
--- issue 13: licence and certificate reports
+-- Licence and certificate reports
 -- ShowCR.aspx?adlPrintLicense=<PrintLicenseReportAndQueryName>&UserId=n and ShowCR.aspx?adlCertificate=<TaxPayerCertificateReport>&userIdForReport=n
 -- find the query by QueryKey, pass UserID and load cr/<QueryKey>.rpt (the report stand-in exports the rows). The licence lists
 -- the user's accounts with their licence lines and the LF return of that licence year; the certificate the user's accounts.
@@ -1119,7 +1119,7 @@ SELECT q.QueryID, 'UserID', 'User', 'int', 1, '', '', '', 0 FROM tblQuery q WHER
 GO
 UPDATE [tblSetting] SET [SettingValue] = 'TaxPayerCertificate' WHERE [SettingKey] = 'TaxPayerCertificateReport'
 GO
--- issue 20: the plainest licence setup cLicense reads: fee type LF (GetFeeTypedescription looks the code up; ProgramControl
+-- The plainest licence setup cLicense reads: fee type LF (GetFeeTypedescription looks the code up; ProgramControl
 -- LICENSEFEE makes it the licence fee line) and one rental department priced by the tiers of its classification
 -- (tblRDCDepartmentTierFee.Code = classification code): base fee 10, plus 50 up to 4 units, 90 up to 10, 150 up to 50.
 -- Return type LF lets staff create a licence-year return on AddReturn (ReturnPicker lists tblReturnType).
