@@ -224,8 +224,7 @@ Public Class ExciseDataLayer
         Dim ID As Integer = CreateRecordReturnID(TableName)
         ' The ID is an Integer, so it is embedded as plain digits. NOLOCK lets this read rows that
         ' are not yet committed.
-        Dim ds As DataSet = DataBase.GetDataSet("SELECT * FROM " & QuoteIdentifier(TableName) & " WITH(NOLOCK) WHERE " & QuoteIdentifier(TableName.Substring(3) & "ID") & "=" & ID.ToString, False)
-        Return ds
+        Return DataBase.GetDataSet("SELECT * FROM " & QuoteIdentifier(TableName) & " WITH(NOLOCK) WHERE " & QuoteIdentifier(TableName.Substring(3) & "ID") & "=" & ID.ToString, False)
     End Function
 
     Public Function CreateRecordReturnID(TableName As String) As Integer
@@ -391,8 +390,7 @@ Public Class ExciseDataLayer
         ' Uses the previous month's rate. On 15 March it looks up February, and in January it
         ' looks up December of the prior year.
         sdate = sdate.AddMonths(-1)
-        Dim pPeriodRate As cPeriodRate = Me.Globals.PeriodRates.GetByPeriod(sdate.Year, sdate.Month)
-        Return pPeriodRate
+        Return Me.Globals.PeriodRates.GetByPeriod(sdate.Year, sdate.Month)
     End Function
 
     Public Function CurrentDate() As Date
@@ -657,13 +655,11 @@ Public Class ExciseDataLayer
     End Property
 
     Public Function GetCurrentUserClass() As cUser
-        Dim puser As cUser = Me.Globals.Users(Me.CurrentUserID)
-        Return puser
+        Return Me.Globals.Users(Me.CurrentUserID)
     End Function
 
     Public Function GetDatalayerRuntimeContext() As String
-        Dim s As String = System.Security.Principal.WindowsIdentity.GetCurrent().Name & " on " & Environment.MachineName
-        Return s
+        Return System.Security.Principal.WindowsIdentity.GetCurrent().Name & " on " & Environment.MachineName
     End Function
 
     Public Function IsEmployee() As Boolean

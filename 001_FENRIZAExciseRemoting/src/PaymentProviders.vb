@@ -3724,9 +3724,7 @@ Public Class PaymentProviders
 
         Dim result_PostXmlAsync As Object = urlforToken.PostXmlAsync(PaymentInformation).Result
         Dim SASTest As String = result_PostXmlAsync.GetStringAsync.Result
-        Dim Token As String = Bill2PayPpApiGetReturnToken(SASTest)
-
-        Return Token
+        Return Bill2PayPpApiGetReturnToken(SASTest)
     End Function
     Private Shared Function Bill2PayPpApiGetReturnToken(resultS As String) As String
         Dim ReturnToken As String = String.Empty

@@ -125,8 +125,7 @@ Public Class cAccount
 
     Public ReadOnly Property PaymentFrequencyClass() As cPaymentFrequency
         Get
-            Dim sTemp As cPaymentFrequency = GlobalClass.PaymentFrequencies.GetByCode(Me.PaymentFrequency)
-            Return sTemp
+            Return GlobalClass.PaymentFrequencies.GetByCode(Me.PaymentFrequency)
         End Get
     End Property
 

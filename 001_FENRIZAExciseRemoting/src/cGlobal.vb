@@ -644,14 +644,12 @@ End Class
     Public Function GetByCode(ByVal psCode As String, ByVal psProgramGroup As String) As cLookup
         Dim FieldNames() As String = {"ProgramGroup", "Code"}
         Dim Values() As Object = {psProgramGroup, psCode}
-        Dim oItem As cLookup = GetItemByFieldsValues(FieldNames, Values)
-        Return oItem
+        Return GetItemByFieldsValues(FieldNames, Values)
     End Function
     Public Function GetByDescription(ByVal psDescription As String, ByVal psProgramGroup As String) As cLookup
         Dim FieldNames() As String = {"ProgramGroup", "Description"}
         Dim Values() As Object = {psProgramGroup, psDescription}
-        Dim oItem As cLookup = GetItemByFieldsValues(FieldNames, Values)
-        Return oItem
+        Return GetItemByFieldsValues(FieldNames, Values)
     End Function
     ''' <summary>
     ''' A code match wins. The description is tried only when no item has that code in the group.

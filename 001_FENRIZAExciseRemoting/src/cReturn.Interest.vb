@@ -388,8 +388,7 @@ Partial Public Class cReturn
    ''' with Mar 21 10:00 gives 1. The argument is not modified.
    ''' </summary>
    Private Function GetDaysLate(ByRef calToDate As Date) As Integer
-      Dim iDaysLate As Integer = calToDate.Subtract(DueDate).Days
-      Return iDaysLate
+      Return calToDate.Subtract(DueDate).Days
    End Function
 
    ''' <summary>

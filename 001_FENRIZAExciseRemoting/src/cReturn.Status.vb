@@ -533,8 +533,7 @@ Partial Public Class cReturn
   Public Function PeriodToDate(Optional nDay As Integer = 1) As Date
     ' The string is parsed with the current culture, which must read month before day; a day
     ' past the month's end throws.
-    Dim retval As Date = Date.Parse($"{ReturnMonth}/{nDay}/{ReturnYear}")
-    Return retval
+    Return Date.Parse($"{ReturnMonth}/{nDay}/{ReturnYear}")
   End Function
   Public Sub PeriodFromDate(pDate As Date)
     Me.ReturnYear = pDate.Year
@@ -554,8 +553,7 @@ Partial Public Class cReturn
     'need to calculate month as a quater - remove any strange business!
 
     Dim pinfo As New System.Globalization.DateTimeFormatInfo
-    Dim sBuild As String = String.Format("{0} to {1} {2} {3}", pinfo.GetMonthName(firstMonth), pinfo.GetMonthName(returnMonthToUse), returnyear, returnType)
-    Return sBuild
+    Return String.Format("{0} to {1} {2} {3}", pinfo.GetMonthName(firstMonth), pinfo.GetMonthName(returnMonthToUse), returnyear, returnType)
   End Function
 
   Public Function PeriodInEnglish(Optional bIncludeAccountNumber As Boolean = False) As String
@@ -597,9 +595,7 @@ Partial Public Class cReturn
   Public Function PeriodHyperlinkURL() As String
 
 
-    Dim furl As String = "Return.aspx?ReturnID=" & ReturnID & "&type=" & Me.ReturnType
-
-    Return furl
+    Return "Return.aspx?ReturnID=" & ReturnID & "&type=" & Me.ReturnType
   End Function
   Public Property PeriodShort() As Integer
     Get
@@ -637,8 +633,7 @@ Partial Public Class cReturn
 
   Public ReadOnly Property ReturnLocked As Boolean
     Get
-      Dim retval As Boolean = False
-      Return retval
+      Return False
     End Get
   End Property
   Public Function HaveCriticalFieldsChanged() As Boolean

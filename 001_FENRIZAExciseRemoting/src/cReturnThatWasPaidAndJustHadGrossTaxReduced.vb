@@ -25,8 +25,7 @@ Public Class cReturnThatWasPaidAndJustHadGrossTaxReduced
     End Sub
 
     Public Shared Function Contains(returnId As Long) As Boolean
-        Dim rslt As Boolean = False
-        Return rslt
+        Return False
     End Function
 
     Public Shared Sub Remove(returnId As Long)
