@@ -1009,7 +1009,7 @@ Public Class PaymentProviders
         ' IsCredit True sends credit_card and False sends debit_card. The terminal path has no
         ' e-check type.
         trans.payment = New PaymentExpressTransactionPayment With {
-            .type = CType(If(info.IsCredit, PaymentExpressPaymentType.credit_card, PaymentExpressPaymentType.debit_card), PaymentProviders.PaymentExpressPaymentType).ToString,
+            .type = If(info.IsCredit, PaymentExpressPaymentType.credit_card, PaymentExpressPaymentType.debit_card).ToString,
             .channel = info.PaymentChannel,
             .payment_amount = info.AmountDue
         }
@@ -1066,7 +1066,7 @@ Public Class PaymentProviders
             .payment = New List(Of PaymentExpressTransactionPayment)
         }
         Dim payment As New PaymentExpressTransactionPayment With {
-                .type = CType(If(info.IsCredit, PaymentExpressPaymentType.credit_card, PaymentExpressPaymentType.debit_card), PaymentProviders.PaymentExpressPaymentType).ToString,
+                .type = If(info.IsCredit, PaymentExpressPaymentType.credit_card, PaymentExpressPaymentType.debit_card).ToString,
                 .channel = info.PaymentChannel,
                 .payment_amount = info.AmountDue
         }

@@ -182,7 +182,7 @@ Imports FENRIZA.Excise
 				' The limit is checked before trimming. For example, a 22-character name with
 				' two trailing spaces is 24 long and is rejected, even though the trimmed 22
 				' characters would fit.
-				if value.Length > 23 Then throw new FENRIZALib.MaxLengthExceededException(Value, 23,me.GetTableName(),CStr(System.reflection.MethodInfo.GetCurrentMethod.Name) )
+				if value.Length > 23 Then throw new FENRIZALib.MaxLengthExceededException(Value, 23,me.GetTableName(),System.reflection.MethodInfo.GetCurrentMethod.Name )
 				Me.ValueChanged("DestinationBankName", Me._DestinationBankName, value)
 				' The trimmed value is stored, while ValueChanged is passed the untrimmed
 				' value.
@@ -198,7 +198,7 @@ Imports FENRIZA.Excise
 		End Get
 		Set(ByVal Value As string)
 			if me._DestinationBankLocation <> Value then
-				if value.Length > 255 Then throw new FENRIZALib.MaxLengthExceededException(Value, 255,me.GetTableName(),CStr(System.reflection.MethodInfo.GetCurrentMethod.Name) )
+				if value.Length > 255 Then throw new FENRIZALib.MaxLengthExceededException(Value, 255,me.GetTableName(),System.reflection.MethodInfo.GetCurrentMethod.Name )
 				Me.ValueChanged("DestinationBankLocation", Me._DestinationBankLocation, value)
 				Me._DestinationBankLocation = Value.Trim
 			End If
@@ -217,7 +217,7 @@ Imports FENRIZA.Excise
 		End Get
 		Set(ByVal Value As string)
 			if me._DestinationBankRoutingID <> Value then
-				if value.Length > 9 Then throw new FENRIZALib.MaxLengthExceededException(Value, 9,me.GetTableName(),CStr(System.reflection.MethodInfo.GetCurrentMethod.Name) )
+				if value.Length > 9 Then throw new FENRIZALib.MaxLengthExceededException(Value, 9,me.GetTableName(),System.reflection.MethodInfo.GetCurrentMethod.Name )
 				Me.ValueChanged("DestinationBankRoutingID", Me._DestinationBankRoutingID, value)
 				Me._DestinationBankRoutingID = Value.Trim
 			End If
@@ -235,7 +235,7 @@ Imports FENRIZA.Excise
 		End Get
 		Set(ByVal Value As string)
 			if me._ImmediateOriginRTID <> Value then
-				if value.Length > 10 Then throw new FENRIZALib.MaxLengthExceededException(Value, 10,me.GetTableName(),CStr(System.reflection.MethodInfo.GetCurrentMethod.Name) )
+				if value.Length > 10 Then throw new FENRIZALib.MaxLengthExceededException(Value, 10,me.GetTableName(),System.reflection.MethodInfo.GetCurrentMethod.Name )
 				Me.ValueChanged("ImmediateOriginRTID", Me._ImmediateOriginRTID, value)
 				Me._ImmediateOriginRTID = Value.Trim
 			End If
@@ -253,7 +253,7 @@ Imports FENRIZA.Excise
 		End Get
 		Set(ByVal Value As string)
 			if me._OriginName <> Value then
-				if value.Length > 23 Then throw new FENRIZALib.MaxLengthExceededException(Value, 23,me.GetTableName(),CStr(System.reflection.MethodInfo.GetCurrentMethod.Name) )
+				if value.Length > 23 Then throw new FENRIZALib.MaxLengthExceededException(Value, 23,me.GetTableName(),System.reflection.MethodInfo.GetCurrentMethod.Name )
 				Me.ValueChanged("OriginName", Me._OriginName, value)
 				Me._OriginName = Value.Trim
 			End If
@@ -271,7 +271,7 @@ Imports FENRIZA.Excise
 		End Get
 		Set(ByVal Value As string)
 			if me._CountyName <> Value then
-				if value.Length > 16 Then throw new FENRIZALib.MaxLengthExceededException(Value, 16,me.GetTableName(),CStr(System.reflection.MethodInfo.GetCurrentMethod.Name) )
+				if value.Length > 16 Then throw new FENRIZALib.MaxLengthExceededException(Value, 16,me.GetTableName(),System.reflection.MethodInfo.GetCurrentMethod.Name )
 				Me.ValueChanged("CountyName", Me._CountyName, value)
 				Me._CountyName = Value.Trim
 			End If
@@ -285,7 +285,7 @@ Imports FENRIZA.Excise
 		End Get
 		Set(ByVal Value As string)
 			if me._CountyTaxID <> Value then
-				if value.Length > 10 Then throw new FENRIZALib.MaxLengthExceededException(Value, 10,me.GetTableName(),CStr(System.reflection.MethodInfo.GetCurrentMethod.Name) )
+				if value.Length > 10 Then throw new FENRIZALib.MaxLengthExceededException(Value, 10,me.GetTableName(),System.reflection.MethodInfo.GetCurrentMethod.Name )
 				Me.ValueChanged("CountyTaxID", Me._CountyTaxID, value)
 				Me._CountyTaxID = Value.Trim
 			End If
@@ -303,7 +303,7 @@ Imports FENRIZA.Excise
 		End Get
 		Set(ByVal Value As string)
 			if me._CompanyEntryDescription <> Value then
-				if value.Length > 10 Then throw new FENRIZALib.MaxLengthExceededException(Value, 10,me.GetTableName(),CStr(System.reflection.MethodInfo.GetCurrentMethod.Name) )
+				if value.Length > 10 Then throw new FENRIZALib.MaxLengthExceededException(Value, 10,me.GetTableName(),System.reflection.MethodInfo.GetCurrentMethod.Name )
 				Me.ValueChanged("CompanyEntryDescription", Me._CompanyEntryDescription, value)
 				Me._CompanyEntryDescription = Value.Trim
 			End If
@@ -317,7 +317,7 @@ Imports FENRIZA.Excise
 		End Get
 		Set(ByVal Value As string)
 			if me._ToIPorDNS <> Value then
-				if value.Length > 150 Then throw new FENRIZALib.MaxLengthExceededException(Value, 150,me.GetTableName(),CStr(System.reflection.MethodInfo.GetCurrentMethod.Name) )
+				if value.Length > 150 Then throw new FENRIZALib.MaxLengthExceededException(Value, 150,me.GetTableName(),System.reflection.MethodInfo.GetCurrentMethod.Name )
 				Me.ValueChanged("ToIPorDNS", Me._ToIPorDNS, value)
 				Me._ToIPorDNS = Value.Trim
 			End If
@@ -331,7 +331,7 @@ Imports FENRIZA.Excise
 		End Get
 		Set(ByVal Value As string)
 			if me._ToUser <> Value then
-				if value.Length > 150 Then throw new FENRIZALib.MaxLengthExceededException(Value, 150,me.GetTableName(),CStr(System.reflection.MethodInfo.GetCurrentMethod.Name) )
+				if value.Length > 150 Then throw new FENRIZALib.MaxLengthExceededException(Value, 150,me.GetTableName(),System.reflection.MethodInfo.GetCurrentMethod.Name )
 				Me.ValueChanged("ToUser", Me._ToUser, value)
 				Me._ToUser = Value.Trim
 			End If
@@ -365,7 +365,7 @@ Imports FENRIZA.Excise
 		End Get
 		Set(ByVal Value As string)
 			if me._ToProtocol <> Value then
-				if value.Length > 100 Then throw new FENRIZALib.MaxLengthExceededException(Value, 100,me.GetTableName(),CStr(System.reflection.MethodInfo.GetCurrentMethod.Name) )
+				if value.Length > 100 Then throw new FENRIZALib.MaxLengthExceededException(Value, 100,me.GetTableName(),System.reflection.MethodInfo.GetCurrentMethod.Name )
 				Me.ValueChanged("ToProtocol", Me._ToProtocol, value)
 				Me._ToProtocol = Value.Trim
 			End If
@@ -379,7 +379,7 @@ Imports FENRIZA.Excise
 		End Get
 		Set(ByVal Value As string)
 			if me._ACHFileName <> Value then
-				if value.Length > 150 Then throw new FENRIZALib.MaxLengthExceededException(Value, 150,me.GetTableName(),CStr(System.reflection.MethodInfo.GetCurrentMethod.Name) )
+				if value.Length > 150 Then throw new FENRIZALib.MaxLengthExceededException(Value, 150,me.GetTableName(),System.reflection.MethodInfo.GetCurrentMethod.Name )
 				Me.ValueChanged("ACHFileName", Me._ACHFileName, value)
 				Me._ACHFileName = Value.Trim
 			End If

@@ -26,7 +26,7 @@ Public Class cPendingPayments
         Dim lCmd As System.Data.Common.DbCommand
 
         'This Query is used to pull all Pending Payments that have one or more Pending Allocations in the User's account
-        sSQL = "SELECT DISTINCT " & CType(IIf(tLimit > 0, "TOP " & tLimit.ToString & " ", "").ToString, String) & Me.GetTableName & ".* FROM " & Me.GetTableName & " WITH(NOLOCK) " & _
+        sSQL = "SELECT DISTINCT " & IIf(tLimit > 0, "TOP " & tLimit.ToString & " ", "").ToString & Me.GetTableName & ".* FROM " & Me.GetTableName & " WITH(NOLOCK) " & _
                         "INNER JOIN tblPendingAllocation WITH(NOLOCK) ON tblPendingAllocation.PendingPaymentID = " & Me.GetTableName & ".PendingPaymentID " & _
                         "WHERE tblPendingAllocation.ReturnID IN (SELECT ReturnID FROM tblReturn WHERE AccountID IN (SELECT AccountID FROM tblAccount WHERE UserID =  @UserID))"
 
@@ -46,7 +46,7 @@ Public Class cPendingPayments
         Dim lCmd As System.Data.Common.DbCommand
 
         'This Query is used to pull all Pending Payments that have one or more Pending Allocations in the User's account
-        sSQL = "SELECT DISTINCT " & CType(IIf(tLimit > 0, "TOP " & tLimit.ToString & " ", "").ToString, String) & Me.GetTableName & ".* FROM " & Me.GetTableName & " WITH(NOLOCK) " & _
+        sSQL = "SELECT DISTINCT " & IIf(tLimit > 0, "TOP " & tLimit.ToString & " ", "").ToString & Me.GetTableName & ".* FROM " & Me.GetTableName & " WITH(NOLOCK) " & _
                         "INNER JOIN tblPendingAllocation WITH(NOLOCK) ON tblPendingAllocation.PendingPaymentID = " & Me.GetTableName & ".PendingPaymentID " & _
                         "WHERE tblPendingAllocation.ReturnID IN (SELECT ReturnID FROM tblReturn WHERE AccountID IN (SELECT AccountID FROM tblAccount WHERE UserID =  @UserID)) AND Status = @Status"
 
@@ -66,7 +66,7 @@ Public Class cPendingPayments
         Dim lCmd As System.Data.Common.DbCommand
 
         'This Query is used to pull all Pending Payments with the given Status
-        sSQL = "SELECT " & CType(IIf(tLimit > 0, "TOP " & tLimit.ToString & " ", "").ToString, String) & Me.GetCSVListofDBFields & "  FROM " & Me.GetTableName & " WITH(NOLOCK) WHERE Status = @Status"
+        sSQL = "SELECT " & IIf(tLimit > 0, "TOP " & tLimit.ToString & " ", "").ToString & Me.GetCSVListofDBFields & "  FROM " & Me.GetTableName & " WITH(NOLOCK) WHERE Status = @Status"
 
 
         lCmd = _DB.GetCommand(sSQL)

@@ -56,32 +56,32 @@ Public Class cPropertyParse
             Try
                 Dim lsReportLine As String = String.Empty
 
-                lsReportLine = lsReportLine & CType(Left(ContactName & Space(80), 80), String) & "^"
-                lsReportLine = lsReportLine & CType(Left(ContactAddress & Space(40), 40), String) & "^"
-                lsReportLine = lsReportLine & CType(Left(ContactCity & Space(26), 26), String) & "^"
-                lsReportLine = lsReportLine & CType(Left(ContactState & Space(2), 2), String) & "^"
-                lsReportLine = lsReportLine & CType(Left(ContactZip & "000000000", 9), String) & "^"
-                lsReportLine = lsReportLine & CType(Left(ContactPhone & "0000000000", 10), String) & "^"
-                lsReportLine = lsReportLine & CType(Left(PropertyName & Space(80), 80), String) & "^"
-                lsReportLine = lsReportLine & CType(Left(PropertyAddress & Space(40), 40), String) & "^"
-                lsReportLine = lsReportLine & CType(Left(PropertyCity & Space(26), 26), String) & "^"
-                lsReportLine = lsReportLine & CType(Left(PropertyState & Space(2), 2), String) & "^"
-                lsReportLine = lsReportLine & CType(Left(PropertyZip & "000000000", 9), String) & "^"
-                lsReportLine = lsReportLine & CType(Left(PropertyPhone & "0000000000", 10), String) & "^"
-                lsReportLine = lsReportLine & CType(Left(FEIN & "000000000", 9), String) & "^"
-                lsReportLine = lsReportLine & CType(Left(Indicator & "0", 1), String) & "^"
-                lsReportLine = lsReportLine & CType(Left(SICCode & "0000", 4), String) & "^"
-                lsReportLine = lsReportLine & CType(Left(NAICSCode & "00000", 5), String) & "^"
-                lsReportLine = lsReportLine & CType(Left(CountyCode & "00", 2), String) & "^"
-                lsReportLine = lsReportLine & CType(Left(Kind & "00", 2), String) & "^"
-                lsReportLine = lsReportLine & CType(Left(SalesTaxNumber & "0000000000000", 13), String) & "^"
-                lsReportLine = lsReportLine & CType(Left(OldSalesTaxNumber & "0000000000000", 13), String) & "^"
+                lsReportLine = lsReportLine & Left(ContactName & Space(80), 80) & "^"
+                lsReportLine = lsReportLine & Left(ContactAddress & Space(40), 40) & "^"
+                lsReportLine = lsReportLine & Left(ContactCity & Space(26), 26) & "^"
+                lsReportLine = lsReportLine & Left(ContactState & Space(2), 2) & "^"
+                lsReportLine = lsReportLine & Left(ContactZip & "000000000", 9) & "^"
+                lsReportLine = lsReportLine & Left(ContactPhone & "0000000000", 10) & "^"
+                lsReportLine = lsReportLine & Left(PropertyName & Space(80), 80) & "^"
+                lsReportLine = lsReportLine & Left(PropertyAddress & Space(40), 40) & "^"
+                lsReportLine = lsReportLine & Left(PropertyCity & Space(26), 26) & "^"
+                lsReportLine = lsReportLine & Left(PropertyState & Space(2), 2) & "^"
+                lsReportLine = lsReportLine & Left(PropertyZip & "000000000", 9) & "^"
+                lsReportLine = lsReportLine & Left(PropertyPhone & "0000000000", 10) & "^"
+                lsReportLine = lsReportLine & Left(FEIN & "000000000", 9) & "^"
+                lsReportLine = lsReportLine & Left(Indicator & "0", 1) & "^"
+                lsReportLine = lsReportLine & Left(SICCode & "0000", 4) & "^"
+                lsReportLine = lsReportLine & Left(NAICSCode & "00000", 5) & "^"
+                lsReportLine = lsReportLine & Left(CountyCode & "00", 2) & "^"
+                lsReportLine = lsReportLine & Left(Kind & "00", 2) & "^"
+                lsReportLine = lsReportLine & Left(SalesTaxNumber & "0000000000000", 13) & "^"
+                lsReportLine = lsReportLine & Left(OldSalesTaxNumber & "0000000000000", 13) & "^"
                 ' Formatting always yields eight characters, so the zero padding is never used.
                 ' MinValue prints as "00010101".
-                lsReportLine = lsReportLine & CType(Left(Format(BusinessOpenDate, "yyyyMMdd") & "00000000", 8), String) & "^"
+                lsReportLine = lsReportLine & Left(Format(BusinessOpenDate, "yyyyMMdd") & "00000000", 8) & "^"
                 ' Blank is the last 20-character field with no "^" after it. EndOfFile follows
                 ' directly.
-                lsReportLine = lsReportLine & CType(Left(Blank & Space(20), 20), String)
+                lsReportLine = lsReportLine & Left(Blank & Space(20), 20)
                 lsReportLine = lsReportLine & EndOfFile
 
                 Return lsReportLine

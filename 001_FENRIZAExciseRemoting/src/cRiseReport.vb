@@ -95,7 +95,7 @@ Public Class cRiseReport
 					lineCount += 1
 				Loop
 				' Gives "1 DOR line imported." or "3 DOR lines imported."
-				result &= lineCount & " DOR line" & CStr(IIf(lineCount = 1, "", "s")).ToString & " imported."
+				result &= lineCount & " DOR line" & CStr(IIf(lineCount = 1, "", "s")) & " imported."
 			Catch ex As Exception
 				Throw New ApplicationException("Error on RISE import line " & lineCount & vbCrLf & "Line Content: """ & line & """", ex)
 			Finally
