@@ -104,11 +104,11 @@ namespace FENRIZA.Imaging
         /// <returns></returns>
         public static bool IsWithinPaperDimensions(Paper p, int offset, double testWidth, double testHeight)
         {
-            int a = p.Width - offset;
-            int b = p.Width + offset;
-            int c = p.Height - offset;
-            int d = p.Height + offset;
-            return (testWidth >= a && testWidth <= b && testHeight >= c && testHeight <= d);
+            int minWidth = p.Width - offset;
+            int maxWidth = p.Width + offset;
+            int minHeight = p.Height - offset;
+            int maxHeight = p.Height + offset;
+            return (testWidth >= minWidth && testWidth <= maxWidth && testHeight >= minHeight && testHeight <= maxHeight);
         }
     }
 }
