@@ -75,28 +75,28 @@ namespace TorneTro
 		[return: MarshalAs(UnmanagedType.U1)]
 		public unsafe bool LoadPDF(Stream psStreamIN)
 		{
-			PDFDoc* ptr2;
-			byte[] array = new byte[(int)psStreamIN.Length];
-			byte* ptr = (byte*)Module1.@new((uint)psStreamIN.Length);
+			PDFDoc* doc;
+			byte[] data = new byte[(int)psStreamIN.Length];
+			byte* buffer = (byte*)Module1.@new((uint)psStreamIN.Length);
 			try
 			{
 				psStreamIN.Seek(0L, SeekOrigin.Begin);
-				psStreamIN.Read(array, 0, (int)psStreamIN.Length);
-				Marshal.Copy(array, 0, (IntPtr)((void*)ptr), (int)psStreamIN.Length);
+				psStreamIN.Read(data, 0, (int)psStreamIN.Length);
+				Marshal.Copy(data, 0, (IntPtr)buffer, (int)psStreamIN.Length);
 				// 48 bytes is the native document size this code expects. If construction throws,
 				// the block is released by the finally below, and the exception is rewrapped by
 				// the outer catch.
-				PDFDoc* ptr3 = (PDFDoc*)Module1.@new(48U);
+				PDFDoc* docBlock = (PDFDoc*)Module1.@new(48U);
 				bool success = false;
 				try
 				{
-					if (ptr3 != null)
+					if (docBlock != null)
 					{
-						ptr2 = Module1.PDFDoc_Construct(ptr3, ptr, (int)psStreamIN.Length);
+						doc = Module1.PDFDoc_Construct(docBlock, buffer, (int)psStreamIN.Length);
 					}
 					else
 					{
-						ptr2 = null;
+						doc = null;
 					}
 					success = true;
 				}
@@ -104,12 +104,12 @@ namespace TorneTro
 				{
 					if (!success)
 					{
-						Module1.delete((void*)ptr3);
+						Module1.delete(docBlock);
 					}
 				}
 				// Any document already held is overwritten here without being released; call
 				// ReleaseDocument first when reloading.
-				this.m_pdfDoc = ptr2;
+				this.m_pdfDoc = doc;
 			}
 			catch (Exception ex)
 			{
@@ -123,16 +123,15 @@ namespace TorneTro
 		/// Native memory is released only when this is called with true; there is no finalizer, so
 		/// the document leaks if Dispose is never called.
 		/// </summary>
-		protected virtual unsafe void Dispose([MarshalAs(UnmanagedType.U1)] bool _param1)
+		protected virtual unsafe void Dispose([MarshalAs(UnmanagedType.U1)] bool disposing)
 		{
-			if (_param1)
+			if (disposing)
 			{
-				PDFDoc* m_pdfDoc = this.m_pdfDoc;
-				if (m_pdfDoc != null)
+				PDFDoc* doc = this.m_pdfDoc;
+				if (doc != null)
 				{
-					PDFDoc* ptr = m_pdfDoc;
-					Module1.PDFDoc_Destructor(ptr);
-					Module1.delete((void*)ptr);
+					Module1.PDFDoc_Destructor(doc);
+					Module1.delete(doc);
 					this.m_pdfDoc = null;
 				}
 			}
@@ -146,12 +145,11 @@ namespace TorneTro
 
 		private unsafe void ReleaseDocument()
 		{
-			PDFDoc* m_pdfDoc = this.m_pdfDoc;
-			if (m_pdfDoc != null)
+			PDFDoc* doc = this.m_pdfDoc;
+			if (doc != null)
 			{
-				PDFDoc* ptr = m_pdfDoc;
-				Module1.PDFDoc_Destructor(ptr);
-				Module1.delete((void*)ptr);
+				Module1.PDFDoc_Destructor(doc);
+				Module1.delete(doc);
 				this.m_pdfDoc = null;
 			}
 		}
