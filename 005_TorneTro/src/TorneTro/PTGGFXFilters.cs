@@ -54,7 +54,7 @@ namespace TorneTro
 
 		private static int white_level = 248;
 
-		private static int filter_type = 1;
+		private static int filter_type = (int)PTGGFXFilters.FENRIZADespeckleFilterTypes.DespeckleFilter_Adpative;
 
 		public enum FENRIZADespeckleFilterTypes
 		{
