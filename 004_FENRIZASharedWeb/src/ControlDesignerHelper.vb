@@ -112,7 +112,7 @@ Public Class ControlDesignerHelper
 
           ' Add throws on a duplicate name, so the first value kept stays.
           Try
-            ProjectPropertiesHashTable.Add(CStr(projprop.Item(i).Name), ValueString)
+            ProjectPropertiesHashTable.Add(projprop.Item(i).Name, ValueString)
           Catch
           End Try
         Next
