@@ -1,7 +1,7 @@
 Imports FENRIZA.Excise.Remoting
 Imports Xunit
 
-' Issue 10: accounts and rental properties (EditAccount?AddNew=1), the account summary's limit, saved bank accounts
+' Accounts and rental properties (EditAccount?AddNew=1), the account summary's limit, saved bank accounts
 ' (CheckingAccountEntry) and management accounts (SubAccountInfo, ManagedByDetail), through the 001 classes those
 ' pages call, on a user and accounts each test makes.
 <Collection("Database")>
@@ -29,7 +29,7 @@ Public Class AccountJobTests
         Return a
     End Function
 
-    ' Job 8 as EditAccount?AddNew=1 runs it: a user's first account takes the user's name, later ones start as
+    ' As EditAccount?AddNew=1 runs it: a user's first account takes the user's name, later ones start as
     ' "New Account (Edit This)" and are taken again while still unnamed; each comes with one rental property, and the
     ' navigator's Add gives another with the owner's details.
     <Fact>
@@ -56,7 +56,7 @@ Public Class AccountJobTests
         Assert.Equal("Example City", reloaded.RentalProperties(second.ID).OwnerCity)
     End Sub
 
-    ' Job 7: the summary shows at most MaxSummaryAccounts accounts (LoadByUserIDLimited) unless ?showall.
+    ' The summary shows at most MaxSummaryAccounts accounts (LoadByUserIDLimited) unless ?showall.
     <Theory>
     <InlineData(2, 2)>
     <InlineData(0, 3)>
@@ -69,7 +69,7 @@ Public Class AccountJobTests
         Assert.Equal(piExpected, accounts.LoadByUserIDLimited(user.ID, piLimit))
     End Sub
 
-    ' Job 13 as CheckingAccountEntry saves one: the number goes in encrypted by the server and comes back whole;
+    ' As CheckingAccountEntry saves one: the number goes in encrypted by the server and comes back whole;
     ' only its last four (or XXXX) are kept in the clear.
     <Theory>
     <InlineData("123456789", "6789")>
@@ -90,7 +90,7 @@ Public Class AccountJobTests
         Assert.NotEqual(psNumber, Text.Encoding.Default.GetString(DirectCast(raw, Byte())))
     End Sub
 
-    ' Job 13: a deleted (inactive) bank account drops out of the user's list unless all statuses are asked for.
+    ' A deleted (inactive) bank account drops out of the user's list unless all statuses are asked for.
     <Theory>
     <InlineData("A", 1)>
     <InlineData("", 2)>
@@ -106,7 +106,7 @@ Public Class AccountJobTests
         Assert.Equal(piExpected, New cAccountInfos(_dl.DataBase, _dl.Globals).LoadByUserID(user.ID, "", 0, psStatus))
     End Sub
 
-    ' Job 14: managed accounts link to their manager both ways; a removed link is gone only once the delete is saved.
+    ' Managed accounts link to their manager both ways; a removed link is gone only once the delete is saved.
     <Fact>
     Public Sub ManagedAccounts_LinkAndRemove()
         Dim user = NewUser()

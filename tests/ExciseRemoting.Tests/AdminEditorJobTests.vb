@@ -1,6 +1,6 @@
 Imports FENRIZA.Excise.Remoting
 
-' Issue 17: the admin editors and the audit log, through the 001 classes the editor pages use.
+' The admin editors and the audit log, through the 001 classes the editor pages use.
 <Collection("Database")>
 Public Class AdminEditorJobTests
 

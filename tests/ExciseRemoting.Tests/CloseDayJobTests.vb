@@ -1,6 +1,6 @@
 Imports FENRIZA.Excise.Remoting
 
-' Issue 15: closing the accounting day (job 24) and the saved report queries (job 26), through the 001 classes
+' Closing the accounting day and the saved report queries, through the 001 classes
 ' CloseAccountingDay.aspx, ShowCR.aspx and ShowReportGroup.aspx call, on an accounting day, taxpayer, account,
 ' bank accounts and payments each test makes.
 <Collection("Database")>
@@ -172,7 +172,7 @@ Public Class CloseDayJobTests
 
 End Class
 
-' Issue 15, job 25: a batch job run as RunJobs.aspx runs it (a tblBatchLog row, Conduct, Finished): the method
+' A batch job run as RunJobs.aspx runs it (a tblBatchLog row, Conduct, Finished): the method
 ' CodeRule names runs only while an enabled job definition has that CodeRule.
 <Collection("Database")>
 Public Class RunJobTests

@@ -1,7 +1,7 @@
 Imports FENRIZA.Excise.Remoting
 Imports Xunit
 
-' Issue 16: letters from templates (SendLetter -> cLetterTemplate) and images/attachments
+' Letters from templates (SendLetter -> cLetterTemplate) and images/attachments
 ' (UploadAttachment and SaveScantoDB -> cDocument), through the seeded database.
 <Collection("Database")>
 Public Class CorrespondenceImageJobTests

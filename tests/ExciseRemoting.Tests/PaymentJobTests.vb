@@ -1,6 +1,6 @@
 Imports FENRIZA.Excise.Remoting
 
-' Issue 12: payments, their allocations to returns, scheduled (pending) payments and reversals, through the 001
+' Payments, their allocations to returns, scheduled (pending) payments and reversals, through the 001
 ' classes the payment pages call, on a taxpayer, account and returns each test makes.
 <Collection("Database")>
 Public Class PaymentJobTests
@@ -24,7 +24,7 @@ Public Class PaymentJobTests
         Return r
     End Function
 
-    ' Job 21 as AdminPayment posts a check: each return gets what was entered for it, the return is paid off, and
+    ' As AdminPayment posts a check: each return gets what was entered for it, the return is paid off, and
     ' the amount past its balance stays on the return as overpaid.
     <Fact>
     Public Sub CheckPayment_PaysReturnsAndLeavesOverageAsOverpaid()
@@ -54,7 +54,7 @@ Public Class PaymentJobTests
         Assert.Equal(10D, r2.OverPaid)
     End Sub
 
-    ' Job 23 (EditPayment): a void or NSF marks the payment and puts the return's balance back.
+    ' EditPayment: a void or NSF marks the payment and puts the return's balance back.
     <Theory>
     <InlineData(False, "VOID")>
     <InlineData(True, "NSF")>
@@ -83,7 +83,7 @@ Public Class PaymentJobTests
         Assert.Equal(due, r.Balance)
     End Sub
 
-    ' Job 12 (PendingPaymentDetails, the close of day): a scheduled payment read back brings its allocations.
+    ' PendingPaymentDetails, the close of day: a scheduled payment read back brings its allocations.
     <Fact>
     Public Sub PendingPayment_LoadsItsAllocations()
         Dim acct = NewAccount(_dl, "paytest")

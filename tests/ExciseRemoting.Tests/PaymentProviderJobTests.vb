@@ -1,6 +1,6 @@
 Imports FENRIZA.Excise.Remoting
 
-' Issue 12: the external payment providers a setting selects, called as AdminPayment calls them (the method the
+' The external payment providers a setting selects, called as AdminPayment calls them (the method the
 ' setting names, found by GetECheckMethod and invoked with the page's four arguments).
 <Collection("Database")>
 Public Class PaymentProviderJobTests

@@ -1,6 +1,6 @@
 Imports FENRIZA.Excise.Remoting
 
-' Filing and repairing returns (issue 11) through the classes the Return, Ask and AddReturn pages
+' Filing and repairing returns through the classes the Return, Ask and AddReturn pages
 ' use, against the seeded period rates: tax 3%, allowance 2.5% up to 30.00, penalty 10% with a
 ' 50.00 minimum, interest 10% a year over 365 days, due on the 20th of the next month.
 <Collection("Database")>

@@ -1,7 +1,7 @@
 Imports FENRIZA.Excise.ExciseWeb
 Imports Xunit
 
-' Issue 10: the rule a saved bank account must pass before CheckingAccountEntry stores it.
+' The rule a saved bank account must pass before CheckingAccountEntry stores it.
 Public Class AccountJobTests
 
     ' Nine digits whose 3-7-1 weighted sum is a multiple of ten, or the test number 123456789.

@@ -1,7 +1,7 @@
 Imports FENRIZA.Excise.ExciseWeb
 Imports Xunit
 
-' Issue 16: rules the letter editor and the document viewer rest on.
+' Rules the letter editor and the document viewer rest on.
 Public Class CorrespondenceImageRulesTests
 
     ' ShowPDF streams a document by the extension of its description when that has five

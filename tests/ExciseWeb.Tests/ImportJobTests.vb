@@ -3,7 +3,7 @@ Imports System.IO.Compression
 Imports FENRIZA.Excise.ExciseWeb
 Imports FENRIZA.Excise.Remoting
 
-' Issue 15, job 25: the property import as ImportProperties1.aspx (and ImportSuspectAccounts.aspx) joins it: the
+' The property import as ImportProperties1.aspx (and ImportSuspectAccounts.aspx) joins it: the
 ' uploaded sheet is read with the page's own query and connection string, then the account's rental properties
 ' import it. On an account the test makes.
 <Collection("Database")>

@@ -3,7 +3,7 @@ Imports System.Web
 Imports FENRIZA.Excise.ExciseWeb
 Imports FENRIZA.Excise.Remoting
 
-' Issue 13: renewing a business-tax licence. The fee lines cLicense works out for RenewLicense.aspx from the
+' Renewing a business-tax licence. The fee lines cLicense works out for RenewLicense.aspx from the
 ' RDC department, classification and tier-fee tables, and the payment it writes, on rows made here.
 <Collection("Database")>
 Public Class RenewLicenseJobTests

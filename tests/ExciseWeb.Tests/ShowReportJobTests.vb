@@ -1,7 +1,7 @@
 Imports System.Data.SqlClient
 Imports FENRIZA.Excise.Remoting
 
-' Issue 13: the licence and certificate documents. ShowCR.aspx finds the query by the setting's QueryKey, needs
+' The licence and certificate documents. ShowCR.aspx finds the query by the setting's QueryKey, needs
 ' cr/<QueryKey>.rpt and passes the user as "UserID||n"; a user made here must get his own account back.
 <Collection("Database")>
 Public Class ShowReportJobTests

@@ -3,7 +3,7 @@ Imports System.Web.SessionState
 Imports FENRIZA.Excise.ExciseWeb
 Imports FENRIZA.Excise.Remoting
 
-' Issue 9: sign-in (Login, BTRLogin), the first page per kind of user and the forgotten password,
+' Sign-in (Login, BTRLogin), the first page per kind of user and the forgotten password,
 ' through ExciseWebGlobal.ExciseLoginUser as Login.aspx calls it, on users made here.
 <Collection("Database")>
 Public Class SignInJobTests

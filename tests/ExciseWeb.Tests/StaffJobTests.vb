@@ -4,7 +4,7 @@ Imports System.Web.SessionState
 Imports FENRIZA.Excise.ExciseWeb
 Imports FENRIZA.Excise.Remoting
 
-' Issue 14: the staff jump box (ExciseWebGlobal.GoJumpToAccount, as the master's Go button calls it) and the
+' The staff jump box (ExciseWebGlobal.GoJumpToAccount, as the master's Go button calls it) and the
 ' security-level rule of editing another user's profile (CanEditAnotherUser, Profile.aspx?userid), on rows made here.
 <Collection("Database")>
 Public Class StaffJobTests

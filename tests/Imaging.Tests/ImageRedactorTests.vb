@@ -2,7 +2,7 @@ Imports System.Drawing
 Imports FENRIZA.Imaging
 Imports Xunit
 
-' Issue 16: redaction blacks out the stored rectangles on a saved copy and leaves the image passed in alone.
+' Redaction blacks out the stored rectangles on a saved copy and leaves the image passed in alone.
 Public Class ImageRedactorTests
 
     <Fact>
