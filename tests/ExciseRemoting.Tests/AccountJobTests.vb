@@ -14,7 +14,7 @@ Public Class AccountJobTests
     End Sub
 
     Private Function NewUser() As cUser
-        Dim u As New cUser(_dl.DataBase, _dl.Globals) With {.UserCode = "j10t" & Guid.NewGuid.ToString("N").Substring(0, 10), .UserName = "Account Job Test", .RoleID = 3, .Active = True, .UserStatus = "A", .UserType = "Owner", .City = "Example City"}
+        Dim u As New cUser(_dl.DataBase, _dl.Globals) With {.UserCode = "acct" & Guid.NewGuid.ToString("N").Substring(0, 10), .UserName = "Account Job Test", .RoleID = 3, .Active = True, .UserStatus = "A", .UserType = "Owner", .City = "Example City"}
         u.Save()
         Return u
     End Function

@@ -77,7 +77,7 @@ Public Class CloseDayJobTests
     <Fact>
     Public Sub CloseDay_PendingAchBecomesPaymentAndAchFileTotalsAreRight()
         Dim day As cAccountingDate = NewDay()
-        Dim acct As cAccount = NewAccount(_dl, "j15")
+        Dim acct As cAccount = NewAccount(_dl, "closeday")
         Dim checking = NewBankAccount(acct.UserID, "CHECKING", "111000025", "123456789")
         Dim savings = NewBankAccount(acct.UserID, "SAVINGS", "021000021", "987654321012")
         Dim r As cReturn = acct.CreateNewReturn(2026, 1, "R")
@@ -185,8 +185,8 @@ Public Class RunJobTests
 
     <Theory>
     <InlineData("UpdateAccountStatus", False, "SUCCESS", 0)>
-    <InlineData("J15NotAMethod", True, "FAILED", 1)>
-    <InlineData("J15NoDefinition", False, "INPROGRESS", 0)>
+    <InlineData("NotAMethod", True, "FAILED", 1)>
+    <InlineData("NoDefinition", False, "INPROGRESS", 0)>
     Public Sub Conduct_RunsTheCodeRuleOfAnEnabledJob(codeRule As String, addDefinition As Boolean, status As String, errors As Integer)
         Dim def As cBatchJobDef = Nothing
         If addDefinition Then
@@ -216,7 +216,7 @@ Public Class RunJobTests
     <InlineData("U", 1)>
     <InlineData("E", 0)>
     Public Sub ReturnReminders_LetterForAnAccountWithAReturnDue(source As String, letters As Integer)
-        Dim account = TestTaxpayers.NewAccount(_dl, "j25")
+        Dim account = TestTaxpayers.NewAccount(_dl, "reminder")
         Dim r As cReturn = account.Returns.CreateNew
         r.AccountID = account.AccountID : r.ReturnType = "R" : r.ReturnSource = source : r.Status = "A"
         r.ReturnYear = 2026 : r.ReturnMonth = 10

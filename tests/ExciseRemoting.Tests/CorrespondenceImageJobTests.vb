@@ -14,8 +14,8 @@ Public Class CorrespondenceImageJobTests
 
     Private Function NewTemplate(html As String) As cLetterTemplate
         Dim t As New cLetterTemplate(_dl.DataBase, _dl.Globals)
-        t.TemplateKey = "T16_" & Guid.NewGuid.ToString("N").Substring(0, 8)
-        t.TemplateDescription = "Issue 16 test"
+        t.TemplateKey = "TPL_" & Guid.NewGuid.ToString("N").Substring(0, 8)
+        t.TemplateDescription = "Letter template test"
         t.TemplateHTML = html
         t.Subject = "Test subject"
         t.SendMethods = "EMAIL,PRINT"
@@ -83,7 +83,7 @@ Public Class CorrespondenceImageJobTests
         doc.SourceTable = "tblAccount"
         doc.SourceID = 1
         doc.DocumentType = extension
-        doc.DocumentDescription = "t16." & extension
+        doc.DocumentDescription = "attachment." & extension
         Dim bytes As Byte() = {1, 2, 3, 4}
         Try
             Assert.Equal(stored, doc.AttachFile(bytes, cDocument.DocumentOverwriteTypes.DontOverwriteIfNameMatches, extension))
@@ -110,11 +110,11 @@ Public Class CorrespondenceImageJobTests
         End Using
         Dim docs As cDocuments = acct.ImageDocuments
         Dim messages As New Specialized.StringCollection
-        docs.AddNewBitmap(acct, New Byte()() {page, page, Nothing}, "T16 scan", "AccountImage", messages)
+        docs.AddNewBitmap(acct, New Byte()() {page, page, Nothing}, "Test scan", "AccountImage", messages)
 
         Dim reloaded As cDocuments = _dl.CF.NewcDocuments
         reloaded.LoadDocumentsFor(acct)
-        Dim doc As cDocument = reloaded.Cast(Of cDocument).Last(Function(d) d.DocumentDescription = "T16 scan")
+        Dim doc As cDocument = reloaded.Cast(Of cDocument).Last(Function(d) d.DocumentDescription = "Test scan")
         Try
             Assert.Equal("image/tiff", doc.DocumentType)
             Assert.Equal({1, 2}, doc.Images.Cast(Of cImage).Select(Function(i) i.SequenceNumber).ToArray)

@@ -59,7 +59,7 @@ Public Class ImportJobTests
     <InlineData("Zeta Cottage|Alpha Bungalow", "", "Alpha Bungalow|Zeta Cottage")>
     <InlineData("Gamma House|", "On/Near Row# 2 Column Property Name (B) is blank.", "")>
     Public Sub PropertySheet_ImportsIntoTheAccount(names As String, expectedError As String, expectedSaved As String)
-        Dim acct As cAccount = NewAccount(_dl, "j15imp")
+        Dim acct As cAccount = NewAccount(_dl, "import")
 
         Dim file As String = WriteSheet(names.Split("|"c).Select(Function(n, i) Row(n, (i + 1) & " Palm Ave")).ToArray())
         Dim cn As String = "Provider=Microsoft.ACE.OLEDB.12.0;Data Source=""" & file & """;Extended Properties=""Excel 8.0;HDR=YES"";"

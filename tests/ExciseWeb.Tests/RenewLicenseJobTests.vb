@@ -54,7 +54,7 @@ Public Class RenewLicenseJobTests
 
     Private Shared Function NewAccount(piExemption As Integer) As cAccount
         Dim dl = ExciseWebGlobal.GetDataLayer()
-        Dim u As New cUser(dl.DataBase, dl.Globals) With {.UserCode = "j13t" & Guid.NewGuid.ToString("N").Substring(0, 10), .UserName = "Licence Test", .RoleID = 3, .Active = True, .UserStatus = "A", .UserType = "Owner"}
+        Dim u As New cUser(dl.DataBase, dl.Globals) With {.UserCode = "licence" & Guid.NewGuid.ToString("N").Substring(0, 10), .UserName = "Licence Test", .RoleID = 3, .Active = True, .UserStatus = "A", .UserType = "Owner"}
         u.Save()
         Dim iAccount = Insert("INSERT INTO tblAccount (UserID, Name, Status, BtExemptionId) VALUES (@p0, 'Licence Test', 'A', @p1)", u.UserID, piExemption)
         Return DataLayerHelper.GetAccount(iAccount)

@@ -18,7 +18,7 @@ Public Class ShowReportJobTests
         Loop
         Assert.True(IO.File.Exists(IO.Path.Combine(dir.FullName, "002_FENRIZAExciseExciseWeb", "src", "cr", sKey & ".rpt")), sKey)
 
-        Dim u As New cUser(dl.DataBase, dl.Globals) With {.UserCode = "j13r" & Guid.NewGuid.ToString("N").Substring(0, 10), .UserName = "Report Test", .RoleID = 3, .Active = True, .UserStatus = "A", .UserType = "Owner"}
+        Dim u As New cUser(dl.DataBase, dl.Globals) With {.UserCode = "report" & Guid.NewGuid.ToString("N").Substring(0, 10), .UserName = "Report Test", .RoleID = 3, .Active = True, .UserStatus = "A", .UserType = "Owner"}
         u.Save()
         Dim iAccount As Integer
         Using cn As New SqlConnection(DatabaseFixture.ConnectionString)

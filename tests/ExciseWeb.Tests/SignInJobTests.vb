@@ -11,7 +11,7 @@ Public Class SignInJobTests
     Private Shared Function NewUser(pbHashed As Boolean, pbEula As Boolean, Optional psType As String = "Owner") As cUser
         Dim dl As New ExciseDataLayer(True, DatabaseFixture.ConnectionString)
         Dim u As New cUser(dl.DataBase, dl.Globals)
-        u.UserCode = "j9t" & Guid.NewGuid.ToString("N").Substring(0, 10)
+        u.UserCode = "signin" & Guid.NewGuid.ToString("N").Substring(0, 10)
         u.UserName = "Sign In Test"
         u.EMailAddress = u.UserCode & "@example.org"
         u.UserType = psType
@@ -56,7 +56,7 @@ Public Class SignInJobTests
     ' A request to Login.aspx with a session, the data layer the site would use, and no redirect yet.
     Private Shared Function SignIn(pUser As cUser, psPassword As String, pbHashed As Boolean, psPage As String, ByRef psRedirect As String) As String
         Dim ctx As New HttpContext(New SiteRequest())
-        SessionStateUtility.AddHttpSessionStateToContext(ctx, New HttpSessionStateContainer("j9", New SessionStateItemCollection(), New HttpStaticObjectsCollection(), 20, True, HttpCookieMode.UseCookies, SessionStateMode.InProc, False))
+        SessionStateUtility.AddHttpSessionStateToContext(ctx, New HttpSessionStateContainer("signin", New SessionStateItemCollection(), New HttpStaticObjectsCollection(), 20, True, HttpCookieMode.UseCookies, SessionStateMode.InProc, False))
         HttpContext.Current = ctx
         Dim dl As New ExciseDataLayer(True, DatabaseFixture.ConnectionString) With {.SettingsGroup = "Default"}
         ' The anonymous data layer the site keeps for the request (ExciseWebGlobal.GetDataLayer).

@@ -23,7 +23,7 @@ Public Class StaffJobTests
 
     Private Shared Function NewUser(piRole As Integer) As cUser
         Dim dl = ExciseWebGlobal.GetDataLayer()
-        Dim u As New cUser(dl.DataBase, dl.Globals) With {.UserCode = "j14t" & Guid.NewGuid.ToString("N").Substring(0, 10), .UserName = "Staff Job Test", .RoleID = piRole, .Active = True, .UserStatus = "A", .UserType = "Owner"}
+        Dim u As New cUser(dl.DataBase, dl.Globals) With {.UserCode = "staff" & Guid.NewGuid.ToString("N").Substring(0, 10), .UserName = "Staff Job Test", .RoleID = piRole, .Active = True, .UserStatus = "A", .UserType = "Owner"}
         u.Save()
         Return u
     End Function
@@ -53,14 +53,14 @@ Public Class StaffJobTests
     <InlineData("e{acct}", "/EditAccount.aspx?id={acct}")>
     <InlineData("h{acct}", "/CreditView.aspx?id={acct}")>
     <InlineData("l7", "/EditCorrespondence.aspx?id=7")>
-    <InlineData("oJ14{user}", "/AccountSummary.aspx?accountid={acct}")>
+    <InlineData("oJMP{user}", "/AccountSummary.aspx?accountid={acct}")>
     <InlineData("$usernow", "/FENRIZASupport.aspx?cmd=usernow&arg=")>
     Public Sub GoJumpToAccount_SendsEachCodeToItsPage(psCode As String, psExpected As String)
         Dim sUser As String = "", sCode As String = "", sAcct As String = ""
         Dim sWhere = OnSite(
             Sub(dl)
                 Dim u = NewUser(3)
-                Dim iAcct = Insert("INSERT INTO tblAccount (UserID, Name, Status, OldAccountID) VALUES (@p0, 'Jump Test', 'A', @p1)", u.UserID, "J14" & u.UserID)
+                Dim iAcct = Insert("INSERT INTO tblAccount (UserID, Name, Status, OldAccountID) VALUES (@p0, 'Jump Test', 'A', @p1)", u.UserID, "JMP" & u.UserID)
                 sUser = u.UserID.ToString : sCode = u.UserCode : sAcct = iAcct.ToString
                 ExciseWebGlobal.GoJumpToAccount(psCode.Replace("{acct}", sAcct).Replace("{code}", sCode).Replace("{user}", sUser), False)
             End Sub)
@@ -77,8 +77,8 @@ Public Class StaffJobTests
             Sub(dl)
                 dl.Settings.EnableUserProfileSecurityLevels = True
                 Dim tag = Guid.NewGuid.ToString("N").Substring(0, 8)
-                Dim editorRole = Insert("INSERT INTO tblRole (Active, RoleName, RoleDescription, MembershipGroup, SecurityLevel) VALUES (1, @p0, 'test', '1', @p1)", "j14 editor " & tag, piEditorLevel)
-                Dim targetRole = Insert("INSERT INTO tblRole (Active, RoleName, RoleDescription, MembershipGroup, SecurityLevel) VALUES (1, @p0, 'test', '1', @p1)", "j14 target " & tag, piTargetLevel)
+                Dim editorRole = Insert("INSERT INTO tblRole (Active, RoleName, RoleDescription, MembershipGroup, SecurityLevel) VALUES (1, @p0, 'test', '1', @p1)", "staff editor " & tag, piEditorLevel)
+                Dim targetRole = Insert("INSERT INTO tblRole (Active, RoleName, RoleDescription, MembershipGroup, SecurityLevel) VALUES (1, @p0, 'test', '1', @p1)", "staff target " & tag, piTargetLevel)
                 Dim editor = NewUser(editorRole)
                 Dim target = NewUser(targetRole)
                 ExciseWebGlobal.CurrentUser().UserID = editor.UserID
@@ -119,7 +119,7 @@ Friend Module SiteRequest
     ' The data layer is the one the site keeps for the request, already current with the site's globals.
     Public Function NewContext(psPage As String, pDataLayer As ExciseDataLayer) As HttpContext
         Dim ctx As New HttpContext(New PageRequest(psPage))
-        SessionStateUtility.AddHttpSessionStateToContext(ctx, New HttpSessionStateContainer("j14", New SessionStateItemCollection(), New HttpStaticObjectsCollection(), 20, True, HttpCookieMode.UseCookies, SessionStateMode.InProc, False))
+        SessionStateUtility.AddHttpSessionStateToContext(ctx, New HttpSessionStateContainer("site", New SessionStateItemCollection(), New HttpStaticObjectsCollection(), 20, True, HttpCookieMode.UseCookies, SessionStateMode.InProc, False))
         HttpContext.Current = ctx
         ' The settings group web.config gives the site, which GetDataLayer reads from the app settings.
         Dim settings = Global.System.Configuration.ConfigurationManager.AppSettings
