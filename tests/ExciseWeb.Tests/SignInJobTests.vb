@@ -43,7 +43,7 @@ Public Class SignInJobTests
         Return sSite
     End Function
 
-    Private Class SiteRequest
+    Private Class LoginRequest
         Inherits Hosting.SimpleWorkerRequest
         Public Sub New()
             MyBase.New("/", SiteFolder, "Login.aspx", "", New IO.StringWriter())
@@ -55,7 +55,7 @@ Public Class SignInJobTests
 
     ' A request to Login.aspx with a session, the data layer the site would use, and no redirect yet.
     Private Shared Function SignIn(pUser As cUser, psPassword As String, pbHashed As Boolean, psPage As String, ByRef psRedirect As String) As String
-        Dim ctx As New HttpContext(New SiteRequest())
+        Dim ctx As New HttpContext(New LoginRequest())
         SessionStateUtility.AddHttpSessionStateToContext(ctx, New HttpSessionStateContainer("signin", New SessionStateItemCollection(), New HttpStaticObjectsCollection(), 20, True, HttpCookieMode.UseCookies, SessionStateMode.InProc, False))
         HttpContext.Current = ctx
         Dim dl As New ExciseDataLayer(True, DatabaseFixture.ConnectionString) With {.SettingsGroup = "Default"}
@@ -118,7 +118,7 @@ Public Class SignInJobTests
     <InlineData("owner", "Nobody Known", False)>
     Public Sub BtrSearch_FindsTheSeededTaxpayersAccount(field As String, value As String, found As Boolean)
         Dim dl As New ExciseDataLayer(True, DatabaseFixture.ConnectionString) With {.SettingsGroup = "Default"}
-        Global.ExciseWeb.Tests.SiteRequest.NewContext("BTRLogin.aspx", dl)
+        SiteRequest.NewContext("BTRLogin.aspx", dl)
         Try
             Dim names = New BtrSearchPage().Search(field, value)
             Assert.Equal(found, names.Contains("Test Taxpayer Rentals"))
