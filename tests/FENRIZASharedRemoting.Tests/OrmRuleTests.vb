@@ -23,7 +23,7 @@ Public Class ItemMappingTests
     <Fact>
     Public Sub InsertStatementWritesValuesAsEscapedLiteralsWithoutKeyOrUnsetDates()
         Dim w As New cWidget(7, "O'Brien'); DROP TABLE x --", 3)
-        Assert.Equal("INSERT INTO [tblWidget] ([Name], [DisplayOrder]) VALUES (N'O''Brien''); DROP TABLE x --', 3)", w.GetInsertStatement(0))
+        Assert.Equal("INSERT INTO [tblWidget] ([Name], [DisplayOrder]) VALUES (N'O''Brien''); DROP TABLE x --', 3)", w.GetInsertStatement(FENRIZA.SharedRemoting.FENRIZADataBase.PTGDBPlatform.SQLServer))
     End Sub
 
 End Class
