@@ -30,8 +30,7 @@ Namespace FENRIZALib
             If Trim Then lsExpr = lsExpr.Trim
             Try
                 Using dt As New DataTable()
-                    Dim result As Object = dt.Compute(lsExpr, "")
-                    Dim lsResult As String = StringUtils.GetString(result)
+                    Dim lsResult As String = StringUtils.GetString(dt.Compute(lsExpr, ""))
                     If _ShowExpression Then Return lsExpr & " = " & lsResult
                     Return lsResult
                 End Using

@@ -426,8 +426,7 @@ Namespace FENRIZA.SharedRemoting
         Public Function GetDistinctByField(ByVal FieldName As String, ByVal RowFilter As String) As String()
             Dim col As ColumnMap = Map.GetColumn(FieldName)
             Dim dv As New DataView(GetDataTable(), RowFilter, col.ColumnName, DataViewRowState.CurrentRows)
-            Dim dt As DataTable = dv.ToTable(True, col.ColumnName)
-            Return dt.Rows.Cast(Of DataRow).Select(Function(r) If(IsDBNull(r(0)), "", Convert.ToString(r(0), CultureInfo.CurrentCulture))).ToArray()
+            Return dv.ToTable(True, col.ColumnName).Rows.Cast(Of DataRow).Select(Function(r) If(IsDBNull(r(0)), "", Convert.ToString(r(0), CultureInfo.CurrentCulture))).ToArray()
         End Function
 
 #End Region

@@ -21,8 +21,7 @@ Namespace FENRIZA.Shared.Utilities
                 aes.GenerateIV()
                 Using enc As ICryptoTransform = aes.CreateEncryptor()
                     Dim plain As Byte() = Encoding.UTF8.GetBytes(If(Data, ""))
-                    Dim cipher As Byte() = enc.TransformFinalBlock(plain, 0, plain.Length)
-                    Return aes.IV.Concat(cipher).ToArray()
+                    Return aes.IV.Concat(enc.TransformFinalBlock(plain, 0, plain.Length)).ToArray()
                 End Using
             End Using
         End Function

@@ -56,8 +56,7 @@ Public Class RenewLicenseJobTests
         Dim dl = ExciseWebGlobal.GetDataLayer()
         Dim u As New cUser(dl.DataBase, dl.Globals) With {.UserCode = "licence" & Guid.NewGuid.ToString("N").Substring(0, 10), .UserName = "Licence Test", .RoleID = 3, .Active = True, .UserStatus = "A", .UserType = "Owner"}
         u.Save()
-        Dim iAccount = Insert("INSERT INTO tblAccount (UserID, Name, Status, BtExemptionId) VALUES (@p0, 'Licence Test', 'A', @p1)", u.UserID, piExemption)
-        Return DataLayerHelper.GetAccount(iAccount)
+        Return DataLayerHelper.GetAccount(Insert("INSERT INTO tblAccount (UserID, Name, Status, BtExemptionId) VALUES (@p0, 'Licence Test', 'A', @p1)", u.UserID, piExemption))
     End Function
 
     Private Shared Function AddProperty(pAccount As cAccount, piDepartment As Integer, piClass As Integer, piUnits As Integer) As Integer

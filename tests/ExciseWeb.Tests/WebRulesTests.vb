@@ -26,8 +26,7 @@ Public Class WebRulesTests
     <Fact>
     Public Sub ToStr_LeavesOutCardNumberAndCvv()
         Dim info As New CreditCardAdditionalInfo With {.AccountId = "12", .CardNum = "4111111111111111", .CVVCode = "987"}
-        Dim s As String = info.ToStr("Paid")
-        Assert.Equal("Paid AccId 12, ", s)
+        Assert.Equal("Paid AccId 12, ", info.ToStr("Paid"))
     End Sub
 
 End Class
