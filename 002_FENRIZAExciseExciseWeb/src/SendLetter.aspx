@@ -1,4 +1,4 @@
-<%@ Page Language="C#" AutoEventWireup="false" MasterPageFile="~/ExciseMaster.Master" Inherits="FENRIZA.Excise.ExciseWeb.WebForm1" %>
+<%@ Page Language="C#" AutoEventWireup="false" MasterPageFile="~/ExciseMaster.Master" Inherits="FENRIZA.Excise.ExciseWeb.SendLetter" %>
 <asp:Content ID="Content1" ContentPlaceHolderID="ContentPlaceHolder1" runat="server">
 <div><asp:DropDownList ID="ddlTemplates" runat="server" AutoPostBack="true" /></div>
 <div><asp:Button ID="btnTemplateLetterBestPractices" runat="server" Text="Template Letter Best Practices" /></div>

@@ -5,7 +5,7 @@ Imports FENRIZA.Shared.Web
 Imports System.Text
 Imports System.Web.UI.WebControls
 
-Public Class WebForm1
+Public Class SendLetter
     Inherits ExcisePage
 
     Dim _AccountID As Integer = 0

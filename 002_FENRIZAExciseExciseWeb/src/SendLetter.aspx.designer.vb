@@ -2,7 +2,7 @@ Option Strict On
 Option Explicit On
 
 
-Partial Public Class WebForm1
+Partial Public Class SendLetter
 
     '''<summary>
     '''ddlTemplates control.
