@@ -141,7 +141,7 @@ Public Class TranslationTests
     <Fact>
     Public Sub CrossApplyAndCteBeforeDelete()
         Using cn = Open()
-            ' BTRLogin.aspx.vb:53 / EditAccount.6.aspx.vb:567 forms
+            ' BTRLogin.aspx.vb:53 / EditAccount.Events.aspx.vb:567 forms
             Assert.Equal(2, Scalar(cn, "select top 1 x.n from #Scratch s CROSS APPLY (SELECT TOP 1 u.n FROM (SELECT 1 AS n UNION SELECT 2) u " &
                                        "WHERE u.n <= s.ID ORDER BY u.n DESC) x order by s.ID desc"))
             Assert.Equal(1, Execute(cn, "with cte as (select top(1) 2 as ID) delete ss from [#Scratch] ss inner join cte on ss.ID = cte.ID"))
