@@ -1092,7 +1092,7 @@ Partial Public Class AdminPaymentMobile
                             tPayment.ReferenceNumber &= "/"
                         End If
                         tPayment.ReferenceNumber &= transResult3
-                        tPayment.ReferenceNumber = Module1.Truncate(tPayment.ReferenceNumber, 40)
+                        tPayment.ReferenceNumber = StringTruncation.Truncate(tPayment.ReferenceNumber, 40)
                         tPayment.ConfirmationNumber = transResult3
                         tPayment.ConfirmationDate = dl.DataBase.GetCurrentDateTime
 

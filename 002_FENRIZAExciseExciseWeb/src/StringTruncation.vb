@@ -15,7 +15,7 @@ Imports FENRIZA.CSLib
 Imports ET = FENRIZA.ExcelTools
 Imports System.Reflection
 
-Module Module1
+Module StringTruncation
 
     ''' <summary>
     ''' Truncates a string to a specified maximum length
