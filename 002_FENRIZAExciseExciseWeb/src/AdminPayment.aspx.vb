@@ -45,8 +45,7 @@ Partial Public Class AdminPayment
 
     Protected ReadOnly Property BalanceDue() As Decimal
         Get
-            Dim decBalanceDue As Decimal = _TotalBalanceDueByMail + _TotalBalanceDueByPayOnLine
-            Return decBalanceDue
+            Return _TotalBalanceDueByMail + _TotalBalanceDueByPayOnLine
         End Get
     End Property
 #End Region

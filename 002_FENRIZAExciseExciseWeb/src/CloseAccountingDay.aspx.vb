@@ -893,9 +893,7 @@ Public Class CloseAccountingDay
         If String.IsNullOrEmpty(_FileName) Then _FileName = "DefaultName.ach"
         _UploadFile = Request.PhysicalApplicationPath & "Data\" & _FileName
 
-        Dim _bdata As String = _acct.SaveACHfileToDisc(_UploadFile)
-
-        Return _bdata
+        Return _acct.SaveACHfileToDisc(_UploadFile)
     End Function
 
 End Class

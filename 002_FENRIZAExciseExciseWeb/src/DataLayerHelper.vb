@@ -557,8 +557,7 @@ Public Class DataLayerHelper
     ''' </summary>
     Public Shared Function GetManagingAccountByUser(ByRef ManagersUserId As Integer) As Remoting.cAccount
         Dim sql As String = String.Format("Select * from tblAccount (nolock) Where HasSubAccounts=1 AND UserId={0} And [Status]='A'", ManagersUserId)
-        Dim managers As Remoting.cAccount = GetAccountBySql(sql)
-        Return managers
+        Return GetAccountBySql(sql)
     End Function
 
     ''' <summary>
@@ -766,8 +765,7 @@ Public Class DataLayerHelper
 
     Public Shared Function GetNumbericResult(sql As String) As Integer
         Dim dl As Remoting.ExciseDataLayer = ExciseWebGlobal.GetDataLayer()
-        Dim iResult As Integer = FENRIZALib.Conversion.CIntFromObj(dl.DataBase.ExecuteScalar(sql))
-        Return iResult
+        Return FENRIZALib.Conversion.CIntFromObj(dl.DataBase.ExecuteScalar(sql))
     End Function
 
     ' creates a group id for a snapshot
@@ -797,24 +795,20 @@ Public Class DataLayerHelper
     Public Shared Function SelectYoungestGrouptID(sourceTable As String, SourceTableId As Integer, reason As String) As Integer
         Dim dl As Remoting.ExciseDataLayer = ExciseWebGlobal.GetDataLayer()
         Dim sql As String = String.Format("Select max(groupID) from tblSnapshotGroup where Sourcetable ='{0}' and reason='{1}';", Replace(sourceTable, "'", "''"), Replace(reason, "'", "''"))
-        Dim SnapGroupId As Integer = Convert.ToInt32(dl.DataBase.ExecuteScalar(sql))
-        Return SnapGroupId
+        Return Convert.ToInt32(dl.DataBase.ExecuteScalar(sql))
     End Function
 
     Public Shared Function ExecuteGetNumeric(sql As String) As Integer
         Dim dl As Remoting.ExciseDataLayer = ExciseWebGlobal.GetDataLayer()
-        Dim result As Integer = Convert.ToInt32(dl.DataBase.ExecuteScalar(sql))
-        Return result
+        Return Convert.ToInt32(dl.DataBase.ExecuteScalar(sql))
     End Function
     Public Shared Function ExecuteGetText(sql As String) As String
         Dim dl As Remoting.ExciseDataLayer = ExciseWebGlobal.GetDataLayer()
-        Dim result As String = Convert.ToString(dl.DataBase.ExecuteScalar(sql))
-        Return result
+        Return Convert.ToString(dl.DataBase.ExecuteScalar(sql))
     End Function
     Public Shared Function ExecuteGetDecimal(sql As String) As Decimal
         Dim dl As Remoting.ExciseDataLayer = ExciseWebGlobal.GetDataLayer()
-        Dim result As Decimal = Convert.ToDecimal(dl.DataBase.ExecuteScalar(sql))
-        Return result
+        Return Convert.ToDecimal(dl.DataBase.ExecuteScalar(sql))
     End Function
     ''' <summary>
     ''' In these converters DBNull.Value becomes an empty string. A NULL column, and any text

@@ -30,8 +30,7 @@ Partial Public Class EditAccount
 
     Private Sub setFieldDefaults()
         Dim yTextbox As System.Web.UI.Control = Nothing
-        For Each fd As cFieldDefault In FieldDefaults
-            Dim field As cFieldDefault = CType(fd, cFieldDefault)
+        For Each field As cFieldDefault In FieldDefaults
             yTextbox = WebUtils.RecursiveFindControl("txt" + field.FieldName.ToString(), Me.Controls)
             If Not yTextbox Is Nothing Then
                 Dim oTextBox As TextBox = TryCast(yTextbox, TextBox)

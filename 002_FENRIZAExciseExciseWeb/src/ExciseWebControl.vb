@@ -99,8 +99,7 @@ Public Class ExciseWebControl
 			sbWhere.Append(")")
 		End If
 
-		Dim dtOut As DataTable = Globals.NoteCategories.GetSortedDataTable()
-		Return dtOut
+		Return Globals.NoteCategories.GetSortedDataTable()
 	End Function
 
 	Public Function HasRights(ByVal psRightName As String) As Boolean

@@ -183,9 +183,7 @@ Public Class ImportPaymentsConduct
               order by try_cast(batchid as int), accountid  ".Replace("__status__", If(status, String.Empty).Replace("'", "''")).Replace("__dayrange__", dayRange.ToString())
 
         Dim data As DataSet = GetDataLayer.DataBase.GetDataSet(sSQL, False)
-        Dim dt As DataTable = data.Tables(0)
-
-        Return dt
+        Return data.Tables(0)
     End Function
 
     ''' <summary>

@@ -295,9 +295,7 @@ Public Class ReceiptDisplayMobile
     End Function
 
     Public Function formatLine(ByVal lbl As String, ByVal len As Integer, ByVal val As String) As String
-        Dim FormattedString As String = String.Format("{0}  {1} <br />", lbl, val)
-
-        Return FormattedString
+        Return String.Format("{0}  {1} <br />", lbl, val)
     End Function
 
     Public Function PopulateAllocationPaymentRow(ByVal tPayAlloc As cPaymentAllocation, ByRef tReturn As cReturn, ByVal PaymentReturnDetails As System.Text.StringBuilder) As TableRow

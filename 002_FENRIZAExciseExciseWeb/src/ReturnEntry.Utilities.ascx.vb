@@ -12,8 +12,7 @@ Partial Class ReturnEntry
                   inner join tblAccount a (nolock)
                   on ma.accountid = a.accountid
                   where ma.ManagedByAccountId =  __accountid__ and a.Status = 'A'".Replace("__accountid__", _Return.AccountID.ToString)
-        Dim result As Integer = DataLayerHelper.GetNumbericResult(sql)
-        Return result
+        Return DataLayerHelper.GetNumbericResult(sql)
 
     End Function
 

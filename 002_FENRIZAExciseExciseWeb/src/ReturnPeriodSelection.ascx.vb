@@ -174,9 +174,7 @@ Partial Public Class ReturnPeriodSelection
         lSQL &= " ORDER BY " & lOrderBy
 
         Dim eDataLayer As ExciseDataLayer = DataLayer
-        Dim dt As DataTable = eDataLayer.DataBase.GetDataSet(lSQL, False).Tables(0)
-
-        Return dt
+        Return eDataLayer.DataBase.GetDataSet(lSQL, False).Tables(0)
 
     End Function
 End Class

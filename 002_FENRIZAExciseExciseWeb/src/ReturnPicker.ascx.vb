@@ -213,9 +213,7 @@ Partial Public Class ReturnPicker
             ' A new DateTimeFormatInfo is invariant, so month names are in English. When no
             ' date is selected, ReturnMonth is 0 and GetMonthName throws.
             Dim dtfi As Globalization.DateTimeFormatInfo = New Globalization.DateTimeFormatInfo()
-            Dim rVal As String = dtfi.GetMonthName(ReturnMonth) & " " & ReturnYear.ToString
-
-            Return rVal
+            Return dtfi.GetMonthName(ReturnMonth) & " " & ReturnYear.ToString
         End Get
     End Property
 

@@ -114,15 +114,13 @@ Partial Class ScanWindowDynasoftV18
 
     Protected ReadOnly Property GetScannerPort() As String
         Get
-            Dim _returnVal As String = ExciseWebGlobal.GetDataLayer.Settings.ScanningUsesHTTPPostOnPortNumber.ToString
-            Return _returnVal
+            Return ExciseWebGlobal.GetDataLayer.Settings.ScanningUsesHTTPPostOnPortNumber.ToString
         End Get
     End Property
 
     Protected ReadOnly Property GetScannerPortIsSSL() As Boolean
         Get
-            Dim _returnVal As Boolean = ExciseWebGlobal.GetDataLayer.Settings.ScanningUsesHTTPPostWithSSL
-            Return _returnVal
+            Return ExciseWebGlobal.GetDataLayer.Settings.ScanningUsesHTTPPostWithSSL
         End Get
     End Property
 

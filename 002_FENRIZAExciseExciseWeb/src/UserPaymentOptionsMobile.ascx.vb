@@ -1113,8 +1113,7 @@ Partial Public Class UserPaymentOptionsMobile
             End If
         End If
 
-        Dim aReturn As String() = Split(bolSuccess.ToString & "|" & strResponse & "|" & strTypeOfPayment & "|" & Right(strLast4AccountNumber, 4) & "|" & strIssueNumber, "|")
-        Return aReturn
+        Return Split(bolSuccess.ToString & "|" & strResponse & "|" & strTypeOfPayment & "|" & Right(strLast4AccountNumber, 4) & "|" & strIssueNumber, "|")
     End Function
 #End Region
 

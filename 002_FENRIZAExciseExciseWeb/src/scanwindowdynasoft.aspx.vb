@@ -76,15 +76,13 @@ Public Class ScanWindowDynasoft
     Protected ReadOnly Property GetScannerPort() As String
         Get
             ' Port and SSL flag are read from settings on every access.
-            Dim portNumber As String = ExciseWebGlobal.GetDataLayer.Settings.ScanningUsesHTTPPostOnPortNumber.ToString
-            Return portNumber
+            Return ExciseWebGlobal.GetDataLayer.Settings.ScanningUsesHTTPPostOnPortNumber.ToString
         End Get
     End Property
 
     Protected ReadOnly Property GetScannerPortIsSSL() As Boolean
         Get
-            Dim isSSL As Boolean = ExciseWebGlobal.GetDataLayer.Settings.ScanningUsesHTTPPostWithSSL
-            Return isSSL
+            Return ExciseWebGlobal.GetDataLayer.Settings.ScanningUsesHTTPPostWithSSL
         End Get
     End Property
 
