@@ -39,7 +39,7 @@ Public Class EditQueries
         returnItem.Description = "New Added Query"
         returnItem.QueryType = "New"
         returnItem.QueryText = ""
-        returnItem.QueryGroup = ddlGroups.SelectedItem.Text.ToString
+        returnItem.QueryGroup = ddlGroups.SelectedItem.Text
         returnItem.QueryLayout = ""
         returnItem.ColumnControl = ""
         returnItem.Save()

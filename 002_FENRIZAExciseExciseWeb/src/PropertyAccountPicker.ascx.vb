@@ -358,7 +358,7 @@ Public Class PropertyAccountPicker
         If CIntFromObj(ddlAccounts.SelectedValue) <> 0 Then
             txtAccount.Text = CIntFromObj(ddlAccounts.SelectedValue)
         End If
-        Response.Redirect("Return.aspx?accountid=" & txtAccount.Text.ToString & "&addnew=1")
+        Response.Redirect("Return.aspx?accountid=" & txtAccount.Text & "&addnew=1")
     End Sub
 
 

@@ -318,7 +318,7 @@ Public Class ViewAuditLog
 
         If pnlGroup.Visible Then
             If ddlGroups.SelectedItem.Text <> strTable OrElse intRowID <> CIntFromObj(txtRowID.Text) Then
-                strTable = ddlGroups.SelectedItem.Text.ToString
+                strTable = ddlGroups.SelectedItem.Text
                 intRowID = CIntFromObj(txtRowID.Text)
 
                 Response.Redirect("~/Admin/ViewAuditLog.aspx?table=" + HttpUtility.UrlEncode(strTable) + "&rowid=" + intRowID.ToString + "&showdropdown=1")
