@@ -95,7 +95,7 @@ Partial Class GridPaymentsForReturnMobile
     Private Sub dgdPaymentAlloc_ItemDataBound(sender As Object, e As System.Web.UI.WebControls.DataGridItemEventArgs) Handles dgdPaymentAlloc.ItemDataBound
 
         If e.Item.ItemType = ListItemType.Item Or e.Item.ItemType = ListItemType.AlternatingItem Then
-            Dim pay As cPayment = _ReturnClass.Payments.GetByID(CInt(e.Item.Cells(0).Text))
+            Dim pay As cPayment = _ReturnClass.Payments.GetByID(CInt(e.Item.Cells(GFRColumns.ReceiptNumber).Text))
             Dim pallocNonReversal As cPaymentAllocation
             Dim pallocReversal As cPaymentAllocation = Nothing
             ' The non-reversal allocation is this payment's share of this return. A reversal
