@@ -495,7 +495,7 @@ INSERT INTO [tblSetting] ([SettingGroup], [SettingCategory], [SettingKey], [Sett
 GO
 INSERT INTO [tblSetting] ([SettingGroup], [SettingCategory], [SettingKey], [SettingDescription], [SettingValue], [DefaultValue], [SettingDataType]) VALUES ('Default', 'Admin', 'EnableAccountPaymentFrequencyChangeWarning', 'When Account Payment Frequency changes give Info Message.', 'true', 'true', 'Boolean')
 GO
--- Membership groups: tblRole.MembershipGroup lists their IDs (1 = administrators, EditAccount.8.aspx.vb:196; 4 = taxpayers, ExciseWebGlobal.vb CanEditAnotherUserByMembership).
+-- Membership groups: tblRole.MembershipGroup lists their IDs (1 = administrators, EditAccount.InitPage.aspx.vb:196; 4 = taxpayers, ExciseWebGlobal.vb CanEditAnotherUserByMembership).
 INSERT INTO [tblMembership] ([Active], [MembershipName], [MembershipDescription]) VALUES (1, 'Administrators', 'County administrators')
 GO
 INSERT INTO [tblMembership] ([Active], [MembershipName], [MembershipDescription]) VALUES (1, 'Staff', 'County staff')
