@@ -15,8 +15,8 @@ TDSPORT="${EXCISE_SQL_PORT:-1433}"
 CNF="$DATA/my.cnf"
 STANDIN_DIR="$ROOT/stubs/SqlServer"
 STANDIN_DLL="$STANDIN_DIR/bin/Release/net10.0/SqlServer.dll"
-SCHEMA="$ROOT/001_FENRIZAExciseRemoting/src/Database/Excise.Schema.sql"
-SEED="$ROOT/001_FENRIZAExciseRemoting/src/Database/Excise.Seed.sql"
+SCHEMA="$ROOT/FENRIZAExciseRemoting/Database/Excise.Schema.sql"
+SEED="$ROOT/FENRIZAExciseRemoting/Database/Excise.Seed.sql"
 export EXCISE_MYSQL="Server=127.0.0.1;Port=$MYPORT;Database=Excise;User ID=excise;Password=excise"
 
 mysql_root() { mariadb --no-defaults -S "$SOCK" -u root "$@"; }

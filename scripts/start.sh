@@ -2,14 +2,14 @@
 # Starts Excise on this machine, everything on 127.0.0.1: the database (scripts/db.sh: MariaDB + the SQL Server
 # stand-in), the SMTP sink (stubs/SmtpSink, mails kept in .data/mail), the payment servers stand-in
 # (stubs/PaymentServers), fastcgi-mono-server4 serving
-# 002_FENRIZAExciseExciseWeb/src and nginx in front of it (conf written to .data/ from scripts/nginx.conf.template).
+# FENRIZAExciseExciseWeb and nginx in front of it (conf written to .data/ from scripts/nginx.conf.template).
 #   start.sh         start all and stay in the foreground; Ctrl-C stops all
 #   start.sh stop    stop all (from another shell)
 set -euo pipefail
 cd "$(dirname "$0")/.."
 ROOT="$(pwd)"
 DATA="$ROOT/.data"
-SITE="$ROOT/002_FENRIZAExciseExciseWeb/src"
+SITE="$ROOT/FENRIZAExciseExciseWeb"
 HTTP_PORT="${EXCISE_HTTP_PORT:-8080}"
 FASTCGI_PORT="${EXCISE_FASTCGI_PORT:-9000}"
 SMTP_PORT="${EXCISE_SMTP_PORT:-2525}"

@@ -222,10 +222,10 @@ Public Class RunJobTests
         r.ReturnYear = 2026 : r.ReturnMonth = 10
         r.Save()
         Dim dir = New IO.DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
-        Do Until IO.Directory.Exists(IO.Path.Combine(dir.FullName, "002_FENRIZAExciseExciseWeb"))
+        Do Until IO.Directory.Exists(IO.Path.Combine(dir.FullName, "FENRIZAExciseExciseWeb"))
             dir = dir.Parent
         Loop
-        _dl.Globals.BaseReportPath = IO.Path.Combine(dir.FullName, "002_FENRIZAExciseExciseWeb", "src", "cr") & "/"
+        _dl.Globals.BaseReportPath = IO.Path.Combine(dir.FullName, "FENRIZAExciseExciseWeb", "cr") & "/"
         Dim template As New cLetterTemplate(_dl.DataBase, _dl.Globals)
         template.LoadByTemplateKey("RETURNREMINDER")
 

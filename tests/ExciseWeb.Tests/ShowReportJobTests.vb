@@ -13,10 +13,10 @@ Public Class ShowReportJobTests
         Dim dl As New ExciseDataLayer(True, DatabaseFixture.ConnectionString) With {.SettingsGroup = "Default"}
         Dim sKey As String = CallByName(dl.Settings, psSetting, CallType.Get)
         Dim dir = New IO.DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
-        Do Until IO.Directory.Exists(IO.Path.Combine(dir.FullName, "002_FENRIZAExciseExciseWeb"))
+        Do Until IO.Directory.Exists(IO.Path.Combine(dir.FullName, "FENRIZAExciseExciseWeb"))
             dir = dir.Parent
         Loop
-        Assert.True(IO.File.Exists(IO.Path.Combine(dir.FullName, "002_FENRIZAExciseExciseWeb", "src", "cr", sKey & ".rpt")), sKey)
+        Assert.True(IO.File.Exists(IO.Path.Combine(dir.FullName, "FENRIZAExciseExciseWeb", "cr", sKey & ".rpt")), sKey)
 
         Dim u As New cUser(dl.DataBase, dl.Globals) With {.UserCode = "report" & Guid.NewGuid.ToString("N").Substring(0, 10), .UserName = "Report Test", .RoleID = 3, .Active = True, .UserStatus = "A", .UserType = "Owner"}
         u.Save()

@@ -34,10 +34,10 @@ Public Class SignInJobTests
 
     Private Shared Function FindSite() As String
         Dim dir = New IO.DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
-        Do Until IO.File.Exists(IO.Path.Combine(dir.FullName, "002_FENRIZAExciseExciseWeb", "src", "web.config"))
+        Do Until IO.File.Exists(IO.Path.Combine(dir.FullName, "FENRIZAExciseExciseWeb", "web.config"))
             dir = dir.Parent
         Loop
-        Dim sSite As String = IO.Path.Combine(dir.FullName, "002_FENRIZAExciseExciseWeb", "src") & IO.Path.DirectorySeparatorChar
+        Dim sSite As String = IO.Path.Combine(dir.FullName, "FENRIZAExciseExciseWeb") & IO.Path.DirectorySeparatorChar
         AppDomain.CurrentDomain.SetData(".appVPath", "/")
         AppDomain.CurrentDomain.SetData(".appPath", sSite)
         Return sSite
