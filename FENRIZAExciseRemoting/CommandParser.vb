@@ -168,7 +168,7 @@ Public Class CommandParser
         End If
 
         ' Snaps to the first of the month, e.g. 3/17/2006 becomes 3/1/2006.
-        lStartDate = CDate(lStartDate.Month & "/1/" & lStartDate.Year)
+        lStartDate = New Date(lStartDate.Year, lStartDate.Month, 1)
         AppendHelp(lsb, "Loading All Active Accounts for Fixreturnholes... Since " & lStartDate.ToShortDateString)
 
         AppendHelp(lsb, ControlChars.NewLine)
@@ -224,6 +224,8 @@ Public Class CommandParser
                 AppendHelp(lsb, "Error Generating future Returns for Account " & lAcct.ID & ": " & ex.ToString())
                 AppendHelp(lsb, ControlChars.NewLine)
                 lError += 1
+            Finally
+                lAcct.Dispose()
             End Try
 
 
@@ -387,6 +389,8 @@ Public Class CommandParser
             Return lsb.ToString
         End If
         Dim lTables() As String = AdminTables
+        ' Foreign keys are re-added at the end of the script, after every table has been loaded.
+        Dim lsbKeys As New System.Text.StringBuilder
         If lTableTok >= 0 Then
             ' Any table name is accepted here, not only those in AdminTables.
             lTables = toks(lTableTok).Trim.Split(","c)
@@ -436,14 +440,14 @@ Public Class CommandParser
                                 ' and the NOCHECK CONSTRAINT line leaves it disabled. GO is a
                                 ' batch separator for sqlcmd and Management Studio, not for the
                                 ' server, so the script must be run through such a tool.
-                                lsb.AppendLine("ALTER TABLE [dbo].[tblCommunity]  WITH NOCHECK ADD  CONSTRAINT [FK_tblCommunity_tblDistrict] FOREIGN KEY([DistrictID])")
-                                lsb.AppendLine("REFERENCES [dbo].[tblDistrict] ([DistrictID])")
-                                lsb.AppendLine("GO")
-                                lsb.AppendLine("ALTER TABLE [dbo].[tblCommunity] NOCHECK CONSTRAINT [FK_tblCommunity_tblDistrict]")
+                                lsbKeys.AppendLine("ALTER TABLE [dbo].[tblCommunity]  WITH NOCHECK ADD  CONSTRAINT [FK_tblCommunity_tblDistrict] FOREIGN KEY([DistrictID])")
+                                lsbKeys.AppendLine("REFERENCES [dbo].[tblDistrict] ([DistrictID])")
+                                lsbKeys.AppendLine("GO")
+                                lsbKeys.AppendLine("ALTER TABLE [dbo].[tblCommunity] NOCHECK CONSTRAINT [FK_tblCommunity_tblDistrict]")
 
 
                             Case "tbldistrict"
-                                lsb.AppendLine("ALTER TABLE [dbo].[tblDistrict]  WITH NOCHECK ADD  CONSTRAINT [FK_tblDistrict_tblTaxAuthority] FOREIGN KEY([TaxAuthorityID])" & Environment.NewLine & _
+                                lsbKeys.AppendLine("ALTER TABLE [dbo].[tblDistrict]  WITH NOCHECK ADD  CONSTRAINT [FK_tblDistrict_tblTaxAuthority] FOREIGN KEY([TaxAuthorityID])" & Environment.NewLine & _
                                                 "REFERENCES [dbo].[tblTaxAuthority] ([TaxAuthorityID])" & Environment.NewLine & _
                                                 "GO" & Environment.NewLine & _
                                                 "ALTER TABLE [dbo].[tblDistrict] NOCHECK CONSTRAINT [FK_tblDistrict_tblTaxAuthority]")
@@ -472,6 +476,7 @@ Public Class CommandParser
                 End Try
             End If
         Next
+        lsb.Append(lsbKeys.ToString)
         Return lsb.ToString
     End Function
     Public Function cmdListSettings(ByVal psArgs As String) As String
