@@ -297,10 +297,17 @@ Public Class cNoteCategory
 		'ON a SAVE that has changed the Code AUTO UPDATE any notes
 		If HasFieldChanged("Code") = True Then
 			' The notes are loaded and saved through their own collection, sharing this item's _DB
-			' and GlobalClass. They are filtered by the value Me.Code holds at this point, which
-			' is already the value assigned through the setter.
+			' and GlobalClass. They are filtered by the Code still stored for this category, read
+			' before the category row is written.
+			Dim sOldCode As String = Me.Code
+			Dim cOldColl As New cNoteCategories(_DB, GlobalClass)
+			cOldColl.LoadByNoteCategoryID(Me.NoteCategoryID)
+			Dim oOld As cNoteCategory = cOldColl.GetByNoteCategoryID(Me.NoteCategoryID)
+			If oOld IsNot Nothing Then
+				sOldCode = oOld.Code
+			End If
 			Dim cNoteColl As New cNotes(_DB, GlobalClass)
-			cNoteColl.LoadByNoteCategory(Me.Code)
+			cNoteColl.LoadByNoteCategory(sOldCode)
 			For Each oItem As cNote In cNoteColl
 				oItem.NoteCategory = Me.Code	'Trigger account modified for all these that will be auto-updated...
 			Next

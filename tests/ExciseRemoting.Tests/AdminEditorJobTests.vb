@@ -55,6 +55,28 @@ Public Class AdminEditorJobTests
         Assert.Contains("<Description>After</Description>", CStr(audit("NewXml")))
     End Sub
 
+    ' EditNoteCategories: a category whose code is changed takes its notes along to the new code.
+    <Fact>
+    Public Sub NoteCategoryCodeChange_MovesItsNotes()
+        Dim code As String = "N" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Dim category As New cNoteCategory(_dl.DataBase, _dl.Globals)
+        category.Code = code
+        category.Description = "Test category"
+        category.Save()
+        Dim note As New cNote(_dl.DataBase, _dl.Globals)
+        note.NoteText = "Filed under the old code"
+        note.NoteCategory = code
+        note.Save()
+
+        category.Code = code & "X"
+        category.Save(Now)
+        Dim again As New cNote(_dl.DataBase, _dl.Globals)
+        again.Load(note.ID)
+        note.Delete(True)
+        category.Delete(True)
+        Assert.Equal(code & "X", again.NoteCategory)
+    End Sub
+
     ' PopupForms/GridResults.aspx?obj=editreq&s1=<page>&edit=tblFieldDefault: the seeded query
     ' lists the page's field defaults with the key, table and field first (made read-only there).
     <Fact>
