@@ -82,6 +82,7 @@ Public Class ExciseDataLayer
         ' advancing to 1 Feb recalculates January.
         RecalculateMonthYearHistory(pAccountingDate.PrimaryDate.Year, pAccountingDate.PrimaryDate.Month)
         Me.LastGlobalLoadTime = FENRIZATime.Now()
+        Return True
     End Function
 
     Public Function RecalculateMonthYearHistory(pYear As Integer, pMonth As Integer, Optional bUpdateHistoryTable As Boolean = True) As Decimal
@@ -123,11 +124,11 @@ Public Class ExciseDataLayer
             Dim bCreate As Boolean = False
             Select Case dr.RowState
                 Case DataRowState.Added
-                    ' The first row that is not Modified ends the whole Sub, so later rows in the
-                    ' table are not sent, even if they are Modified.
-                    Exit Sub
+                    ' Rows that are not Modified are skipped, and later Modified rows in the
+                    ' table are still sent.
+                    Continue For
                 Case DataRowState.Deleted
-                    Exit Sub
+                    Continue For
                 Case DataRowState.Modified
                     dr.BeginEdit()
                     dr("ModifyByUserID") = CurrentUser.UserID
@@ -135,7 +136,7 @@ Public Class ExciseDataLayer
                     dr.EndEdit()
 
                 Case DataRowState.Detached, DataRowState.Unchanged
-                    Exit Sub
+                    Continue For
 
             End Select
             For Each dc As DataColumn In dr.Table.Columns
@@ -309,10 +310,9 @@ Public Class ExciseDataLayer
 
     Public Sub AddReference(pRef As String)
         Try
-            ' Needs _References to hold an array already. While it is Nothing, GetUpperBound fails
-            ' and the failure is rethrown as an ApplicationException. The array overload can
-            ' create it.
-            Dim iBounds As Integer = Me._References.GetUpperBound(0)
+            ' While _References is Nothing, a new one-entry array is created. Other failures are
+            ' rethrown as an ApplicationException.
+            Dim iBounds As Integer = If(Me._References Is Nothing, -1, Me._References.GetUpperBound(0))
             ReDim Preserve Me._References(iBounds + 1)
             Me._References(iBounds + 1) = pRef
 
@@ -526,11 +526,13 @@ Public Class ExciseDataLayer
             Dim fromAddress = Globals.Settings.EmailFromAddress
             Dim from As System.Net.Mail.MailAddress = New System.Net.Mail.MailAddress(Globals.Settings.EmailFromAddress, Globals.Settings.EmailFromName)
             Dim [to] As System.Net.Mail.MailAddress = New System.Net.Mail.MailAddress(psEmail)
-            Dim message As Net.Mail.MailMessage = New System.Net.Mail.MailMessage(from, [to])
-            message.Body = psBody
-            message.Subject = psSubject
-            Dim client As System.Net.Mail.SmtpClient = New System.Net.Mail.SmtpClient(My.Settings.EmailServerAddress)
-            client.Send(message)
+            Using message As Net.Mail.MailMessage = New System.Net.Mail.MailMessage(from, [to])
+                message.Body = psBody
+                message.Subject = psSubject
+                Using client As System.Net.Mail.SmtpClient = New System.Net.Mail.SmtpClient(My.Settings.EmailServerAddress)
+                    client.Send(message)
+                End Using
+            End Using
         Catch ex As Exception
             ' Every failure, including a malformed address, comes back as False and is not logged.
             Return False
