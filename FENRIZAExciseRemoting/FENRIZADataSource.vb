@@ -71,8 +71,10 @@ Public Class FENRIZADataSourceView
     Protected Function GetDataLayer() As ExciseDataLayer
         Dim tDL As ExciseDataLayer = Nothing
         If Not System.Web.HttpContext.Current Is Nothing Then
-            Dim psCache As String = "DL_" & System.Web.HttpContext.Current.Session.SessionID
-            tDL = CType(System.Web.HttpContext.Current.Cache(psCache), ExciseDataLayer)
+            If Not System.Web.HttpContext.Current.Session Is Nothing Then
+                Dim psCache As String = "DL_" & System.Web.HttpContext.Current.Session.SessionID
+                tDL = CType(System.Web.HttpContext.Current.Cache(psCache), ExciseDataLayer)
+            End If
             If tDL Is Nothing Then
                 tDL = CType(System.Web.HttpContext.Current.Application("ExciseAppRemoteObject"), ExciseDataLayer)
             End If
@@ -130,14 +132,20 @@ Public Class FENRIZADataSourceView
 
         ' Raised after the parameters are added, so Selecting handlers can see and change
         ' them.
-        OnSelecting(New System.Web.UI.WebControls.SqlDataSourceSelectingEventArgs(lcCommand, arguments))
+        Dim selectingArgs As New System.Web.UI.WebControls.SqlDataSourceSelectingEventArgs(lcCommand, arguments)
+        OnSelecting(selectingArgs)
+        If selectingArgs.Cancel Then Return Nothing
 
         ' DataSet mode loads every row first and returns a reader over the in-memory copy.
         If owner.DataSourceMode = System.Web.UI.WebControls.SqlDataSourceMode.DataSet Then
             Dim ds As DataSet = tDL.DataBase.GetDataSet(lcCommand, False)
+            OnSelected(New System.Web.UI.WebControls.SqlDataSourceStatusEventArgs(lcCommand,
+                    If(ds.Tables.Count > 0, ds.Tables(0).Rows.Count, 0), Nothing))
             Return ds.CreateDataReader()
         Else
-            Return tDL.DataBase.GetDataReader(lcCommand)
+            Dim reader As System.Collections.IEnumerable = tDL.DataBase.GetDataReader(lcCommand)
+            OnSelected(New System.Web.UI.WebControls.SqlDataSourceStatusEventArgs(lcCommand, 0, Nothing))
+            Return reader
         End If
     End Function
 
@@ -150,7 +158,7 @@ Public Class FENRIZADataSourceView
     Protected Overrides Sub OnSelected(ByVal e As System.Web.UI.WebControls.SqlDataSourceStatusEventArgs)
         Me.selectCommand = e.Command
         Me.selectException = e.Exception
-
+        MyBase.OnSelected(e)
     End Sub
 
     Protected Overrides Sub OnSelecting(ByVal e As System.Web.UI.WebControls.SqlDataSourceSelectingEventArgs)
@@ -175,12 +183,15 @@ Public Class FENRIZADataSourceView
 
         Dim row As SharedRemoting.FENRIZABaseClassItem = _
             DirectCast(CreateClassByName(owner.FENRIZAClassName, tDL), SharedRemoting.FENRIZABaseClassItem)
-        Dim lnRetVal As Integer = -1
+        Dim lnRetVal As Integer = 0
         ' The key is looked up under the row class's IDFieldName, so the control's
         ' DataKeyNames must include that name. A missing key converts to 0.
         row.Load(CInt(keys(row.IDFieldName)))
         ' Deletes only when a row was found. The instance is disposed either way.
-        If row.ID > 0 Then row.Delete(True)
+        If row.ID > 0 Then
+            row.Delete(True)
+            lnRetVal = 1
+        End If
         row.Dispose()
 
         Return lnRetVal
@@ -204,7 +215,7 @@ Public Class FENRIZADataSourceView
 
         Dim row As SharedRemoting.FENRIZABaseClassItem = _
             DirectCast(CreateClassByName(owner.FENRIZAClassName, tDL), SharedRemoting.FENRIZABaseClassItem)
-        Dim lnRetVal As Integer = -1
+        Dim lnRetVal As Integer = 0
         row.Load(CInt(keys(row.IDFieldName)))
         If row.ID > 0 Then
 
@@ -214,8 +225,8 @@ Public Class FENRIZADataSourceView
                 row.FieldByName(de.Key) = de.Value
             Next
 
+            lnRetVal = row.Save()
         End If
-        lnRetVal = row.Save()
         row.Dispose()
 
         Return lnRetVal
@@ -235,6 +246,7 @@ Public Class FENRIZADataSourceView
             x = Me.GetType().Assembly.CreateInstance("FENRIZA.Excise.Remoting." & psName, True,
                     System.Reflection.BindingFlags.Instance Or System.Reflection.BindingFlags.Public, Nothing,
                     testArgs, System.Globalization.CultureInfo.CurrentCulture, Nothing)
+            If x Is Nothing Then Throw New TypeLoadException("Type not found.")
             Return x
 
         Catch e As Exception
