@@ -828,7 +828,7 @@ Public Class PaymentProviders
                 .AmountDue = creditInfo.AmountDue,
                 .BusinessName = creditInfo.BusinessName,
                 .City = creditInfo.City,
-                .Email = creditInfo.City,
+                .Email = creditInfo.Email,
                 .Name = creditInfo.Name,
                 .PaymentCategory = creditInfo.PaymentCategory,
                 .PaymentItemType = creditInfo.PaymentItemType,
@@ -1668,7 +1668,7 @@ Public Class PaymentProviders
                             cPaySimpleLog.PSReponse(ePay, _result, True)
                             Dim errMsg As String = ex.Message.ToLower
                             If errMsg.Contains("error in micr") _
-                                OrElse ex.Message.Contains("invalid routing number") Then
+                                OrElse errMsg.Contains("invalid routing number") Then
                                 ResponseText =
                                     "Your transaction failed.  Your Routing or Account Number is Invalid, please check your entered numbers."
                                 LogException(ex, "Failure Processing Online Payment for User " & Me.PayingUser.UserCode & " for amount of " & decAmount.ToString("$0.00") & " ResponseText: " & ResponseText,
@@ -1853,9 +1853,9 @@ Public Class PaymentProviders
             Dim AccountNumber As String =
                 Me.CheckAccountNumber
             Dim AccountType As String =
-                ""
+                Me.CheckOrSavings
             Dim BankName As String =
-                ""
+                Me.BankName
             Dim NameOnCheck As String =
                 Me.CheckAccountHolderName
             Dim eCheckType As String =
@@ -1943,8 +1943,9 @@ Public Class PaymentProviders
                     New StreamWriter(myWebRequest.GetRequestStream)
                 objStreamWriter.Write(cmdPost)
             Catch ex As Exception
+                LogException(ex, ex.Message, TraceEventType.Error)
             Finally
-                objStreamWriter.Close()
+                If objStreamWriter IsNot Nothing Then objStreamWriter.Close()
             End Try
 
             Dim myWebResponse As HttpWebResponse =
@@ -1960,6 +1961,9 @@ Public Class PaymentProviders
                   New StreamReader(myResponseStream, encode)
             strResponse =
                 myStreamReader.ReadToEnd
+            myStreamReader.Close()
+            myResponseStream.Close()
+            myWebResponse.Close()
 
             ' Reply fields by position: 0 response code, 1 subcode, 2 reason code, 3 reason text,
             ' 4 auth code, 5 AVS code, 6 transaction id. A reply with fewer than seven fields
@@ -1996,10 +2000,6 @@ Public Class PaymentProviders
                     x_avs_code &=
                         "<li>AVS error.<br />"
             End Select
-
-            myStreamReader.Close()
-            myResponseStream.Close()
-            myWebResponse.Close()
 
             Select Case x_response_code
                 ' Only code "1" is accepted. Every other code shows the reason text plus any AVS
@@ -2305,7 +2305,7 @@ Public Class PaymentProviders
                         strErrMsg &=
                             Environment.NewLine
                         strErrMsg &=
-                            (New StreamReader(ex.Response.GetResponseStream).ReadToEnd)
+                            If(ex.Response Is Nothing, ex.Message, New StreamReader(ex.Response.GetResponseStream).ReadToEnd)
                         cPaySimpleLog.PSException(strErrMsg)
                         returnStrings =
                             Split(bolCommunicationFailure.ToString & "|" &
@@ -2663,6 +2663,9 @@ Public Class PaymentProviders
                     "Routing Number is required." & Environment.NewLine
                 cPaySimpleLog.PSAskInfo(errorMsg, 0)
             End If
+            If errorMsg <> String.Empty Then
+                Return Split("False|Transaction Failed.  " & errorMsg & "||||", "|")
+            End If
 
             Dim sourceKey As String =
                 Settings.SourceKey
@@ -2868,7 +2871,7 @@ Public Class PaymentProviders
                             cPaySimpleLog.PSReponse(ePay, _result, True)
                             Dim errMsg As String = ex.Message.ToLower
                             If errMsg.Contains("error in micr") _
-                                OrElse ex.Message.Contains("invalid routing number") Then
+                                OrElse errMsg.Contains("invalid routing number") Then
                                 ResponseText =
                                     "Your transaction failed.  Your Routing or Account Number is Invalid, please check your entered numbers."
                                 LogException(ex, "Failure Processing Online Payment for User " & Me.PayingUser.UserCode & " for amount of " & decAmount.ToString("$0.00") & " ResponseText: " & ResponseText,
@@ -2963,13 +2966,15 @@ Public Class PaymentProviders
             End If
         Catch webEx As WebException
             sbErrors.AppendLine(webEx.Message)
-            Dim errorMsg As String =
-                New StreamReader(webEx.Response.GetResponseStream).ReadToEnd
-            Dim errorObject As EGov18ErrorResponse = JsonConvert.DeserializeObject(Of EGov18ErrorResponse)(errorMsg)
-            If Not errorObject.error Is Nothing Then
-                sbErrors.AppendLine(errorObject.error.message)
-            Else
-                sbErrors.AppendLine(errorMsg)
+            If webEx.Response IsNot Nothing Then
+                Dim errorMsg As String =
+                    New StreamReader(webEx.Response.GetResponseStream).ReadToEnd
+                Dim errorObject As EGov18ErrorResponse = JsonConvert.DeserializeObject(Of EGov18ErrorResponse)(errorMsg)
+                If Not errorObject.error Is Nothing Then
+                    sbErrors.AppendLine(errorObject.error.message)
+                Else
+                    sbErrors.AppendLine(errorMsg)
+                End If
             End If
         Catch ex As Exception
             sbErrors.AppendLine(ex.Message)
@@ -3346,10 +3351,9 @@ Public Class PaymentProviders
                     False
                 strStatusCode =
                     "Failed"
-                ' When the exception has no response, reading it throws out of this catch.
-                ' ProcessEGov18 then turns that into a failure array.
+                ' When the exception has no response, the exception message is used instead.
                 Dim respString As String =
-                        (New StreamReader(webException.Response.GetResponseStream).ReadToEnd & "")
+                        (If(webException.Response Is Nothing, webException.Message, New StreamReader(webException.Response.GetResponseStream).ReadToEnd) & "")
                 Dim EGovMessage As String =
                         ""
                 Dim EGov_auth_code As String =
@@ -3899,7 +3903,7 @@ Public Class PaymentProviders
             ' only to sbErrors and the log.
             sbErrors.AppendLine(webException.Message & "     ")
             Dim errClean As String =
-                    (New StreamReader(webException.Response.GetResponseStream).ReadToEnd)
+                    If(webException.Response Is Nothing, "", New StreamReader(webException.Response.GetResponseStream).ReadToEnd)
             sbErrors.AppendLine(errClean)
         Catch ex As Exception
             sbErrors.AppendLine(ex.Message)
@@ -4229,7 +4233,7 @@ Public Class PaymentProviders
                 String.Format("{0}-{1}-{2}", ePay.RefNum, ePay.Amount, ex.Message)
             cPaySimpleLog.PSException(LogMsg)
         Finally
-            cPaySimpleLog.PSMessage("usercode", "END", "END ProcessBILL2PAY2020API", String.Format("{0}-{1}-{2}", ePay.RefNum, returnStrings(0), returnStrings(1)))
+            If returnStrings IsNot Nothing Then cPaySimpleLog.PSMessage("usercode", "END", "END ProcessBILL2PAY2020API", String.Format("{0}-{1}-{2}", ePay.RefNum, returnStrings(0), returnStrings(1)))
         End Try
         Return returnStrings
     End Function
