@@ -36,9 +36,9 @@ Public Class RightsCustom
                 sSQLCount = sSQLCount.Replace("__RightName__", itm)
 
                 ' create the command object with the verify checking connection string
-                Dim con As SqlClient.SqlConnection = New SqlClient.SqlConnection(dl.GetConnection())
+                Using con As SqlClient.SqlConnection = New SqlClient.SqlConnection(dl.GetConnection())
                 con.Open()
-                Dim cmdSearchForRightExist As SqlClient.SqlCommand = New SqlClient.SqlCommand(sSQLCount, con)
+                Using cmdSearchForRightExist As SqlClient.SqlCommand = New SqlClient.SqlCommand(sSQLCount, con)
 
                 ' Count(*) always returns one row, so the scalar is never null.
                 Dim intExists As Integer = cmdSearchForRightExist.ExecuteScalar()
@@ -52,6 +52,8 @@ Public Class RightsCustom
                         intDBRowCount = intDBRowCount + runinsert.ExecuteNonQuery()
                     End Using
                 End If
+                End Using
+                End Using
 
                 ' Advanced for every name, whether inserted or not, to keep the index aligned
                 ' with listPairs.
