@@ -92,7 +92,7 @@ Imports FENRIZA.Excise
        ''' </summary>
        Public Function GetEncryptedData() As String
            If Me.ID > 0 Then
-               Dim sSQL As String = "SELECT DecryptByPassPhrase(@passphrase,CountyBankAccount) FROM " & Me.GetTableName & " WITH(NOLOCK) WHERE " & Me.IDFieldName & " = @" & Me.IDFieldName
+               Dim sSQL As String = "SELECT CAST(DecryptByPassPhrase(@passphrase,CountyBankAccount) as varchar(max)) FROM " & Me.GetTableName & " WITH(NOLOCK) WHERE " & Me.IDFieldName & " = @" & Me.IDFieldName
                Dim cmd As DbCommand = Me._DB.GetCommand(sSQL)
                cmd.Parameters.Add(Me._DB.Param("passphrase", GlobalClass.AccountInfoKey))
                cmd.Parameters.Add(Me._DB.Param(Me.IDFieldName, Me.ID, DbType.Int32))
