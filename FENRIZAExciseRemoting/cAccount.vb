@@ -397,7 +397,7 @@ Public Class cAccount
     Public Overrides Function Save() As Integer
         ' The base save runs first so a new account has its ID before the notes are relinked to
         ' it.
-        MyBase.Save()
+        Dim iReturnValue As Integer = MyBase.Save()
 
         If Not _Notes Is Nothing Then
             ' Blank notes are marked deleted before the save. NoteLinkID is reassigned for notes
@@ -411,6 +411,7 @@ Public Class cAccount
         If Not _Documents Is Nothing Then
             _Documents.Save()
         End If
+        Return iReturnValue
 
 
     End Function
@@ -865,6 +866,7 @@ Public Class cAccount
         Dim i As Integer = 0
 
         _DB.PushTrans("UseSubAccountsOnReturns")
+        Try
         For Each r As cReturn In Me.Returns
             ' Only returns never submitted (SubmittedDate still MinValue) are changed. Each is
             ' saved inside the one "UseSubAccountsOnReturns" transaction and counted.
@@ -874,7 +876,9 @@ Public Class cAccount
                 r.Save()
             End If
         Next
-        _DB.PopTrans()
+        Finally
+            _DB.PopTrans()
+        End Try
         Return i
     End Function
 
@@ -1492,6 +1496,7 @@ Public Class cAccount
 
         ' Both allocation saves and both credit resaves happen between PushTrans and PopTrans.
         _DB.PushTrans("CreditTransfer")
+        Try
         Dim originalUserAllocation As cPaymentAllocation = Me.PaymentAllocations.CreateNew()
         Dim newAccountallocation As cPaymentAllocation = pDestinationAccount.PaymentAllocations.CreateNew()
         originalUserAllocation.AllocationAccountID = ID()
@@ -1521,7 +1526,9 @@ Public Class cAccount
         ResaveAvailableCredit()
         pDestinationAccount.ResaveAvailableCredit()
 
-        _DB.PopTrans()
+        Finally
+            _DB.PopTrans()
+        End Try
         Return transferAmount
 
     End Function
@@ -1574,7 +1581,7 @@ Public Class cAccount
         ' iStartBadSeries holds the highest ID read, and any difference from the identity value is
         ' reported.
         If iStartBadSeries <> iIdent Then
-            sTablIdentProb &= "Report to FENRIZA that tblAccount IDENT_CURRENT is greater than expected.  " & iPrev & " -> " & iIdent & "."
+            sTablIdentProb &= "Report to FENRIZA that tblAccount IDENT_CURRENT is greater than expected.  " & iStartBadSeries & " -> " & iIdent & "."
 
         End If
 

@@ -243,7 +243,7 @@ Public Class cPayment
     Public Overrides Function Save() As Integer
         ' The base record is saved first so that a new payment has an ID before its notes are
         ' linked to it.
-        MyBase.Save()
+        Dim iReturnValue As Integer = MyBase.Save()
 
         ' Only collections that were loaded are saved. Blank notes are marked deleted rather than
         ' stored.
@@ -259,6 +259,7 @@ Public Class cPayment
         If Not _Documents Is Nothing Then
             _Documents.Save()
         End If
+        Return iReturnValue
     End Function
 
     Public Function IsValid() As Boolean
