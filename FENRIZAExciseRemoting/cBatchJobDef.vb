@@ -165,9 +165,15 @@ Public Class cBatchJobDef
             ' be Nothing; the field starts as String.Empty.
             If SpecialScheduleRule.ToLower = "DAYLATE".ToLower Then
                 ' specifcally days
-                If (ptDate.Date = (GlobalClass.PeriodRates.GetByPeriod(ptDate.Year, ptDate.Month).DueDate.Date)) Then
-                    ' Under DAYLATE the date must equal the DueDate of the period for the same
-                    ' year and month. On every other day the job does not match, and the field
+                ' A period's DueDate usually falls in the following month (period 1/2025 is due
+                ' 2/20/2025), so the day before is compared with every period's DueDate.
+                Dim bDueDayBefore As Boolean = False
+                For Each oRate As cPeriodRate In GlobalClass.PeriodRates
+                    If oRate.DueDate.Date = ptDate.AddDays(-1).Date Then bDueDayBefore = True
+                Next
+                If bDueDayBefore Then
+                    ' Under DAYLATE the day before the date must equal the DueDate of a period.
+                    ' On every other day the job does not match, and the field
                     ' rules below can only narrow that further.
                     bReturn = True
                 Else

@@ -210,6 +210,19 @@ Public Class RunJobTests
         If def IsNot Nothing Then def.Delete(True)
     End Sub
 
+    ' A DAYLATE job is scheduled on the day after returns are due (October 2026 is due 2026-11-20).
+    <Theory>
+    <InlineData(20, False)>
+    <InlineData(21, True)>
+    Public Sub DayLateJob_IsScheduledTheDayAfterTheDueDate(day As Integer, scheduled As Boolean)
+        Dim def As New cBatchJobDef(_dl.DataBase, _dl.Globals)
+        def.Name = "DayLate"
+        def.SpecialScheduleRule = "DAYLATE"
+        def.DayOfMonth = "*" : def.Month = "*" : def.DayOfWeek = "*"
+        def.Enabled = True
+        Assert.Equal(scheduled, def.IsScheduledOn(New Date(2026, 11, day)))
+    End Sub
+
     ' The seeded Return Reminders job (template RETURNREMINDER, cr/ReturnReminder.rpt): a letter for an account with
     ' an unsubmitted return past its due date (October 2026, due 2026-11-20), none once that return is filed.
     <Theory>
