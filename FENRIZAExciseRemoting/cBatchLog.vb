@@ -107,7 +107,7 @@ Public Class cBatchLog : Inherits ExciseBaseDataItem
         isANewTaxYear = False
         monthnh = Date.Now.Month
         If monthnh = 10 Or monthnh = 11 Or monthnh = 12 Then
-            isANewTaxYear = False
+            isANewTaxYear = True
         End If
         Return isANewTaxYear
     End Function
@@ -145,8 +145,9 @@ Public Class cBatchLog : Inherits ExciseBaseDataItem
 
             rowcount = Me._DB.ExecuteNonQuery(contstr)
         Catch ex As Exception
-            ' The exception is only logged, not rethrown or counted, so Conduct does not see this
-            ' step as failed.
+            ' The exception is logged and counted, not rethrown, so Conduct reports this step
+            ' with WARNINGS.
+            Me._ErrorCount += 1
             lsb.Append(ex)
         Finally
             If lsb.Length > 0 Then AddLogLine(lsb.ToString)
