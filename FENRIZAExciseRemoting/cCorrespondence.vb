@@ -36,7 +36,7 @@ Public Class cCorrespondence
     ''' touched.
     ''' </summary>
     Public Overrides Function Save() As Integer
-        MyBase.Save()
+        Dim lResult As Integer = MyBase.Save()
         If Not _Notes Is Nothing Then
             _Notes.MarkBlankNotesAsDeleted()
             For Each lItem As cNote In _Notes
@@ -44,6 +44,7 @@ Public Class cCorrespondence
             Next
             _Notes.Save()
         End If
+        Return lResult
     End Function
 
     ''' <summary>
@@ -124,7 +125,7 @@ Public Class cCorrespondence
         ' A template whose ID is not above zero is rejected too, reported with
         ' ArgumentNullException.
         If ptTemplate Is Nothing OrElse Not (ptTemplate.ID > 0) Then
-            Throw New System.ArgumentNullException("Invalid Letter Template Object passed to InitFromTemplate", "ptTemplate")
+            Throw New System.ArgumentNullException("ptTemplate", "Invalid Letter Template Object passed to InitFromTemplate")
         End If
 
         Me.CorrespondenceHTML = ptTemplate.TemplateHTML
@@ -263,7 +264,7 @@ Public Class cCorrespondence
     ''' </summary>
     Public Sub AddAttachments(myEmail As FENRIZA.[Shared].Utilities.SendEmail, ByVal templateKey As String, tAttchFromDbList As List(Of System.Net.Mail.Attachment), staticFiles As String)
         Dim lstAllPosibleAttachments As New System.Collections.Specialized.StringCollection
-        staticFiles = staticFiles.Replace(";", ";")
+        staticFiles = staticFiles.Replace(";", ",")
         ' staticFiles is a comma-separated list matched case-insensitively against file names.
         ' An empty list matches nothing, since blank folder names are never returned.
         Dim staticFilesList = staticFiles.ToLower.Split(","c)
@@ -339,7 +340,7 @@ Public Class cCorrespondence
                 Case "jpg", "jpeg" : lcContentType = "image/jpeg"
                 Case "gif" : lcContentType = "image/GIF"
                 Case "pdf" : lcContentType = "Application/pdf"
-                Case "docx" : lcContentType = "Application/vnd.word"
+                Case "docx" : lcContentType = "Application/vnd.openxmlformats-officedocument.wordprocessingml.document"
             End Select
         End If
         Return lcContentType
@@ -439,6 +440,7 @@ Public Class cCorrespondence
                 Dim MStream As System.IO.Stream = New MemoryStream(data)
                 lAttachment = New System.Net.Mail.Attachment(MStream, lAttachmentName, "Application/pdf")
             End Using
+            DeleteFile(lcTempFileName)
         Catch ex As Exception
             hasErrors = True
             lAttachment = tAttchFromDb
@@ -616,12 +618,12 @@ Public Class cCorrespondence
                 ' The sent name gets a MMddyyyy HH_mm timestamp and spaces become underscores.
                 ' AccountID is prefixed unless the name already contains it as a substring.
                 Dim newDateFormatted = DateTime.Now.ToString("MMddyyyy HH_mm")
-                Dim AttachmentFileName As String = String.Format("{0}_{1}.{2}",
+                Dim AttachmentFileName As String = String.Format("{0}_{1}{2}",
                     System.IO.Path.GetFileNameWithoutExtension(bytAttachmentFileIfPresent.Name),
                     newDateFormatted,
                     System.IO.Path.GetExtension(bytAttachmentFileIfPresent.Name)).Replace(" ", "_")
                 If AttachmentFileName.Contains(Me.AccountID.ToString) = False Then
-                    AttachmentFileName = String.Format("{0}_{1}_{2}.{3}",
+                    AttachmentFileName = String.Format("{0}_{1}_{2}{3}",
                         Me.AccountID,
                         System.IO.Path.GetFileNameWithoutExtension(bytAttachmentFileIfPresent.Name),
                         newDateFormatted,
@@ -1066,8 +1068,8 @@ Public Class cCorrespondence
     End Function
 
     Public Function HasEmail() As Boolean
-        ' "@" must be at index 2 or later: "ab@x" counts, "a@x" does not.
-        Return (Me.SendEmails.IndexOf("@") > 1)
+        ' "@" must be at index 1 or later: "a@x" counts, "@x" does not.
+        Return (Me.SendEmails.IndexOf("@") > 0)
     End Function
 
     ''' <summary>
@@ -1329,6 +1331,7 @@ Public Class cCorrespondence
                 ValueChanged("SendMethods", _SendMethods, Value)
                 If Value.Trim.Length < _SendMethods.Length Then
                     Dim lNthing As Integer = 9
+                    _SendMethods = Value.Trim
                 Else
                     _SendMethods = Value.Trim
                 End If
