@@ -42,6 +42,7 @@ Public Class cCorrespondences
 		cmd.Parameters.Add(_DB.Param("@AutoSendDate", ptDate.AddDays(1).Date))
 
 		Load(cmd)
+		cmd.Dispose()
 
 			Return strSQL
 
@@ -65,6 +66,7 @@ Public Class cCorrespondences
 		cmd.Parameters.Add(_DB.Param("@AutoSendDate", ptDate.AddDays(1).Date))
 
 		Load(cmd)
+		cmd.Dispose()
 
 		Return strSQL
 
