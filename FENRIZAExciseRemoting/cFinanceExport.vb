@@ -26,8 +26,8 @@ Public Class cFinanceExport
        ''' </summary>
        Public Sub AddReference(ByVal pRef As String)
            Try
-               Dim LastRef As Integer
-               LastRef = _References.GetUpperBound(0)
+               Dim LastRef As Integer = -1
+               If _References IsNot Nothing Then LastRef = _References.GetUpperBound(0)
                ReDim Preserve _References(LastRef + 1)
                _References(LastRef + 1) = pRef
            Catch ex As Exception
