@@ -441,10 +441,11 @@ Public Class cGlobal
                 Try
                     Dim pField As System.Reflection.FieldInfo
                     ' Every GlobalItem property needs a private instance field named "_" plus the
-                    ' property name, case ignored, for example Districts and _Districts. If no
-                    ' such field exists, GetField returns Nothing, SetValue throws, and the catch
+                    ' property name, case ignored, for example Districts and _Districts, or else a
+                    ' private instance field of the property's type. If no such field exists,
+                    ' GetGlobalField returns Nothing, SetValue throws, and the catch
                     ' turns that into the ApplicationException below.
-                    pField = Me.GetType.GetField(sFieldName, BindingFlags.IgnoreCase + BindingFlags.Instance + BindingFlags.NonPublic)
+                    pField = GetGlobalField(pProp)
                     pField.SetValue(Me, Nothing)
                 Catch ex As Exception
                     Throw New System.ApplicationException("Member " & pProp.Name & " does not exist, make sure property name (" & _
@@ -454,6 +455,15 @@ Public Class cGlobal
             End If
         Next
     End Sub
+    Private Function GetGlobalField(ByVal pProp As PropertyDescriptor) As FieldInfo
+        Dim pField As FieldInfo = Me.GetType.GetField("_" & pProp.Name, BindingFlags.IgnoreCase + BindingFlags.Instance + BindingFlags.NonPublic)
+        If pField Is Nothing Then
+            For Each f As FieldInfo In Me.GetType.GetFields(BindingFlags.Instance + BindingFlags.NonPublic)
+                If f.FieldType Is pProp.PropertyType Then Return f
+            Next
+        End If
+        Return pField
+    End Function
     Public Function GetGlobalStats() As String
         Dim sbResult As New StringBuilder
         Dim hGlobals As Hashtable = GetGlobalProperties()
@@ -467,14 +477,14 @@ Public Class cGlobal
             Dim sFieldName As String = "_" & pProp.Name
             ' This uses the same "_" plus property name lookup as ClearGlobals. Here a missing
             ' field does not throw; the global is reported as Unloaded.
-            Dim pField As FieldInfo = Me.GetType.GetField(sFieldName, BindingFlags.IgnoreCase + BindingFlags.Instance + BindingFlags.NonPublic)
+            Dim pField As FieldInfo = GetGlobalField(pProp)
 
             Dim oValue As Object = Nothing
             If pField IsNot Nothing Then oValue = pField.GetValue(Me)
 
             Dim oCollection As IPTGBaseClassCollection = Nothing
             If Not (oValue Is Nothing) Then
-                oCollection = DirectCast(oValue, IPTGBaseClassCollection)
+                oCollection = TryCast(oValue, IPTGBaseClassCollection)
             End If
             If sbResult.Length > 0 Then sbResult.Append(vbCrLf)
             sbResult.Append("Global ")
@@ -736,9 +746,10 @@ End Class
     End Sub
 
     Public Overrides Function Load() As Integer
-        MyBase.Load()
+        Dim iResult As Integer = MyBase.Load()
         ' Every reload re-applies the DisplayOrder, Description order that enumeration relies on.
         Sort("DisplayOrder, Description")
+        Return iResult
     End Function
     Public Sub New()
         MyBase.New()
