@@ -19,14 +19,21 @@ Public Class cHoliday
     Private Shared colHolidays As Dictionary(Of DateTime, DateTime)
 
     ''' <summary>
+    ''' Guards every read and write of colHolidays
+    ''' </summary>
+    Private Shared ReadOnly holidaysLock As New Object
+
+    ''' <summary>
     ''' Reset hoidays list 
     ''' </summary>
     Public Shared Sub Reset()
         ' This only empties the cache. The next GetDayAfterHoliday call finds Count = 0 and
         ' reloads from tblHoliday.
+        SyncLock holidaysLock
         If IsNothing(colHolidays) = False Then
             colHolidays.Clear()
         End If
+        End SyncLock
     End Sub
 
     ''' <summary>
@@ -140,6 +147,7 @@ Public Class cHoliday
         Dim rValue As New DateTime
         rValue = givenDay
         Try
+            SyncLock holidaysLock
 
             'Cache holidays from db table 
             If (IsNothing(colHolidays)) OrElse (colHolidays.Count = 0) Then
@@ -164,6 +172,7 @@ Public Class cHoliday
 
             End If
 
+            End SyncLock
         Catch ex As Exception
             'If any thing goes wrong then return the given day
         End Try
@@ -177,6 +186,7 @@ Public Class cHoliday
     ''' <param name="db">Database connection object</param>
     Public Shared Sub CacheHolidays(ByVal db As FENRIZA.SharedRemoting.FENRIZADataBase)
         Dim cnStr As String = ""
+        SyncLock holidaysLock
         Try
             ' A new dictionary replaces the old one, so every call rebuilds the cache from
             ' scratch.
@@ -235,7 +245,8 @@ Public Class cHoliday
                 End Using
             End Using
         Catch ex As Exception
-
+            colHolidays.Clear()
+            Return
         End Try
 
         ' This sentinel keeps Count above zero. Its key and value are the same instant a
@@ -243,5 +254,6 @@ Public Class cHoliday
         If colHolidays.Count = 0 Then
             colHolidays.Add(DateTime.Now.AddYears(100), DateTime.Now.AddYears(100))
         End If
+        End SyncLock
     End Sub
 End Class
