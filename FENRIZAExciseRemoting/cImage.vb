@@ -114,7 +114,9 @@ Public Class cImage
                 End Try
             Else
                 'OTHER Handler
-                Dim thumbnail As New Bitmap(GetImageMemoryStream())
+                Dim imgBytes As Byte() = GetImageBytes()
+                If imgBytes Is Nothing Then Exit Function
+                Dim thumbnail As New Bitmap(ToMemoryStream(imgBytes))
                 ' GetThumbnailImage scales to exactly 150 by 200 whatever the source aspect
                 ' ratio. Decode errors in this branch go straight to the caller, unlike the
                 ' PDF branch.
