@@ -417,7 +417,7 @@ Public Class cLetterTemplate
                 GlobalClass.LogMessage(strMsg, Nothing, TraceEventType.Warning)
             End If
             tNewLetter.SendEmails = sSendEmails
-            If tNewLetter.SendEmails.IndexOf("@") > 1 Then
+            If tNewLetter.SendEmails.IndexOf("@") > 0 Then
                 If Not tNewLetter.SendByEmail Then tNewLetter.EmailStatus = "HOLD"
             Else
                 tNewLetter.SendByEmail = False
@@ -478,11 +478,12 @@ Public Class cLetterTemplate
             End If
             If File.Exists(rtf_filePathName) Then
                 bFilesFound = True
-                Dim reader As New BinaryReader(File.OpenRead(rtf_filePathName))
-                Dim data() As Byte = reader.ReadBytes(Convert.ToInt32(reader.BaseStream.Length))
-                Dim memStream As New MemoryStream(data, 0, data.Length)
-                memStream.Write(data, 0, data.Length)
-                tNewLetter.SaveAttachment("Column1", ReportFileNameRTF, memStream.ToArray)
+                Using reader As New BinaryReader(File.OpenRead(rtf_filePathName))
+                    Dim data() As Byte = reader.ReadBytes(Convert.ToInt32(reader.BaseStream.Length))
+                    Dim memStream As New MemoryStream(data, 0, data.Length)
+                    memStream.Write(data, 0, data.Length)
+                    tNewLetter.SaveAttachment("Column1", ReportFileNameRTF, memStream.ToArray)
+                End Using
             End If
             If File.Exists(ro_html_filePathName) Then
                 tNewLetter.ReadOnlyHTML = File.ReadAllText(ro_html_filePathName)
@@ -490,10 +491,10 @@ Public Class cLetterTemplate
             End If
 
             If Not bFilesFound Then
-                If File.Exists(html_filePathName) Then
+                If Not File.Exists(html_filePathName) Then
                     GlobalClass.LogMessage($"GenerateReportLetterWithDataTable() NOT FOUND filePathName {html_filePathName}", Nothing, TraceEventType.Information)
                 End If
-                If File.Exists(rtf_filePathName) Then
+                If Not File.Exists(rtf_filePathName) Then
                     GlobalClass.LogMessage($"GenerateReportLetterWithDataTable() NOT FOUND filePathName {rtf_filePathName}", Nothing, TraceEventType.Information)
                 End If
             End If
@@ -619,7 +620,7 @@ Public Class cLetterTemplate
             If tUser.UserID > 0 Then
                 sGreetingsFile = sGreetingsFile.Replace("[_UserCode_]", tUser.UserCode)
                 sGreetingsFile = sGreetingsFile.Replace("[_UserName_]", tUser.UserName)
-                sGreetingsFile = sGreetingsFile.Replace("[_UserPassword_]", tUser.Password)
+                sGreetingsFile = sGreetingsFile.Replace("[_UserPassword_]", String.Empty)
                 sGreetingsFile = sGreetingsFile.Replace("[_UserAddress1_]", tUser.Address1)
                 sGreetingsFile = sGreetingsFile.Replace("[_UserAddress2_]", tUser.Address2)
                 sGreetingsFile = sGreetingsFile.Replace("[_UserCity_]", tUser.City)
@@ -651,6 +652,9 @@ Public Class cLetterTemplate
             Dim exportReportExtention = ".htm"
             Dim DestOpts As DiskFileDestinationOptions = ExportOptions.CreateDiskFileDestinationOptions()
             DestOpts.DiskFileName = IO.Path.Combine(IO.Path.GetTempPath, ReportFileName)
+            If Not Directory.Exists(DestOpts.DiskFileName) Then
+                Directory.CreateDirectory(DestOpts.DiskFileName)
+            End If
             filePathName = IO.Path.Combine(DestOpts.DiskFileName, ReportFileName & exportReportName & exportReportExtention)
             If File.Exists(filePathName) Then File.Delete(filePathName)
             oReport.ExportToDisk(ThisLettersHtmlExportFormatType, filePathName)
@@ -759,7 +763,7 @@ Public Class cLetterTemplate
             tNewLetter.LinkedID = pAccountID
 
             tNewLetter.SendEmails = tAccount.GetRequestedSendEmails
-            If tNewLetter.SendEmails.IndexOf("@") > 1 Then
+            If tNewLetter.SendEmails.IndexOf("@") > 0 Then
                 If Not tNewLetter.SendByEmail Then tNewLetter.EmailStatus = "HOLD"
             Else
                 tNewLetter.SendByEmail = False
