@@ -193,7 +193,7 @@ Public Class cLoginHistory
         If sSource = "" Then sSource = "(Unknown Source)"
         ' CreateDate.ToString uses the current culture's date and time format, so the text
         ' varies with the machine's settings.
-        sDesc.Append("They logged on from " & HostAddress & " with " & sSource & " at " & CreateDate.ToString)
+        sDesc.Append(" They " & If(LoginFailed, "failed to log on", "logged on") & " from " & HostAddress & " with " & sSource & " at " & CreateDate.ToString)
         Return sDesc.ToString
     End Function
 
