@@ -177,11 +177,11 @@ Public Class cManagedAccount
             ' The inner join drops links whose account has no tblAccount row. The rows are ordered
             ' by AccountID.
             strSQL.Append($"inner join tblAccount a WITH(NOLOCK) on m.AccountID = a.AccountID WHERE ManagedByAccountID={parentId}   order by m.AccountID ")
-            Dim connection = New Data.SqlClient.SqlConnection(_DB.GetConnectionStringFull)
+            Using connection = New Data.SqlClient.SqlConnection(_DB.GetConnectionStringFull)
             connection.Open()
-            Dim sqlCommand As New Data.SqlClient.SqlCommand(strSQL.ToString, connection)
+            Using sqlCommand As New Data.SqlClient.SqlCommand(strSQL.ToString, connection)
             sqlCommand.Parameters.Add(_DB.Param("@ManagedByAccountID", parentId))
-            Dim dataReader As Data.SqlClient.SqlDataReader = sqlCommand.ExecuteReader()
+            Using dataReader As Data.SqlClient.SqlDataReader = sqlCommand.ExecuteReader()
             While dataReader.Read()
 
                 ' A database null is not Nothing, but it converts to "" and fails TryParse, so it
@@ -196,7 +196,10 @@ Public Class cManagedAccount
                 End If
             End While
             dataReader.Close()
+            End Using
+            End Using
             connection.Close()
+            End Using
         End If
         Return simpleList
     End Function
@@ -215,9 +218,9 @@ Public Class cManagedAccount
 		Dim dataReader As Data.SqlClient.SqlDataReader
 		Dim idParams As New List(Of Integer)
 
-		' Only a family of two or more ids is expanded into parameters. With one id or none, the
+		' Every id in the family is expanded into a parameter. With no id, the
 		' query falls back to IN (0).
-		If LstId.Count > 1 Then
+		If LstId.Count > 0 Then
 
             For Each id As Integer In LstId
 
@@ -239,14 +242,17 @@ Public Class cManagedAccount
 
         sSQL = "SELECT ManagedAccountID  FROM tblManagedAccount WITH (NOLOCK) WHERE AccountID in(" & accountIdString & ")"
         conn = New Data.SqlClient.SqlConnection(_DB.GetConnectionStringFull)
+        Using conn
         conn.Open()
         Cmd = New Data.SqlClient.SqlCommand(sSQL, conn)
+        Using Cmd
         For i As Integer = 0 To idParams.Count - 1
             ' The typed Int parameters are added in the same order as the placeholders built
             ' above.
             Cmd.Parameters.Add("@parId" & i.ToString(), Data.SqlDbType.Int).Value = idParams(i)
         Next
         dataReader = Cmd.ExecuteReader()
+        Using dataReader
         While dataReader.Read()
 
             ' A null or non-positive ManagedAccountID is dropped, as in the family list.
@@ -260,7 +266,10 @@ Public Class cManagedAccount
             End If
         End While
         dataReader.Close()
+        End Using
+        End Using
         conn.Close()
+        End Using
         Return simpleList
     End Function
 
