@@ -65,7 +65,7 @@ Public Class cPaySimpleLog
 
     ''' <summary>
     ''' Writes a "BeforeCall" row before the gateway is called and makes it the parent. All failures
-    ''' are swallowed, and the parent id then keeps its old value. A Nothing usercode throws inside
+    ''' are swallowed, and the parent id is then set to 0. A Nothing usercode throws inside
     ''' the Try, so no row is written.
     ''' </summary>
     Public Shared Sub PSAskInfo(ByVal usercode As String, ByVal amount As Decimal)
@@ -88,6 +88,7 @@ Public Class cPaySimpleLog
                 End Using
             End Using
         Catch ex As Exception
+            m_ParentIdRow = 0
         End Try
     End Sub
 
@@ -271,7 +272,7 @@ Public Class cPaySimpleLog
         Try
             Dim sql As String = "SELECT Top(200) PaySimpleLogId, ParentId, PSResultCode, PSStatus, PSRefNum, HowUsed, UserCode, Amount, PSResponseText, ErrorMsg, CreateDate FROM tblPaySimpleLog WHERE (ISNULL(Investigated, 0) = 0) " & _
                     " ORDER BY CreateDate DESC"
-            Dim cn As SqlConnection = New SqlConnection(connStr)
+            Using cn As SqlConnection = New SqlConnection(connStr)
             Dim cmd As SqlCommand = New SqlCommand(sql, cn)
             cn.Open()
             ' CloseConnection makes rdr.Close also close the connection.
@@ -281,6 +282,7 @@ Public Class cPaySimpleLog
             gv.DataSource = dt
             gv.DataBind()
             rdr.Close()
+            End Using
         Catch ex As Exception
         End Try
     End Sub
@@ -294,7 +296,7 @@ Public Class cPaySimpleLog
         Dim sfmt As String
         Try
             Dim sql As String = "SELECT ISNULL(PaySimpleLogId, '0'), ISNULL(PSStatus, ''), ISNULL(UserCode, ''), ISNULL(Amount, 0.0), ISNULL(PSRefNum, '0'), CreateDate FROM tblPaySimpleLog WHERE (ISNULL(HowUsed, '') = '' and PSResultCode='A') ORDER BY CreateDate DESC"
-            Dim cn As SqlConnection = New SqlConnection(connStr)
+            Using cn As SqlConnection = New SqlConnection(connStr)
             Dim cmd As SqlCommand = New SqlCommand(sql, cn)
             cn.Open()
             Dim rdr As SqlDataReader = cmd.ExecuteReader(Data.CommandBehavior.CloseConnection)
@@ -306,13 +308,14 @@ Public Class cPaySimpleLog
                     Try
                         ' A row whose read throws, e.g. one with a NULL CreateDate, is left out of
                         ' the list without notice.
-                        sfmt = String.Format("PaySimpleLogId={0}, PSStatus={1}, UserCode={2}, Amount={3}, PSRefNum={4} CreateDate={5} <br />", rdr.GetInt32(0), rdr.GetString(1), rdr.GetString(2), rdr.GetDecimal(3), rdr.GetString(4), rdr.GetDateTime(5))
+                        sfmt = String.Format("PaySimpleLogId={0}, PSStatus={1}, UserCode={2}, Amount={3}, PSRefNum={4} CreateDate={5} <br />", rdr.GetInt32(0), System.Web.HttpUtility.HtmlEncode(rdr.GetString(1)), System.Web.HttpUtility.HtmlEncode(rdr.GetString(2)), rdr.GetDecimal(3), System.Web.HttpUtility.HtmlEncode(rdr.GetString(4)), rdr.GetDateTime(5))
                         sb.AppendLine(sfmt)
                     Catch ex As Exception
                     End Try
                 End While
             End If
             rdr.Close()
+            End Using
 
         Catch ex As Exception
         End Try
