@@ -196,6 +196,7 @@ Public Class cPaymentAllocation : Inherits ExciseBaseDataItem
             loNewPmtAlloc.PrincipalBalance = loPrevPmtAlloc.PrincipalOwed
             loNewPmtAlloc.Fee1Balance = loPrevPmtAlloc.Fee1Owed
             loNewPmtAlloc.Fee2Balance = loPrevPmtAlloc.Fee2Owed
+            loNewPmtAlloc.Fee3Balance = loPrevPmtAlloc.Fee3Amount
 
             loNewPmtAlloc.Comment = "Reversal of Allocation ID " & ID & ":" & Comment
             ' "REVERSAL" makes IsValid False and IsReversal True on the new row, so it cannot
