@@ -3,6 +3,7 @@ Imports FENRIZA.SharedRemoting
 <SharedRemoting.Attributes.FENRIZATableInfo("tblPayment", "Payment Records linked to Transactions, consisting of payment items for VALBEVO petitions, etc.", SharedRemoting.Attributes.FENRIZATableInfo.eClassType.Generic, SharedRemoting.Attributes.FENRIZATableInfo.eCollectionOrItem.Collection, ExcludeAudit:=False, ExcludeModify:=False, SingleClassName:="cPayment", CollectionClassName:="cPayments", HasGlobalPointer:=True, IsSettingsClass:=False)>
 Public Class cPayments : Inherits ExciseBaseDataCollection(Of cPayment)
     Private _PaymentAllocations As cPaymentAllocations = Nothing
+    Private _PaymentAllocationsExcludeVoids As cPaymentAllocations = Nothing
     Public ReadOnly Property PaymentAllocations() As cPaymentAllocations
         Get
             ' The cache is built once. Payments added to the collection later are not picked up
@@ -27,21 +28,20 @@ Public Class cPayments : Inherits ExciseBaseDataCollection(Of cPayment)
     End Property
         Public ReadOnly Property PaymentAllocationExcludeVoids() As cPaymentAllocations
         Get
-            ' This reads and fills the same cached field as PaymentAllocations, so whichever
-            ' property is read first decides what both return until Refresh. If all allocations
-            ' were loaded first, this returns voids and reversals too.
-            If _PaymentAllocations Is Nothing Then
-                _PaymentAllocations = New cPaymentAllocations(_DB, GlobalClass)
+            ' This keeps its own cached field, separate from PaymentAllocations, so it returns
+            ' only allocations that are not voids or reversals until Refresh.
+            If _PaymentAllocationsExcludeVoids Is Nothing Then
+                _PaymentAllocationsExcludeVoids = New cPaymentAllocations(_DB, GlobalClass)
                 Dim sPaymentID As New Text.StringBuilder
                 If Me.Count > 0 Then
                     For Each pay As cPayment In Me
                         If sPaymentID.Length <> 0 Then sPaymentID.Append(",")
                         sPaymentID.Append(pay.ID)
                     Next
-                    _PaymentAllocations.Load("SELECT * FROM " & _PaymentAllocations.GetTableName & " WITH(NOLOCK) WHERE [STATUS] <> 'REVERSAL'  AND [STATUS] <> 'VOID' AND PaymentID IN (" & sPaymentID.ToString & ")")
+                    _PaymentAllocationsExcludeVoids.Load("SELECT * FROM " & _PaymentAllocationsExcludeVoids.GetTableName & " WITH(NOLOCK) WHERE [STATUS] <> 'REVERSAL'  AND [STATUS] <> 'VOID' AND PaymentID IN (" & sPaymentID.ToString & ")")
                 End If
             End If
-            Return _PaymentAllocations
+            Return _PaymentAllocationsExcludeVoids
         End Get
     End Property
     Public Overrides Sub Refresh()
@@ -49,6 +49,7 @@ Public Class cPayments : Inherits ExciseBaseDataCollection(Of cPayment)
         ' Clears the allocation cache so that the next read of either allocation property reloads
         ' it for the new set of payments.
         _PaymentAllocations = Nothing
+        _PaymentAllocationsExcludeVoids = Nothing
     End Sub
     Public Function LoadByReturnID(ByVal piReturnID As Integer) As Integer
         ' The join returns one row per allocation. DISTINCT makes a payment split over several

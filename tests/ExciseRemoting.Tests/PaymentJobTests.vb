@@ -83,6 +83,32 @@ Public Class PaymentJobTests
         Assert.Equal(due, r.Balance)
     End Sub
 
+    ' PaymentDetail: a taxpayer without the voids right gets the allocations without voids and
+    ' reversals, even after the full list was read for the same payments.
+    <Fact>
+    Public Sub AllocationsExcludingVoids_LeaveOutAVoidAfterAllWereRead()
+        Dim acct = NewAccount(_dl, "paytest")
+        Dim ret = NewReturn(acct, 5, 800D)
+        Dim p As cPayment = _dl.CF.NewcPayment()
+        p.PaymentAmount = ret.Balance
+        p.PaymentType = "CHECK"
+        p.PaymentSource = "M"
+        p.Status = "OK"
+        p.PostedDate = Now
+        p.AccountingDateID = _dl.CurrentAccountingDateID
+        p.CashierDate = _dl.CurrentAccountingDate.PrimaryDate
+        p.Save()
+        p.AddPaymentAllocation(ret.Balance, ret, "", Nothing)
+        Dim again As cPayment = _dl.CF.NewcPayment()
+        again.Load(p.ID)
+        again.PaymentAllocations.Items(0).Status = "VOID"
+        again.PaymentAllocations.Save()
+
+        Dim r = _dl.CF.NewcReturn() : r.Load(ret.ID)
+        Assert.True(r.Payments.PaymentAllocations.Count > 0)
+        Assert.Equal(0, r.Payments.PaymentAllocationExcludeVoids.Count)
+    End Sub
+
     ' PendingPaymentDetails, the close of day: a scheduled payment read back brings its allocations.
     <Fact>
     Public Sub PendingPayment_LoadsItsAllocations()
