@@ -162,11 +162,11 @@ Public Class cPenaltyWaive
         Set(ByVal Value As String)
             ' The comparison uses the untrimmed value. Assigning "note " when "note" is stored
             ' reports a change yet stores "note" again. Nothing equals an empty string here,
-            ' so against an empty log it exits. Against a non-empty log, Value.Trim throws on
-            ' Nothing after ValueChanged has already run.
+            ' so against an empty log it exits. Against a non-empty log, Nothing is stored as
+            ' an empty string.
             If Me._EditLog = Value Then Exit Property
             Me.ValueChanged("EditLog", Me._EditLog, Value)
-            Me._EditLog = Value.Trim
+            Me._EditLog = If(Value Is Nothing, String.Empty, Value.Trim)
         End Set
     End Property
 
