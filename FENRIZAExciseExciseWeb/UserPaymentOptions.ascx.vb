@@ -543,7 +543,7 @@ Partial Class UserPaymentOptions
 
             If bolValid Then
                 bCheckVoided = True
-                Dim generator As New Random()
+                Dim generator As New Random(Guid.NewGuid().GetHashCode())
 
                 'Send the information to the database for payment
                 Return Split(bCheckVoided.ToString() & "|" & sValidationMessage & "|" & "ECHECK" & "|" & Right(CheckAccountNumber, 4) & "|" & generator.Next(1, 999999).ToString("000000") & "|", "|")

@@ -501,7 +501,7 @@ Partial Public Class UserPaymentOptionsMobile
 
             If bolValid Then
                 bolSuccess = True
-                Dim randomX As New Random()
+                Dim randomX As New Random(Guid.NewGuid().GetHashCode())
 
                 Return Split(bolSuccess.ToString & "|" & strResponse & "|" & "ECHECK".ToString & "|" & Right(CheckAccountNumber, 4) & "|" & randomX.Next(1, 999999).ToString("000000") & "|", "|")
             Else

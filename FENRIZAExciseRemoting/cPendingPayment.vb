@@ -181,7 +181,7 @@ Public Class cPendingPayment
 						' This record's own SetEncryptedData uses GlobalClass.AccountInfoKey
 						' instead.
 						loRet.SetEncryptedData(loRet.MakeOtherDatastring(loAI.AccountHolderName, loAI.ABARouting, loAI.GetEncryptedData(), ReferenceNumber), DataEncyrptionKey)
-						Dim r As New Random
+						Dim r As New Random(Guid.NewGuid().GetHashCode())
 						' This replaces the "ePay" default with a zero-padded six-digit number;
 						' for example, 42 becomes "000042". Next(1, 999999) excludes the upper
 						' bound, so the range is 000001 to 999998.
@@ -234,7 +234,7 @@ Public Class cPendingPayment
 		loNew.ReturnID = piReturnID
 		loNew.Amount = pdecAmount
 		loNew.Save()
-
+		Return True
 	End Function
 
 	''' <summary>
