@@ -6,8 +6,8 @@ Imports FENRIZA.SharedRemoting.Attributes
 
 ''' <summary>
 ''' Per-month return settings row from tblPeriodRate. Each row is identified by ReturnYear and
-''' ReturnMonth, and the district rate lookups below can replace its stored TaxRatePercentage
-''' for a given account.
+''' ReturnMonth, and the district rate lookups below can return a district rate in place of its
+''' stored TaxRatePercentage for a given account.
 ''' </summary>
 <Serializable, FENRIZATableInfo("tblPeriodRate", "Holds Interest Rates, Penalty and Allowance Amounts, And other per Return Period Settings", FENRIZATableInfo.eClassType.Standard, FENRIZATableInfo.eCollectionOrItem.Item, ExcludeAudit:=False, ExcludeModify:=False, SingleClassName:="cPeriodRate", CollectionClassName:="cPeriodRates", HasGlobalPointer:=True, IsSettingsClass:=False)>
 Public Class cPeriodRate
@@ -34,9 +34,9 @@ Public Class cPeriodRate
 
     Public ReadOnly Property FirstDayInMonth As Date
         Get
-            ' Builds the text month/1/year and parses it, so month 3 gives 3/1 of ReturnYear.
-            ' Parsing follows the current culture's date order.
-            Return Date.Parse(ReturnMonth & "/1/" & ReturnYear)
+            ' Builds the first day of ReturnMonth in ReturnYear, so month 3 gives March 1 of ReturnYear.
+            ' The result does not depend on the current culture's date order.
+            Return New Date(ReturnYear, ReturnMonth, 1)
         End Get
     End Property
 
@@ -84,8 +84,7 @@ Public Class cPeriodRate
     ''' <summary>
     ''' Rate for the given year and month, optionally replaced by the account's district rate.
     ''' The ReturnYear and ReturnMonth parameters hide the properties of the same name. The
-    ''' period query uses the parameters, but the fee start check below uses Me.ReturnYear and
-    ''' Me.ReturnMonth.
+    ''' period query and the fee start check below both use the parameters.
     ''' </summary>
     Default Public ReadOnly Property TaxRatePercentageCustom(AccountID As Integer, ReturnYear As Integer, ReturnMonth As Integer) As Double
         Get
@@ -166,7 +165,6 @@ Public Class cPeriodRate
 
                                         sValue = sTaxRatePercentage
                                         Double.TryParse(sValue, CorrectTaxRatePercentage)
-                                        TaxRatePercentage = CorrectTaxRatePercentage
 
                                         ' The first row's rate is kept as a fallback for when
                                         ' no row has started by month end. With the ascending
@@ -175,11 +173,11 @@ Public Class cPeriodRate
                                             L_TaxRatePercentage = CorrectTaxRatePercentage
                                         End If
 
-                                        ' Month end of the object's own return month. Month 1
+                                        ' Month end of the requested return month. Month 1
                                         ' gives the first of month 2, minus one day, which is
                                         ' the 31st. ReturnMonth outside 1-12 or ReturnYear 0
                                         ' makes New Date throw.
-                                        Dim oEffectiveYearDate = New Date(Me.ReturnYear, Me.ReturnMonth, 1)
+                                        Dim oEffectiveYearDate = New Date(ReturnYear, ReturnMonth, 1)
 
                                         oEffectiveYearDate = oEffectiveYearDate.AddMonths(1)
                                         '' set to last day of previous month
