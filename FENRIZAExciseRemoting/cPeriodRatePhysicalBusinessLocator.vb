@@ -37,9 +37,12 @@ Public Class cPeriodRatePhysicalBusinessLocators
         Dim lSQL As String = "SELECT " & GetCSVListofDBFields() & " FROM " & GetTableName & " WITH (NOLOCK)" & _
                              " WHERE PeriodRatePhysicalBusinessLocatorId = @PeriodRatePhysicalBusinessLocatorId"
         Dim lCmd As Common.DbCommand = _DB.GetCommand(lSQL)
-        lCmd.Parameters.Add(_DB.Param("@PeriodRatePhysicalBusinessLocatorId", pPeriodRatePhysicalBusinessLocatorId))
-        lRetval = Me.Load(lCmd)
-        lCmd.Dispose()
+        Try
+            lCmd.Parameters.Add(_DB.Param("@PeriodRatePhysicalBusinessLocatorId", pPeriodRatePhysicalBusinessLocatorId))
+            lRetval = Me.Load(lCmd)
+        Finally
+            lCmd.Dispose()
+        End Try
         Return lRetval
     End Function
 
