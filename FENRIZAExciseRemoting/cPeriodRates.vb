@@ -60,6 +60,7 @@ Public Class cPeriodRates
         ' loaded at the start, never one created in this call. At least one period must
         ' already be loaded.
         Dim newestRate As cPeriodRate = GetNewestPeriodRate()
+        Dim createdCount As Integer = 0
         For m As Integer = 1 To 12
             Dim pr As cPeriodRate = GetByPeriod(pYear, m)
             If pr Is Nothing Then
@@ -88,9 +89,11 @@ Public Class cPeriodRates
                 ' Each month is saved on its own, so a failure part-way leaves the earlier
                 ' months saved.
                 pr.Save()
+                createdCount += 1
             End If
         Next
 
+        Return createdCount
     End Function
 
     Public Sub New()
