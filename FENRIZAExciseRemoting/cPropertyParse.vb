@@ -105,9 +105,9 @@ Public Class cPropertyParse
             Dim lMonth As Integer = CType(Mid(psDateString, 5, 2), Integer)
             Dim lDay As Integer = CType(Right(psDateString, 2), Integer)
 
-            ' The text is built month/day/year, for example "20190305" becomes "3/5/2019". CDate
-            ' reads it with the current culture's date order.
-            Return CDate(CType(lMonth, String) & "/" & CType(lDay, String) & "/" & CType(lYear, String))
+            ' The date is built from its year, month and day parts, for example "20190305" becomes
+            ' 5 March 2019. An out-of-range part throws and returns DateTime.MinValue below.
+            Return New DateTime(lYear, lMonth, lDay)
         Catch ex As Exception
             Return CDate(Format(DateTime.MinValue, "MM/dd/yyyy"))
         End Try
@@ -286,8 +286,8 @@ Public Class cPropertyParse
             For lii As Integer = 1 To Len(lsTemp)
                 ' Only consonants and digits are kept, so vowels, spaces and punctuation drop out.
                 ' "MAIN ST" yields "MN".
-                If InStr("BCDFGHJKLMNPQRSTVWXYZ0123456789", UCase(Mid(Me.StreetName, lii, 1))) > 0 Then
-                    BaseName &= Mid(Me.StreetName, lii, 1)
+                If InStr("BCDFGHJKLMNPQRSTVWXYZ0123456789", UCase(Mid(lsTemp, lii, 1))) > 0 Then
+                    BaseName &= Mid(lsTemp, lii, 1)
                 End If
             Next
             Me.BaseName = BaseName.ToUpper
