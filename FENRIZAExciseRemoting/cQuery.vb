@@ -74,18 +74,20 @@ Public Class cQuery
           Else
             'this field has wildcard, so remove it from where clause, in a overly simplified way
             'find @fieldname
-            Dim nParamIndex As Integer = QueryText.IndexOf("@" & query.FieldName)
-            'look backwards to find the first = sign and remove from there
-            If nParamIndex > 0 Then
-              ' Walks backwards from the character before "@FieldName". It first finds "=", then
-              ' the column name before it, and stops at the first space before that name. For
+            Dim nParamIndex As Integer = FindParameter(QueryText, query.FieldName)
+            Dim nOperatorIndex As Integer = If(nParamIndex > 0, FindOperatorStart(QueryText, nParamIndex), -1)
+            'look backwards from the comparison operator and remove from there
+            If nOperatorIndex > 0 Then
+              ' Walks backwards from the character before the comparison operator ("=", "<>",
+              ' "LIKE" and the like). It finds the column name before it, and stops at the first
+              ' space before that name. For
               ' "WHERE Name = @Name" the scan stops at index 5. The text cut out is then "Name =
               ' @Name" (start 6, length 13 + 4 - 5 = 12), which becomes "WHERE 1=1".
-              Dim lFoundequals As Boolean = False
+              Dim lFoundequals As Boolean = True
               Dim lFoundFirstSpaceAfterEqual As Boolean = False
               Dim lFoundStartOfField As Boolean = False
               Dim lParsinIndex As Integer = nParamIndex
-              For lParsinIndex = nParamIndex - 1 To 0 Step -1
+              For lParsinIndex = nOperatorIndex - 1 To 0 Step -1
                 Debug.Assert(lParsinIndex >= 0)
                 Dim pszSingleLook As String = QueryText.Substring(lParsinIndex, 1)
                 If pszSingleLook = "=" Then
@@ -121,11 +123,11 @@ Public Class cQuery
         ' value with its % signs, and running again on the same values wraps them a second time.
         Select Case query.WildCardSearchE
           Case eWildCardSearch.Contains
-            query.FieldValue = "%" & query.FieldValue.ToString & "%"
+            query.FieldValue = "%" & StringUtils.GetString(query.FieldValue, "") & "%"
           Case eWildCardSearch.EndsWith
-            query.FieldValue = "%" & query.FieldValue.ToString
+            query.FieldValue = "%" & StringUtils.GetString(query.FieldValue, "")
           Case eWildCardSearch.StartsWith
-            query.FieldValue = query.FieldValue.ToString & "%"
+            query.FieldValue = StringUtils.GetString(query.FieldValue, "") & "%"
           Case eWildCardSearch.None
             'nuttin
         End Select
@@ -213,6 +215,30 @@ Public Class cQuery
       End If
     Next
     Return Nothing
+  End Function
+
+  Private Shared Function FindParameter(psSQL As String, psFieldName As String) As Integer
+    Dim nIndex As Integer = psSQL.IndexOf("@" & psFieldName)
+    While nIndex >= 0
+      Dim nEnd As Integer = nIndex + psFieldName.Length + 1
+      If nEnd >= psSQL.Length OrElse Not (Char.IsLetterOrDigit(psSQL(nEnd)) OrElse psSQL(nEnd) = "_"c) Then Return nIndex
+      nIndex = psSQL.IndexOf("@" & psFieldName, nEnd)
+    End While
+    Return nIndex
+  End Function
+
+  Private Shared Function FindOperatorStart(psSQL As String, pnParamIndex As Integer) As Integer
+    Dim pszBefore As String = psSQL.Substring(0, pnParamIndex).TrimEnd()
+    Dim nStart As Integer = pszBefore.Length
+    While nStart > 0 AndAlso "=<>!".IndexOf(pszBefore(nStart - 1)) >= 0
+      nStart -= 1
+    End While
+    If nStart = pszBefore.Length AndAlso pszBefore.EndsWith(" LIKE", StringComparison.OrdinalIgnoreCase) Then
+      nStart -= 4
+      Dim pszRest As String = pszBefore.Substring(0, nStart).TrimEnd()
+      If pszRest.EndsWith(" NOT", StringComparison.OrdinalIgnoreCase) Then nStart = pszRest.Length - 3
+    End If
+    Return If(nStart = pszBefore.Length, -1, nStart)
   End Function
 
 

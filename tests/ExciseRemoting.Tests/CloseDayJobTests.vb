@@ -170,6 +170,34 @@ Public Class CloseDayJobTests
         End If
     End Sub
 
+    ' An optional LIKE criterion left blank is cut out alone; the filter before it stays.
+    <Fact>
+    Public Sub ReportQuery_BlankLikeField_KeepsTheOtherCriteria()
+        Dim key As String = "Like" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Dim cmd = _dl.DataBase.GetCommand("INSERT INTO tblQuery (QueryKey, Description, QueryType, QueryText) VALUES (@Key, 'Active accounts by name', 'Report', 'SELECT a.AccountID, a.Status FROM tblAccount a WITH(NOLOCK) WHERE a.Status = ''A'' AND a.Name LIKE @Name ORDER BY a.AccountID')")
+        cmd.Parameters.Add(_dl.DataBase.Param("Key", key))
+        _dl.DataBase.ExecuteNonQuery(cmd)
+        cmd = _dl.DataBase.GetCommand("INSERT INTO tblQueryField (QueryID, FieldName, FieldQuestion, FieldType, Required, WildCardSearch) SELECT QueryID, 'Name', 'Name', 'string', 0, 0 FROM tblQuery WHERE QueryKey = @Key")
+        cmd.Parameters.Add(_dl.DataBase.Param("Key", key))
+        _dl.DataBase.ExecuteNonQuery(cmd)
+
+        Dim q As New cQuery(_dl.DataBase, _dl.Globals)
+        q.Load($"select * from tblQuery with(nolock) where [querykey] = '{key}'")
+        Dim fields As New FENRIZALib.FieldsCollection
+        fields.FromDelimitedList("Name||", "||")
+        Dim statuses As New HashSet(Of String)
+        For Each row As DataRow In q.RunQuery(fields, "test").Tables(0).Rows
+            statuses.Add(row("Status").ToString())
+        Next
+
+        For Each sql As String In {"DELETE FROM tblQueryField WHERE QueryID = @ID", "DELETE FROM tblQuery WHERE QueryID = @ID"}
+            cmd = _dl.DataBase.GetCommand(sql)
+            cmd.Parameters.Add(_dl.DataBase.Param("ID", q.QueryID))
+            _dl.DataBase.ExecuteNonQuery(cmd)
+        Next
+        Assert.Equal({"A"}, statuses.ToArray())
+    End Sub
+
 End Class
 
 ' A batch job run as RunJobs.aspx runs it (a tblBatchLog row, Conduct, Finished): the method
