@@ -143,9 +143,10 @@ Public Class cQueryField
          ' IsNot compares references, so a boxed number equal to the held one still counts as a
          ' new value.
          If _FieldValue IsNot value Then
-            ' Conversion depends on the value already held, not the incoming one. While
-            ' _FieldValue is Nothing or a non-string, the new value is stored exactly as given.
-            If TypeOf _FieldValue Is String Then
+            ' Conversion depends on the incoming value. A string is converted to FieldType,
+            ' except a blank or "*" (RunQuery's "match anything"), which a boolean type would
+            ' turn into False; any other value is stored exactly as given.
+            If TypeOf value Is String AndAlso CStr(value).Trim <> String.Empty AndAlso CStr(value) <> "*" Then
                _FieldValue = FENRIZALib.Conversion.StringToTypedObject(FieldType, value)
             Else
                _FieldValue = value
