@@ -77,10 +77,12 @@ Public Class cRDCDepartmentTierFee
                 ' 12-character value such as "ABCDEFGHIJ  " throws even though it would trim
                 ' to 10 characters.
                 If (value.Length > 10) Then Throw New FENRIZALib.MaxLengthExceededException(value, 10, Me.GetTableName, System.Reflection.MethodBase.GetCurrentMethod.Name)
-                ' ValueChanged gets the value as passed, but the field keeps the trimmed
-                ' value. Assigning "A " over a stored "A" therefore counts as a change again.
-                Me.ValueChanged("Code", Me._Code, value)
-                Me._Code = value.Trim()
+                ' ValueChanged gets the trimmed value, the same value the field keeps, so
+                ' assigning "A " over a stored "A" does not count as a change.
+                If (Not Me._Code = value.Trim()) Then
+                    Me.ValueChanged("Code", Me._Code, value.Trim())
+                    Me._Code = value.Trim()
+                End If
             End If
         End Set
     End Property
