@@ -49,10 +49,11 @@ Public Class cRDCDepartmentTierFees
         ' WITH (NOLOCK) can return uncommitted rows. Being the primary key, the id matches at
         ' most one row.
         Dim sSql As String = "SELECT " & GetCSVListofDBFields() & " FROM " & GetTableName & " WITH (NOLOCK)" & " WHERE RDCDepartmentTierFeeid = @RDCDepartmentTierFeeid"
-        Dim cmd As Common.DbCommand = _DB.GetCommand(sSql)
-        cmd.Parameters.Add(_DB.Param("@RDCDepartmentTierFeeid", pRDCDepartmentTierFeeid))
-        Dim iReturn As Int32 = Load(cmd)
-        cmd.Dispose()
+        Dim iReturn As Int32
+        Using cmd As Common.DbCommand = _DB.GetCommand(sSql)
+            cmd.Parameters.Add(_DB.Param("@RDCDepartmentTierFeeid", pRDCDepartmentTierFeeid))
+            iReturn = Load(cmd)
+        End Using
         Return iReturn
 
     End Function
