@@ -723,7 +723,10 @@ Public Class cRentalProperties
 
         lcmd.Parameters.Add(_DB.Param("AccountID", piAccountID))
 
-        Return (Me.Load(lcmd))
+        Dim llRetVal As Integer = Me.Load(lcmd)
+        lcmd.Dispose()
+
+        Return (llRetVal)
     End Function
 
     ''' <summary>
