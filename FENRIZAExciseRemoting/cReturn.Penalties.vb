@@ -411,7 +411,7 @@ Partial Public Class cReturn
 
         'Do we have any payments and next check that the only payment is LateZeroTax, or if we have more than one payment, then you do not get auto waive.
 
-        If (Me.Payments.Count > 0 OrElse Me.LastPaymentDate <> Nothing) AndAlso Me.Payments.Items(0).PaymentType <> "LATEZEROTAX" AndAlso Me.Payments.Count > 1 Then Return False
+        If (Me.Payments.Count > 0 OrElse Me.LastPaymentDate <> Nothing) AndAlso Me.Payments.Count > 1 AndAlso Me.Payments.Items(0).PaymentType <> "LATEZEROTAX" Then Return False
 
         'Make sure it is a VALBEVO Regular return, as other returns such as VALBEVO reindeer requests do not get the auto penalty waive
         'If we already waived it we do not have to rewaive it, we might want to waive it again though of the user edits the penalty manually on the return
@@ -634,7 +634,7 @@ Partial Public Class cReturn
             'Otherwise, the loop increments and we should have a valid rate after the loopStartDate.AddMonths(1) command below.
             'This little snippet resolved the invalid unknown period problem
             If rateForLoopPeriod Is Nothing Then
-                rateForLoopPeriod = GlobalClass.PeriodRates.GetByPeriod(loopStartDate.Year, loopStartDate.Month)
+                rateForLoopPeriod = GlobalClass.PeriodRates.GetByPeriod(loopStartDate.AddMonths(1).Year, loopStartDate.AddMonths(1).Month)
             End If
 
             ' Only year and month are compared, so AddMonths shortening a day such as the 31st
@@ -685,7 +685,7 @@ Partial Public Class cReturn
                 AddCalcDetailLine(String.Empty)
                 AddCalcDetailLine(String.Empty)
 
-                AddCalcDetailLine(" |---- r = Rate For Period " & rateForLoopPeriod.ReturnMonth & "/" & rateForLoopPeriod.ReturnYear & " = (APR: " & (rateForLoopPeriod.InterestRateAnnual / 100D).ToString("0.00000%") & ") / (Days in year " & GlobalClass.Settings.InterestDaysInYear(rateForLoopPeriod.FirstDayInMonth).ToString & ") = " & rateForLoopPeriod.PerDiemInterestRate.ToString("0.000000000%"))
+                AddCalcDetailLine(" |---- r = Rate For Period " & rateForLoopPeriod_2.ReturnMonth & "/" & rateForLoopPeriod_2.ReturnYear & " = (APR: " & (rateForLoopPeriod_2.InterestRateAnnual / 100D).ToString("0.00000%") & ") / (Days in year " & GlobalClass.Settings.InterestDaysInYear(rateForLoopPeriod_2.FirstDayInMonth).ToString & ") = " & rateForLoopPeriod_2.PerDiemInterestRate.ToString("0.000000000%"))
                 AddCalcDetailLine(" |---- t = Days = " & numDaysI.ToString & " For date span: " & loopStartDate.Month & "/1/" & loopStartDate.Year & " - " & loopStartDate.Month & "/" & numDaysI & "/" & loopStartDate.Year)
                 AddCalcDetailLine(" |----- Calculation I = prt is " & tmpInterest.ToString("c") & " = " & pPrincipalAmount.ToString("c") & " (" & numDaysI.ToString & " x " & dblPerDiemInterestRate.ToString("0.000000000%") & ")")
                 AddCalcDetailLine(" |--- Running Interest Total: " & Math.Round(dblI, 2, MidpointRounding.AwayFromZero).ToString("c"))
@@ -881,9 +881,9 @@ Partial Public Class cReturn
 
                 int = pay.ID
 
-                _DB.PopTrans()
-
             End If
+
+            _DB.PopTrans()
 
         End If
 
