@@ -114,9 +114,9 @@ Partial Public Class cReturn
                 End If
 
                 .PriorCredit = appliedAmount
-                ' Credits strictly between ShortageThreshold and OverageThreshhold are treated
-                ' as none.
-                If .PriorCredit < GlobalClass.Settings.OverageThreshhold AndAlso .PriorCredit > GlobalClass.Settings.ShortageThreshold Then
+                ' Credits strictly between the negated ShortageThreshold and OverageThreshhold
+                ' are treated as none.
+                If .PriorCredit < GlobalClass.Settings.OverageThreshhold AndAlso .PriorCredit > GlobalClass.Settings.ShortageThreshold * -1 Then
                     .PriorCredit = 0
                 End If
                 'We are paid in full if our old return original total paid is greater than the newly calced total due.
@@ -158,7 +158,7 @@ Partial Public Class cReturn
 
 #Region "Amend what it looks like"
 
-                Me.TotalDue = (Me.Penalty + Me.Interest + Me.Fee1Amount + Me.Fee2Amount + Me.TotalTaxDue)
+                Me.TotalDue = (Me.Penalty + Me.Interest + Me.Fee1Amount + Me.Fee2Amount + Me.Fee3Amount + Me.TotalTaxDue)
 
                 Me.TotalPaid = (Me.PenaltyPaid + Me.InterestPaid + Me.Fee1Paid + Me.Fee2Paid + Me.Fee3Paid + Me.PrincipalPaid)
                 Me.Balance = (Me.TotalDue - Me.TotalPaid)
@@ -170,7 +170,7 @@ Partial Public Class cReturn
                 ' The remainder counts only when it lies within the overage threshold above
                 ' zero or the shortage threshold below zero.
                 If (RecalcBalanceAmount <= GlobalClass.Settings.OverageThreshhold AndAlso RecalcBalanceAmount > 0) OrElse (RecalcBalanceAmount >= GlobalClass.Settings.ShortageThreshold * -1 AndAlso RecalcBalanceAmount < 0) Then
-                    If LastAmendedDate = Nothing Then
+                    If LastAmendedDate <> Nothing Then
                         OverageAndLastAmendDateSpecified = True
                     End If
                 End If
@@ -270,6 +270,7 @@ Partial Public Class cReturn
         Catch ex As Exception
             errStr = ex.Message
             If bTransPushed Then MyBase._DB.PopTrans()
+            Throw
         End Try
     End Function
 
@@ -333,7 +334,7 @@ Partial Public Class cReturn
                     Balance += amountChanged
                 End If
                 If Applied > newAmount Then
-                    Applied = (newAmount - Applied)
+                    Applied = (Applied - newAmount)
                     If Applied < 0 Then
                         Applied = 0
                     End If
@@ -349,7 +350,7 @@ Partial Public Class cReturn
             If newAmount < 0 Then
                 BucketMessage += (", New Amount Went Negative (" + (newAmount.ToString("0.00")) + ")")
             End If
-            If origAmount < -100 Then
+            If origAmount < 0 Then
                 BucketMessage += (", Original Amount Went Negative (" + (origAmount.ToString("0.00")) + ")")
             End If
             If Balance < 0 Then
@@ -434,8 +435,7 @@ Partial Public Class cReturn
 
         Dim obj As Object = Nothing
         Try
-            ' Set before the work, so even when the inner recalculation throws and is caught,
-            ' the caller sees the amend as stopped.
+            ' Set before the work; an error in the inner recalculation is rethrown below.
             addmestopped = True
             cReturnThatWasPaidAndJustHadGrossTaxReduced.Remove(ReturnID)
             cReturnThatWasPaidAndJustHadGrossTaxReduced.Add(ReturnID, "AmendIsDecreasingTaxForPaidReturns")
@@ -451,6 +451,7 @@ Partial Public Class cReturn
 
         Catch ex As Exception
             obj = ex.ToString
+            Throw
         End Try
         Return addmestopped
 
@@ -479,6 +480,7 @@ Partial Public Class cReturn
 
         Catch ex As Exception
             obj = ex.ToString
+            Throw
         End Try
         Return addmestopped
 

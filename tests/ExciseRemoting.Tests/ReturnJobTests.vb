@@ -66,6 +66,42 @@ Public Class ReturnJobTests
         Assert.Equal(CDec(total), saved.Balance)
     End Sub
 
+    ' ReturnEntry in amend mode: a paid return amended up by a few dollars, within the
+    ' shortage/overage threshold (4.99), is settled as over/short with nothing left owing.
+    <Fact>
+    Public Sub AmendUp_RemainderWithinThreshold_LeavesNoBalance()
+        Dim ret As cReturn = _account.CreateNewReturn(2026, 11, "R")
+        ret.GrossReceipts = 1000D
+        ret.TaxableReceipts = 1000D
+        ret.SubmittedDate = Now
+        ret.AsOfDate = New Date(2026, 12, 14)
+        ret.Save()
+        ret.CalcFromExemptandGross(False, False, False)
+        ret.RecalcBalance(True, False, False)
+        Dim p As cPayment = _dl.CF.NewcPayment()
+        p.PaymentAmount = ret.Balance
+        p.PaymentType = "CHECK"
+        p.PaymentSource = "M"
+        p.Status = "OK"
+        p.PostedDate = ret.AsOfDate
+        p.AccountingDateID = _dl.CurrentAccountingDateID
+        p.CashierDate = _dl.CurrentAccountingDate.PrimaryDate
+        p.Save()
+        p.AddPaymentAllocation(ret.Balance, ret, "", Nothing)
+
+        Dim amended As cReturn = _dl.LoadAccountByAccountID(_account.ID).Returns(ret.ID)
+        amended.AmendMode = True
+        amended.AsOfDate = New Date(2026, 12, 14)
+        amended.GrossReceipts = 1100D
+        amended.TaxableReceipts = 1100D
+        amended.AmendWith(_dl.LoadAccountByAccountID(_account.ID).Returns(ret.ID))
+
+        Dim saved As New cReturn(_dl.DataBase, _dl.Globals)
+        saved.Load(ret.ID)
+        Assert.Equal(0D, saved.Balance)
+        Assert.Equal("P", saved.Status)
+    End Sub
+
     ' The account's address is its lowest-ID property's (PropertyAccountPicker on Return.aspx).
     <Fact>
     Public Sub PropertyFullAddress_FromLowestIdProperty()
