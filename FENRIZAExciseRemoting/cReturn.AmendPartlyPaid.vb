@@ -152,7 +152,7 @@ Partial Public Class cReturn
 
 			' ----------------------------------------------------
 			'deduct any appropriate collection allowance
-			If InterestDaysAfterDueDate >= 0 Then
+			If InterestDaysAfterDueDate > 0 Then
 				' For now, aamend down to pay.. the tip is no longer pending..
 				Me.CollectionAllowance = 0.00D
 				AmountAdded = (DifferenceTaxableReceipts * PerDiemInterestRate) * InterestDaysAfterDueDate
@@ -183,13 +183,11 @@ Partial Public Class cReturn
 			'compute and add Penalty.. Penalty.. unlike other numbers, comes straight off the Snaphot.
 			Dim Penalty As Decimal = 0.00D
 			' Penalty and interest need the as-of date strictly after the due date. The
-			' allowance is dropped from the due date itself, so on that day there is neither
-			' allowance nor penalty.
+			' allowance is likewise kept through the due date itself.
 			If InterestDaysAfterDueDate > 0 Then
 				' The base is TotalTaxDue, not the new Tax. Example: 1000.00 x 0.10 = 100.00,
-				' plus 5.00 already paid gives 105.00, raised to MinimumPenalty if lower.
+				' raised to MinimumPenalty if lower.
 				Penalty = Math.Round(Me.TotalTaxDue * PenaltyRatePercent, 2, MidpointRounding.AwayFromZero)
-				Penalty = Penalty + Me.PenaltyPaid
 				If Penalty < MinimumPenalty Then
 					Penalty = MinimumPenalty
 				End If
@@ -201,10 +199,9 @@ Partial Public Class cReturn
 			If InterestDaysAfterDueDate > 0 Then
 				'Interest can now be calculated off of the late.. but only for this amount, off the early gross receipt returns.
 				Interest = Math.Round(Tax * (PerDiemInterestRate * InterestDaysAfterDueDate), 2, MidpointRounding.AwayFromZero)
-				' Me.Interest adds prior interest paid, while the local Interest, used in
-				' TotalDue, holds only this period's new interest. Example: 49.95 x (0.0005 x
-				' 30) = 0.74925, rounded to 0.75.
-				Me.Interest = Me.InterestPaid + Interest
+				' Me.Interest and the local Interest, used in TotalDue, hold the same interest.
+				' Example: 49.95 x (0.0005 x 30) = 0.74925, rounded to 0.75.
+				Me.Interest = Interest
 			End If
 
 			Dim FeesAmount As Decimal = Me.Fee1Amount + Me.Fee2Amount + Me.Fee3Amount
@@ -234,8 +231,8 @@ Partial Public Class cReturn
 				' is fully paid and 7.00 remains for penalty.
 				Dim CurrentlyAvailableTotalPaid As Decimal = Me.TotalPaid - NewTotalDue
 
-				' This tests Me.Interest, which includes earlier InterestPaid. The partial
-				' branch works from the local Interest, which holds only the new amount.
+				' This tests Me.Interest, which equals the local Interest used by the partial
+				' branch.
 				If CurrentlyAvailableTotalPaid >= Me.Interest Then
 					' In this case, InterestBalance remains 0
 					Me.InterestPaid = Me.Interest
@@ -275,7 +272,7 @@ Partial Public Class cReturn
 			Dim FeesUnpaid As Decimal = Me.Fee1Amount + Me.Fee2Amount + Me.Fee3Amount - Me.Fee1Paid - Me.Fee2Paid - Me.Fee3Paid
 
 			' Balance is the totaldue..minus (Penalty, interest and principal paid)
-			Me.Balance = Tax + Penalty + Interest - Me.TotalPaid + FeesUnpaid
+			Me.Balance = Tax + Penalty + Interest - Me.TotalPaid + FeesAmount
 
 			' This will preserve the amount that was paid on tax.. without messing up the totalpaid
 			' scenario: amending down gross tax on a pending PIT.. $1000.00 tax.. 500.00 paid.. we want to collect
@@ -288,7 +285,7 @@ Partial Public Class cReturn
 			'           All of this is possible with out changing the principle payment tax that was made. This is why the code
 			'           makes sure the $500.00 tax paid stays attached to the $1000.00 tax, even though
 			'           it is not reu8flected in a return. We are borrowing the 500.00 credit until then.
-			Me.PrincipalBalance = Tax - Me.TotalPaid - Me.PenaltyPaid - Me.InterestPaid
+			Me.PrincipalBalance = Tax - (Me.TotalPaid - Me.PenaltyPaid - Me.InterestPaid - Me.Fee1Paid - Me.Fee2Paid - Me.Fee3Paid)
 			' PrincipalPaid is whatever was paid beyond penalty, interest and fees.
 			Me.PrincipalPaid = Me.TotalPaid - Me.PenaltyPaid - Me.InterestPaid - Me.Fee1Paid - Me.Fee2Paid - Me.Fee3Paid
 
