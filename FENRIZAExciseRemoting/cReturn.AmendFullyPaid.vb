@@ -200,7 +200,7 @@ Partial Public Class cReturn
         Me.PenaltyBalance = 0D
         Me.TotalPaid = Me.TotalDue
         Me.PrincipalPaid = Me.TotalTaxDue
-        Me.PenaltyPaid = Me.Penalty
+        Me.PenaltyPaid = DollarsPenaltyDesired
         Me.InterestPaid = Me.Interest
         Me.Fee1Paid = Me.Fee1Amount
         Me.Fee2Paid = Me.Fee2Amount
