@@ -137,7 +137,7 @@ Partial Public Class cReturn
 
             If thisPmtAllocation IsNot Nothing Then
                dPaymentPrincipal += thisPmtAllocation.PrincipalApplied
-               AddCalcDetailLine(" |- Subtracting out Last Valid Payment Principal Amount paid " & thisPmtAllocation.PrincipalApplied.ToString("c") & " made from receipt# " & thisPayment.ID.ToString &
+               AddCalcDetailLine(" |- Subtracting out Last Valid Payment Principal Amount paid " & thisPmtAllocation.PrincipalApplied.ToString("c") & " made from receipt# " & oPaymentSub.ID.ToString &
                                " Principal amount is now: " & TaxAfterCollectionAllowance.ToString("c") & " - " & dPaymentPrincipal.ToString("c") & " = " &
                                (TaxAfterCollectionAllowance - dPaymentPrincipal).ToString("c") & " and calculating Period from last payment " & oPaymentSub.PostedDate.ToShortDateString & " to As Of Date " & AsOfDate.ToShortDateString)
                sStatus = thisPmtAllocation.Status
@@ -341,9 +341,9 @@ Partial Public Class cReturn
                      Dim dInterestForLateFee As Decimal = dInterestandlate
                      Interest = dInterestForLateFee
                      Dim dIntBalance As Decimal = dInterestandlate - InterestPaid
-                     ' InterestBalance changes only when the new balance is positive. A zero or
+                     ' InterestBalance changes only when the new balance is zero or positive. A
                      ' negative result leaves the prior value in place.
-                     If dIntBalance > 0 AndAlso InterestBalance <> dIntBalance Then
+                     If dIntBalance >= 0 AndAlso InterestBalance <> dIntBalance Then
                         InterestBalance = dIntBalance
                      End If
                   End If
@@ -352,7 +352,7 @@ Partial Public Class cReturn
             End If
 
             If oPaymentSub.PostedDate.Date = Nothing Then
-               If AsOfDateOverride.Date = Nothing Then
+               If AsOfDateOverride.Date = Nothing AndAlso (AsOfDate = Nothing OrElse AsOfDate.Year < 1950) Then
                   Interest = GetInterestForDate(TaxAfterCollectionAllowance, DueDate, Date.Now.Date)
                ElseIf AsOfDateOverride.Date <> Nothing Then
                   Interest = GetInterestForDate(TaxAfterCollectionAllowance, DueDate, AsOfDateOverride.Date)
