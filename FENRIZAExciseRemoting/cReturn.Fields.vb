@@ -16,7 +16,7 @@ Partial Public Class cReturn
     ''' to it. The key is a database identity column, so a new return only gets it here.
     ''' </summary>
     Public Function SaveWithoutRecalucate() As Integer
-        MyBase.Save()
+        Dim result As Integer = MyBase.Save()
         If Not _Notes Is Nothing Then
             ' Blank notes are marked deleted before saving, so they are not stored against the
             ' return.
@@ -29,12 +29,13 @@ Partial Public Class cReturn
         End If
         If Not _Documents Is Nothing Then _Documents.Save()
         If Not _SubReturns Is Nothing Then _SubReturns.Save()
+        Return result
     End Function
     Public Overrides Function Save() As Integer
         ' Totals are recalculated from gross and exempt receipts before every normal save. Use
         ' SaveWithoutRecalucate to keep hand-set totals.
         CalcFromExemptandGross(False, False, False)
-        SaveWithoutRecalucate()
+        Return SaveWithoutRecalucate()
 
     End Function
 
@@ -298,7 +299,7 @@ Partial Public Class cReturn
 
         Me.AddToFieldsCollection(RetFields)
 
-        Dim nameswithinfo As String = "None!"
+        Dim nameswithinfo As String = ""
         ' Only the first rental property is used. TDTaxNo, PhysicalLocation and
         ' NamesAssociatedWithAccount are added only when the account has at least one rental
         ' property.
@@ -480,9 +481,9 @@ Partial Public Class cReturn
 
             pr = GlobalClass.PeriodRates.GetByPeriod(stronsyear, stronsmonth)
             If Not pr Is Nothing Then
-                ' "#.#########" keeps up to nine decimals and drops the leading zero, so
-                ' 0.000123 renders as .000123. That is still a valid JavaScript number.
-                strText.Append("  case " & i & ": { return " & pr.PerDiemInterestRate.ToString("#.#########") & "; break; } // " & stronsmonth.ToString & "/" & stronsyear.ToString)
+                ' "0.#########" keeps up to nine decimals and a leading zero, so
+                ' 0.000123 renders as 0.000123. That is a valid JavaScript number.
+                strText.Append("  case " & i & ": { return " & pr.PerDiemInterestRate.ToString("0.#########", System.Globalization.CultureInfo.InvariantCulture) & "; break; } // " & stronsmonth.ToString & "/" & stronsyear.ToString)
                 strText.Append(vbCrLf)
             Else
                 ' When a month has no rate, the switch and function are closed here so the
@@ -510,7 +511,7 @@ Partial Public Class cReturn
         ' last case.
         pr = GlobalClass.PeriodRates.GetByPeriod(stronsyear, stronsmonth)
         If Not pr Is Nothing Then
-            strText.Append("  default: { return " & pr.PerDiemInterestRate.ToString("#.#########") & "; break; } // >=" & stronsmonth.ToString & "/" & stronsyear.ToString)
+            strText.Append("  default: { return " & pr.PerDiemInterestRate.ToString("0.#########", System.Globalization.CultureInfo.InvariantCulture) & "; break; } // >=" & stronsmonth.ToString & "/" & stronsyear.ToString)
             strText.Append(vbCrLf)
             strText.Append(" } " & vbCrLf)
             strText.Append("}" & vbCrLf)
@@ -622,12 +623,14 @@ Partial Public Class cReturn
     ' this is a shared value to determine when a return is being amended 
     ' if when selecting a return on SPCode page and the value is true
     ' we can determine whether or not to allow another amend to occur on that return
+    Private Shared ReadOnly _amendsLock As New Object()
 
     ''' <summary>
     ''' The shared list is created on first use by whichever shared method runs first. Only the
     ''' first entry with a matching id is removed.
     ''' </summary>
     Public Shared Sub AmendingSetFlagsRemove(ByVal amendingReturnId As Integer)
+        SyncLock _amendsLock
         If lstReturnAmendsInProgressPropeties Is Nothing Then
             lstReturnAmendsInProgressPropeties = New List(Of cReturnAmendsInProgressProperties)
         End If
@@ -644,10 +647,12 @@ Partial Public Class cReturn
         If foundamend > -1 Then
             lstReturnAmendsInProgressPropeties.RemoveAt(foundamend)
         End If
+        End SyncLock
     End Sub
 
     Public Shared Sub AmendingSetFlags(ByVal amendingReturnId As Integer, ByVal amendingReturnStatus As String, ByVal amendingUpDown As String, ByVal amendDownPartialAmountReduced As Decimal, ByVal amendExpectedTotalDue As Decimal, ByVal deltaTax As Decimal, ByVal deltaPenalty As Decimal, ByVal deletaInterest As Decimal, ByVal balanceBeforeAmend As Decimal, ByVal AmountPaidEqualsAmountDue As Boolean, ByVal amendDeltaFee1Amount As Decimal, ByVal amendDeltaFee2Amount As Decimal, ByVal amendDeltaFee3Amount As Decimal, ByVal collectionAllowanceBeforeAmend As Decimal, ByVal collectionAllowanceAfterAmend As Decimal)
 
+        SyncLock _amendsLock
         ' Clearing any existing entry first keeps at most one entry per return id.
         AmendingSetFlagsRemove(amendingReturnId)
         'always remove before adding
@@ -672,6 +677,7 @@ Partial Public Class cReturn
         l.collectionAllowanceAfterAmend = collectionAllowanceAfterAmend
 
         lstReturnAmendsInProgressPropeties.Add(l)
+        End SyncLock
     End Sub
 
     ''' <summary>
@@ -683,6 +689,7 @@ Partial Public Class cReturn
 
 
         Dim status As String = String.Empty
+        SyncLock _amendsLock
 
         If lstReturnAmendsInProgressPropeties Is Nothing Then
             lstReturnAmendsInProgressPropeties = New List(Of cReturnAmendsInProgressProperties)
@@ -695,6 +702,7 @@ Partial Public Class cReturn
                 End If
             End If
         Next
+        End SyncLock
         Return status
     End Function
 
@@ -707,6 +715,7 @@ Partial Public Class cReturn
 
 
         Dim p As New cReturnAmendsInProgressProperties
+        SyncLock _amendsLock
 
         If lstReturnAmendsInProgressPropeties Is Nothing Then
             lstReturnAmendsInProgressPropeties = New List(Of cReturnAmendsInProgressProperties)
@@ -719,6 +728,7 @@ Partial Public Class cReturn
                 End If
             End If
         Next
+        End SyncLock
         Return p
     End Function
 
@@ -727,6 +737,7 @@ Partial Public Class cReturn
     ''' </summary>
     Public Shared Function AmendingGetEnableAmendCodeGet(ByVal amendingReturnId As Integer) As Boolean
         Dim enabledisable As Boolean = False
+        SyncLock _amendsLock
         If lstReturnAmendsInProgressPropeties Is Nothing Then
             lstReturnAmendsInProgressPropeties = New List(Of cReturnAmendsInProgressProperties)
         End If
@@ -736,6 +747,7 @@ Partial Public Class cReturn
                 enabledisable = True
             End If
         Next
+        End SyncLock
         Return enabledisable
     End Function
 
@@ -744,6 +756,7 @@ Partial Public Class cReturn
     ''' </summary>
     Public Shared Sub AmendingGetEnableAmendCodeSet(ByVal amendingReturnId As Integer, ByVal enableDisable As Boolean)
         Dim currentSetting As Boolean = False
+        SyncLock _amendsLock
         If lstReturnAmendsInProgressPropeties Is Nothing Then
             lstReturnAmendsInProgressPropeties = New List(Of cReturnAmendsInProgressProperties)
         End If
@@ -754,6 +767,7 @@ Partial Public Class cReturn
 
             End If
         Next
+        End SyncLock
     End Sub
 
     Public Sub New()
