@@ -286,7 +286,7 @@ Partial Public Class cReturn
             Next
         Next
         If lamendedPenalty <> 0 Then
-            PenaltyToApplyToPrincipleAfterAnAmendment = lPostPrincipal + lPostPrincipal + lamendedPenalty
+            PenaltyToApplyToPrincipleAfterAnAmendment = lPostPrincipal + lamendedPenalty
         End If
     End Function
 
