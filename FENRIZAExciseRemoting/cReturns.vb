@@ -267,6 +267,7 @@ Public Class cReturns
 	Public Sub GetCountPenaltiesSince(ByVal pdtDate As Date, ByRef numberWaived As Integer, ByRef numberNotWaived As Integer)
 
 		numberWaived = 0
+		numberNotWaived = 0
 		' Only regular returns are counted, and the loop stops at the first regular return older
 		' than the date, so it depends on this descending sort.
 		Sort("ReturnYear DESC, ReturnMonth DESC")
@@ -385,7 +386,8 @@ Public Class cReturns
 		lDBComm.Parameters.Add(lDB.Param("Year", pDate.Year))
 		lDBComm.Parameters.Add(lDB.Param("Month", pDate.Month))
 
-		Return Load(lDBComm)
+		LoadOutstandingPriorToDate = Load(lDBComm)
+		lDBComm.Dispose()
 
 	End Function
 
