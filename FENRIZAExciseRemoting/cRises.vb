@@ -4,7 +4,7 @@ Imports FENRIZALib
 
 #Region "Rise Reporting"
 ''' <summary>
-''' Holds the DOR lines keyed by SalesTaxNumber, one entry per number.
+''' Holds the DOR lines keyed by SalesTaxNumber, one entry per number except the placeholder "0".
 ''' </summary>
 Public Class cRises
 	Inherits Specialized.NameObjectCollectionBase
@@ -43,12 +43,12 @@ Public Class cRises
 	End Sub
 	''' <summary>
 	''' The first entry for a sales tax number wins. For a duplicate, the stored instance is
-	''' returned and the argument is not kept.
+	''' returned and the argument is not kept. Every line with the placeholder "0" is kept.
 	''' </summary>
 	Public Function Add(ByVal ptRise As cRise) As cRise
 		Try
 			Dim lRise As New cRise
-			If Not Exists(ptRise.SalesTaxNumber.ToString) Then
+			If ptRise.SalesTaxNumber.ToString = "0" OrElse Not Exists(ptRise.SalesTaxNumber.ToString) Then
 				lRise = ptRise
 				MyBase.BaseAdd(lRise.SalesTaxNumber.ToString, lRise)
 			Else
