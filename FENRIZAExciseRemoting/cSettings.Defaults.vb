@@ -256,7 +256,7 @@ Partial Public Class cSettings
         Dim SB As New StringBuilder
         SB.Append("<div>Best viewed In 1024x768 Or higher resolution With FireFox 32, Google Chrome 37 Or Internet Explorer 11.")
         SB.Append("<br />")
-        SB.Append("Copyright ©2006-2016 <a href='http://www.taxvendor.example' title='Click here to go to the Tax Vendor Home Page'</div>")
+        SB.Append("Copyright ©2006-2016 <a href='http://www.taxvendor.example' title='Click here to go to the Tax Vendor Home Page'>Tax Vendor</a></div>")
 
         ' The footer default is whatever the builder above produced, taken once through ToString.
         intRetVal += Me.CheckSetting("FooterText", "Holds the text (html) that displays at the footer of the Page", SB.ToString, "String", "Display.General")
@@ -450,7 +450,7 @@ Partial Public Class cSettings
         ' interest for that many days, 10 by default.
         intRetVal += Me.CheckSetting("AsOfDateOverrideExpiresInXDays", "The number of grace period days a non-AU Return will stop accurring interest. ", "10", "Int", "Admin")
         intRetVal += Me.CheckSetting("CountyPhoneNumber", "CountyPhoneNumber", "", "String", "Admin")
-        intRetVal += Me.CheckSetting("AllCorrespondecSentAsAttachments", EnableControlLevelDetailedPropertyOwnerEditRightsStr, "true", "Boolean", "Admin")
+        intRetVal += Me.CheckSetting("AllCorrespondecSentAsAttachments", "All Correspondence Sent As Attachments", "true", "Boolean", "Admin")
         intRetVal += Me.CheckSetting("AllowCorrespondeceHTMLWarningToBlink", "Allow Correspondece HTM LWarning ToBlink", "true", "Boolean", "Admin")
         Dim EnableAccountPaymentFrequencyChangeWarningStr As String = "When Account Payment Frequency changes give Info Message."
         intRetVal += Me.CheckSetting("EnableAccountPaymentFrequencyChangeWarning", EnableAccountPaymentFrequencyChangeWarningStr, "true", "Boolean", "Admin")
