@@ -185,8 +185,9 @@ Partial Public Class cSettings
     Public Overloads Function Load(ByVal psSettingGroup As String) As Integer
         _SettingsLoadCount += 1
         Dim iRet As Integer
-        ' This counter is only ever increased here, so it counts every Load call on this instance,
-        ' including the reload below. Once it passes 3, Load returns 0 without querying.
+        Try
+        ' This counter is increased on entry and decreased on exit, so it counts the nested Load
+        ' calls of the current load, including the reload below. Once it passes 3, Load returns 0 without querying.
         If _SettingsLoadCount > 3 Then
             Return 0
         End If
@@ -213,12 +214,15 @@ Partial Public Class cSettings
                 htSettingsKeys.Add(lSetting.SettingKey, lSetting.SettingID)
             End If
         Next
-        If (CheckForFields() > 0) Then
+        If (CheckForFields() > 0) AndAlso (_SettingsLoadCount < 3) Then
             ' When CheckForFields reports a positive count, the group is loaded again. The counter
-            ' above limits this to three loads in all.
+            ' above limits this to three nested loads per call.
             iRet = Load(psSettingGroup)
         End If
         Return iRet
+        Finally
+            _SettingsLoadCount -= 1
+        End Try
     End Function
     Public Sub New()
         MyBase.New()
