@@ -40,7 +40,9 @@ Public Class cSnapshotReturns
         lcSQL &= " WITH(NOLOCK) WHERE OriginalReturnID = @ReturnID"
         Dim lc As System.Data.Common.DbCommand = Me._DB.GetCommand(lcSQL)
         lc.Parameters.Add(Me._DB.Param("ReturnID", piReturnID))
-        Return Me.Load(lc)
+        Dim liResult As Integer = Me.Load(lc)
+        lc.Dispose()
+        Return liResult
     End Function
 
     ''' <summary>
