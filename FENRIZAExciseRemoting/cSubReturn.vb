@@ -23,12 +23,13 @@ Public Class cSubReturn
         Get
             If _AccountName Is Nothing Then
                 Dim lcAcct As cAccount = GetOwnerAccountClass()
-                If lcAcct Is Nothing Then
+                If lcAcct Is Nothing OrElse lcAcct.ID <= 0 Then
                     ' For OwnerAccountID 42 this reads "(Invalid Owner Account ID# 42)".
                     _AccountName = "(Invalid Owner Account ID# " & OwnerAccountID & ")"
                 Else
                     _AccountName = lcAcct.Name
                 End If
+                If Not lcAcct Is Nothing Then lcAcct.Dispose()
             End If
             Return _AccountName
         End Get
