@@ -1541,9 +1541,8 @@ Public Class cAccountingDate
         Dim iYear As Integer = Me.PrimaryDate.Year
         Dim iMonth As Integer = Me.PrimaryDate.Month
         Dim dates As New List(Of Date)
-        ' Date.Parse reads "month/1/year" by the current culture, so this gives the first of
-        ' the month only under a month-first date order.
-        Dim thisMonth As Date = Date.Parse(iMonth.ToString() + "/1/" + iYear.ToString())
+        ' The first of the month is built from its year and month, whatever the culture.
+        Dim thisMonth As Date = New Date(iYear, iMonth, 1)
 
         dates.Add(thisMonth)
 

@@ -255,8 +255,8 @@ Public Class cTaxAuthority
 
 		Dim cmd As System.Data.Common.DbCommand = Me._DB.GetCommand(SQL.ToString)
 		' The start is the first day of the requested month. For pYear 2010 and pMonth 2 the
-		' text is "2/1/2010".
-		Dim dtStart As Date = DateTime.Parse(pMonth.ToString & "/1/" & pYear.ToString)
+		' date is 2010-02-01.
+		Dim dtStart As Date = New Date(pYear, pMonth, 1)
 		' The end bound is exclusive (AccountingDate < @EndDate). For February 2010 the range
 		' is 2010-02-01 up to but not including 2010-03-01, so time-of-day values on the last
 		' day are still counted.
