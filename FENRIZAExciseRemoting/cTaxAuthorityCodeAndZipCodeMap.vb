@@ -31,10 +31,14 @@ Public Class cTaxAuthorityCodeAndZipCodeMaps
   Dim SqlStr As String = "SELECT " & GetCSVListofDBFields() & " FROM " & GetTableName & " WITH (NOLOCK) WHERE TaxAuthorityCodeAndZipCodeMapId = @TaxAuthorityCodeAndZipCodeMapId"
 
   Dim cmd As Data.Common.DbCommand = _DB.GetCommand(SqlStr)
-  cmd.Parameters.Add(_DB.Param("@TaxAuthorityCodeAndZipCodeMapId", pTaxAuthorityCodeAndZipCodeMapId))
-  ' The result is the count of rows loaded; 0 when no row has that id.
-  Dim ResultCount As Integer = Load(cmd)
-  cmd.Dispose()
+  Dim ResultCount As Integer
+  Try
+   cmd.Parameters.Add(_DB.Param("@TaxAuthorityCodeAndZipCodeMapId", pTaxAuthorityCodeAndZipCodeMapId))
+   ' The result is the count of rows loaded; 0 when no row has that id.
+   ResultCount = Load(cmd)
+  Finally
+   cmd.Dispose()
+  End Try
   Return ResultCount
  End Function
 #End Region
