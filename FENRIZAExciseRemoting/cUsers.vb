@@ -22,12 +22,12 @@ Public Class cUsers
 	''' <remarks></remarks>
 	Public Function LoadByUserNamePrefix(ByVal sUserNamePrefix As String) As Integer
 
-		' The argument goes to LIKE exactly as given, with no % added. Any wildcard has to be
+		' The argument goes to LIKE with % appended. Any other wildcard has to be
 		' part of sUserNamePrefix.
 		Dim cmd As System.Data.Common.DbCommand = Me._DB.GetCommand
 
 		cmd.CommandText = "SELECT " & Me.GetCSVListofDBFields() & " FROM " & Me.GetTableName & " WITH(NOLOCK) WHERE UserName Like @UserName"
-		cmd.Parameters.Add(Me._DB.Param("@UserName", sUserNamePrefix))
+		cmd.Parameters.Add(Me._DB.Param("@UserName", sUserNamePrefix & "%"))
 
 		Dim iCount = Me.Load(cmd)
 
@@ -85,10 +85,10 @@ Public Class cUsers
 
 		Dim cmd As System.Data.Common.DbCommand = Me._DB.GetCommand
 
-		' The prefix goes to LIKE unchanged, as in the one-argument overload, and is combined
+		' The prefix goes to LIKE with % appended, as in the one-argument overload, and is combined
 		' with the Active flag.
 		cmd.CommandText = "SELECT " & Me.GetCSVListofDBFields() & " FROM " & Me.GetTableName & " WITH(NOLOCK) WHERE UserName Like @UserName AND Active=@Active"
-		cmd.Parameters.Add(Me._DB.Param("@UserName", sUserNamePrefix))
+		cmd.Parameters.Add(Me._DB.Param("@UserName", sUserNamePrefix & "%"))
 		cmd.Parameters.Add(Me._DB.Param("@Active", bActive))
 
 		Dim iCount = Me.Load(cmd)
@@ -131,9 +131,10 @@ Public Class cUsers
 		' A Nothing argument throws here. Only the argument is trimmed, so a stored code with
 		' surrounding spaces never matches.
 		psUserCode = psUserCode.ToLower.Trim
-		' bDone means "keep searching". The loop rescans memory after each load and stops once
-		' a load returns no rows or on-demand loading is off.
+		' bDone means "keep searching". The loop rescans memory after the load and stops after
+		' one load, or once a load returns no rows or on-demand loading is off.
 		Dim bDone As Boolean = True
+		Dim bLoaded As Boolean = False
 
 		Do While bDone
 
@@ -143,7 +144,8 @@ Public Class cUsers
 				End If
 			Next
 
-			If Me.LoadOnDemandMode Then
+			If Me.LoadOnDemandMode AndAlso Not bLoaded Then
+				bLoaded = True
 				' The query runs with the lowercased code, so whether it finds mixed-case
 				' codes depends on the database comparison.
 				bDone = Me.LoadByUserCodeCustom(psUserCode) > 0

@@ -97,6 +97,22 @@ Public Class SignInJobTests
         Assert.Equal(0, CInt(Scalar("SELECT ISNULL(LoginCount, 0) FROM tblUser WHERE UserID = @UserID", u)))
     End Sub
 
+    ' The sign-in lookup (Globals.Users, which the site keeps across requests) still answers once the user's
+    ' login name has been changed elsewhere: it loads at most once, not for ever.
+    <Fact>
+    Public Sub UserLookup_AfterLoginNameChange_Returns()
+        Dim u = NewUser(True, True)
+        Dim dl As New ExciseDataLayer(True, DatabaseFixture.ConnectionString)
+        Assert.NotNull(dl.Globals.Users.GetByUserCodeCustom(u.UserCode))
+        Dim sNewCode As String = u.UserCode & "b"
+        Dim cmd = dl.DataBase.GetCommand("UPDATE tblUser SET UserCode = @UserCode WHERE UserID = @UserID")
+        cmd.Parameters.Add(dl.DataBase.Param("UserCode", sNewCode))
+        cmd.Parameters.Add(dl.DataBase.Param("UserID", u.UserID))
+        dl.DataBase.ExecuteNonQuery(cmd)
+        Dim lookup = Threading.Tasks.Task.Run(Function() dl.Globals.Users.GetByUserCodeCustom(sNewCode))
+        Assert.True(lookup.Wait(TimeSpan.FromSeconds(30)))
+    End Sub
+
     ' A temporary (unhashed) password sends the taxpayer to UpdateProfile, a missing EULA to EULA;
     ' both return a text so that the caller's own redirect to the home page does not replace them.
     <Theory>
