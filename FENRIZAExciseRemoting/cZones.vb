@@ -28,9 +28,12 @@ Public Class cZones
         Dim dbCmd As Data.Common.DbCommand
 
         dbCmd = Me._DB.GetCommand(fSQL)
-        dbCmd.Parameters.Add(Me._DB.Param("@ZoneId", pZoneId))
-        LoadByZoneId = Me.Load(dbCmd)
-        dbCmd.Dispose()
+        Try
+            dbCmd.Parameters.Add(Me._DB.Param("@ZoneId", pZoneId))
+            LoadByZoneId = Me.Load(dbCmd)
+        Finally
+            dbCmd.Dispose()
+        End Try
     End Function
 
     <Description("Get an object in this collection based on the PK_tblZone index on the ZoneId column (PRIMARY KEY)")> _
