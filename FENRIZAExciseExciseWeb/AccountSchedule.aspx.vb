@@ -63,7 +63,9 @@ Partial Class AccountSchedule
             Return
         End If
 
-        lnkReturnToAccount.NavigateUrl = lnkReturnToAccount.NavigateUrl + _AccountID.ToString
+        If Not Page.IsPostBack Then
+            lnkReturnToAccount.NavigateUrl = lnkReturnToAccount.NavigateUrl + _AccountID.ToString
+        End If
 
         PopulateReturnList()
 
@@ -84,7 +86,14 @@ Partial Class AccountSchedule
     ''' <summary>
     ''' The account identifier loaded for all returns
     ''' </summary>
-    Private Shared _loadAllOnceForAccount As Integer = 0
+    Private Property _loadAllOnceForAccount As Integer
+        Get
+            Return CIntFromObj(ViewState("loadAllOnceForAccount"))
+        End Get
+        Set(value As Integer)
+            ViewState("loadAllOnceForAccount") = value
+        End Set
+    End Property
 
     ''' <summary>
     ''' Populates the return list.
@@ -288,7 +297,7 @@ Partial Class AccountSchedule
     ''' <param name="sender">The source of the event.</param>
     ''' <param name="e">The <see cref="EventArgs" /> instance containing the event data.</param>
     Protected Sub idchkToggleAllFutureReturns_CheckedChanged(sender As Object, e As EventArgs) _
-            Handles idchkInactivatePriorYearReturns.CheckedChanged
+            Handles idchkToggleAllFutureReturns.CheckedChanged
 
         If idchkToggleAllFutureReturns.Checked Then
 
