@@ -133,8 +133,8 @@ Public Class AccountSummary
 
             ExpireRentalProperties()
 
-            DisplaySummary()
             lblNumAccounts.Text = cAccounts.Count.ToString()
+            DisplaySummary()
 
             Dim currentYear As Integer = Date.Now.Year
             Dim performAction As Boolean = False
@@ -208,14 +208,14 @@ Public Class AccountSummary
             Dim sql As String = String.Format("Select top(1) * from tblReturn where accountid={0} and GrossReceipts > 0 order by returnyear desc, ReturnMonth desc", acc1.AccountID)
             Dim myReturn As cReturn = DataLayerHelper.GetReturn(sql)
 
-            If myReturn.ReturnMonth >= rtMonth Then Continue For
+            If myReturn.ReturnYear > rtYear OrElse (myReturn.ReturnYear = rtYear AndAlso myReturn.ReturnMonth >= rtMonth) Then Continue For
 
             Dim sqlSub1 As String = String.Format("  select top(1) * from [tblSubReturn] (nolock) where OwnerAccountID = {0} and GrossReceipts > 0 order by CreateDate desc ", acc1.AccountID)
             Dim submyreturnlist As cSubReturn = DataLayerHelper.GetSubReturnSqlFirst(sqlSub1)
 
             If Not submyreturnlist Is Nothing AndAlso submyreturnlist.SubReturnID > 0 Then
                 ' old old logic data layer not set correctly, so let go to next return and not create it. Well that's what damn logic is in some cases. WTF
-                If submyreturnlist.ModifyDate.Month > rtMonth Then Continue For
+                If submyreturnlist.ModifyDate.Year > rtYear OrElse (submyreturnlist.ModifyDate.Year = rtYear AndAlso submyreturnlist.ModifyDate.Month > rtMonth) Then Continue For
             End If
 
             ' if returns is not here, try to create one and/or enable it
@@ -261,14 +261,14 @@ Public Class AccountSummary
             Dim sql As String = String.Format("Select top(1) * from tblReturn where accountid={0} and GrossReceipts > 0 order by returnyear desc, ReturnMonth desc", acc1.AccountID)
             Dim myReturn As cReturn = DataLayerHelper.GetReturn(sql)
 
-            If myReturn.ReturnMonth >= rtMonth Then Continue For
+            If myReturn.ReturnYear > rtYear OrElse (myReturn.ReturnYear = rtYear AndAlso myReturn.ReturnMonth >= rtMonth) Then Continue For
 
             Dim sqlSub1 As String = String.Format("  select top(1) * from [tblSubReturn] (nolock) where OwnerAccountID = {0} and GrossReceipts > 0 order by CreateDate desc ", acc1.AccountID)
             Dim submyreturnlist As cSubReturn = DataLayerHelper.GetSubReturnSqlFirst(sqlSub1)
 
             If Not submyreturnlist Is Nothing AndAlso submyreturnlist.SubReturnID > 0 Then
                 ' old old logic data layer not set correctly, so let go to next return and not create it. Well that's what damn logic is in some cases. WTF
-                If submyreturnlist.ModifyDate.Month > rtMonth Then Continue For
+                If submyreturnlist.ModifyDate.Year > rtYear OrElse (submyreturnlist.ModifyDate.Year = rtYear AndAlso submyreturnlist.ModifyDate.Month > rtMonth) Then Continue For
             End If
 
             ' if returns is not here, try to create one and/or enable it
@@ -451,7 +451,7 @@ Public Class AccountSummary
         If _PageMode = "outstandingreturns" AndAlso IsEmployee() Then
             Page.Title = "View Accounts with Outstanding Return Balances:"
             cAccounts.Load()
-        ElseIf _Status <> "" Then
+        ElseIf _Status <> "" AndAlso IsEmployee() Then
             cAccounts.LoadByStatus(_Status)
             Page.Title = "New and Unverified Accounts"
         ElseIf _PrimaryAccountID > 0 Then
@@ -471,7 +471,7 @@ Public Class AccountSummary
             End Try
         Else
             If Request.QueryString.Item("showall") Is Nothing Then
-                cAccounts.LoadByUserIDLimited(_MasterUserID, Globals.Settings.MaxSummaryAccounts)
+                cAccounts.LoadByUserIDLimited(_MasterUserID, Globals.Settings.MaxSummaryAccounts + 1)
             Else
                 cAccounts.LoadByUserID(_MasterUserID)
             End If
@@ -495,7 +495,7 @@ Public Class AccountSummary
 
             If acct.Status = "N" Then inactiveAccounts += 1
 
-            If mycount >= Globals.Settings.MaxSummaryAccounts - 1 AndAlso Request.QueryString.Item("showall") Is Nothing Then
+            If mycount >= Globals.Settings.MaxSummaryAccounts AndAlso Request.QueryString.Item("showall") Is Nothing Then
                 hlOverLimit.Visible = True
                 Dim cnt As Integer = FENRIZALib.Conversion.CIntFromObj(DataLayer.DataBase.ExecuteScalar("SELECT COUNT(*) FROM tblAccount WITH(NOLOCK) WHERE UserID = " & acct.UserID))
                 hlOverLimit.Text = "*** " & "Only showing first " & Globals.Settings.MaxSummaryAccounts.ToString() & " of " & cnt.ToString() & " accounts click here to view all ***"
@@ -537,6 +537,7 @@ Public Class AccountSummary
             phSummary.Visible = True
             mycount += 1
         Next
+        lblNumAccounts.Text = mycount.ToString
 
         If cAccounts.Count = 0 Then
             ICBlankMessage.Visible = True
