@@ -339,10 +339,10 @@ Partial Public Class AccountSummaryItem
                     litPropAddress.Text = litPropAddress.Text.Replace("[count]", _Account.ManagedAccounts.Count.ToString)
                 End If
                 If _Account.ManagerAccounts.Count > 0 Then
-                    litPropAddress.Text &= "<br/><br/><a href=""ManagementPaymentInfo.aspx?id=" & _Account.ID & """ title=""View Payments Made By Management Company"">View Payments Made By Management Compan" & If(_Account.ManagerAccounts.Count = 1, "y", "ies") & "<a>"
+                    litPropAddress.Text &= "<br/><br/><a href=""ManagementPaymentInfo.aspx?id=" & _Account.ID & """ title=""View Payments Made By Management Company"">View Payments Made By Management Compan" & If(_Account.ManagerAccounts.Count = 1, "y", "ies") & "</a>"
                 ElseIf _Account.HadPreviousManagementCompanyPayment Then
                     ' ManagerAccounts.Count is 0 in this branch, so the text always ends in "ies".
-                    litPropAddress.Text &= "<br/><br/><a href=""ManagementPaymentInfo.aspx?previous=1&id=" & _Account.ID & """ title=""View Payments Made By Management Company"">View Payments Made By Management Compan" & If(_Account.ManagerAccounts.Count = 1, "y", "ies") & "<a>"
+                    litPropAddress.Text &= "<br/><br/><a href=""ManagementPaymentInfo.aspx?previous=1&id=" & _Account.ID & """ title=""View Payments Made By Management Company"">View Payments Made By Management Compan" & If(_Account.ManagerAccounts.Count = 1, "y", "ies") & "</a>"
                 End If
             End If
 
