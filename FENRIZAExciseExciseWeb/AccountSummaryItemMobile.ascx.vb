@@ -252,7 +252,7 @@ Partial Public Class AccountSummaryItemMobile
                 lblPaymentApplied.Text = "Payment Amount"
             End If
 
-            lblAccountHeader.Text = CType(_Account, cAccount).Name & " -  Account #" & _account.ID
+            lblAccountHeader.Text = WebString(CType(_Account, cAccount).Name) & " -  Account #" & _account.ID
 #Region "ACH - Header"
             If _displayAccountStatus Then
                 lblAccountHeaderStatus.Visible = True
