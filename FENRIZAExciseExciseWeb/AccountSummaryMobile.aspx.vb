@@ -99,8 +99,8 @@ Public Class AccountSummaryMobile
             _MasterUserID = lo.CurrentUser.UserID
             loaa.LoadByUserID(_MasterUserID)
         End If
-        DisplaySummary()
         lblNumAccounts.Text = loaa.Count().ToString
+        DisplaySummary()
 
 
         Dim svs As New SummaryViewSettings
@@ -174,7 +174,7 @@ Public Class AccountSummaryMobile
             Page.Title = "View Accounts with Outstanding Return Balances:"
             loaa.Load()
         Else
-            If _Status <> "" Then
+            If _Status <> "" AndAlso IsEmployee() Then
                 loaa.LoadByStatus(_Status)
                 Page.Title = "New and Unverified Accounts"
             Else
@@ -200,7 +200,7 @@ Public Class AccountSummaryMobile
                     End If
                 Else
                     If Request.QueryString("showall") Is Nothing Then
-                        loaa.LoadByUserIDLimited(_MasterUserID, Globals.Settings.MaxSummaryAccounts)
+                        loaa.LoadByUserIDLimited(_MasterUserID, Globals.Settings.MaxSummaryAccounts + 1)
                     Else
                         loaa.LoadByUserID(_MasterUserID)
                     End If
@@ -231,7 +231,7 @@ Public Class AccountSummaryMobile
             If loa.Status = "N" Then
                 liNewCount += 1
             End If
-            If liCount >= Globals.Settings.MaxSummaryAccounts - 1 AndAlso Request.QueryString("showall") Is Nothing Then
+            If liCount >= Globals.Settings.MaxSummaryAccounts AndAlso Request.QueryString("showall") Is Nothing Then
                 ' tell the user there is more
                 hlOverLimit.Visible = True
                 Dim liTotalAccounts As Integer = Conversion.CIntFromObj(DataLayer.DataBase.ExecuteScalar("SELECT COUNT(*) FROM tblAccount WITH(NOLOCK) WHERE UserID = " & loa.UserID))
@@ -261,6 +261,7 @@ Public Class AccountSummaryMobile
             phSummary.Visible = True
             liCount += 1
         Next
+        lblNumAccounts.Text = liCount.ToString
         If loaa.Count = 0 Then
             ICBlankMessage.Visible = True
         Else
