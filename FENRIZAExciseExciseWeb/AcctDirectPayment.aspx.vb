@@ -210,12 +210,13 @@ Public Class AcctDirectPayment
 
    Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
 
-      ' A blank form is prefilled with the current year and the previous month number.
+      ' A blank form is prefilled with the year and month number of the previous month.
       If ExciseWeb.StringExtensions.MoneyToDecimal(txtCheckAmount.Text) = 0 AndAlso txtAccountId.Text = "" Then
          If txtReturnYear.Text = "" Then
             'Set dates for ease in testing
-            txtReturnYear.Text = Date.Now.Year.ToString
-            txtReturnMonth.Text = (Date.Now.Month - 1).ToString
+            Dim prevMonth As Date = Date.Now.AddMonths(-1)
+            txtReturnYear.Text = prevMonth.Year.ToString
+            txtReturnMonth.Text = prevMonth.Month.ToString
          End If
       End If
 
@@ -257,8 +258,12 @@ Public Class AcctDirectPayment
             btnSubmit.Text = cSubmitPayment
          End If
       Catch ex As Exception
-         ' Exceptions are logged and not rethrown, so the page shows no error for a failed post.
+         ' Exceptions are logged and not rethrown; the page shows an error for a failed post.
          ExciseWebGlobal.LogException(ex, "AcctDirectPayment SubmitInProgress", TraceEventType.Error)
+         lblErrorText.Text = "Error: The payment could not be posted. Some records may have been saved; check the account before trying again."
+         Session("lblErrorText") = lblErrorText.Text
+         Session(cSessionVerify) = String.Empty
+         pnlErrorText.Visible = True
       Finally
          Session("SubmitInProgress") = Nothing
       End Try
