@@ -143,7 +143,9 @@ Public Class AcctDirectPaymentBTR
 
             If (Request.Cookies("LocationSelection") IsNot Nothing) Then
                 Dim cookie As HttpCookie = HttpContext.Current.Request.Cookies("LocationSelection")
-                cbLocation.SelectedValue = cookie.Value
+                If cbLocation.Items.FindByValue(cookie.Value) IsNot Nothing Then
+                    cbLocation.SelectedValue = cookie.Value
+                End If
             End If
 
             If Session("LocationSelection") IsNot Nothing Then
@@ -419,7 +421,9 @@ Public Class AcctDirectPaymentBTR
             payment.Delete(True)
         Next
         For Each item In (From x As CashierItemType In Me._CashierItemTypes Where x.tReturn IsNot Nothing)
+            item.AmountDue = item.tReturn.CouponTotalDue
             item.tReturn.Delete(True)
+            item.tReturn = Nothing
         Next
 
     End Sub
@@ -441,7 +445,7 @@ Public Class AcctDirectPaymentBTR
         ' Failures, including exceptions from the provider call, are logged and returned as False
         ' rather than thrown.
         If ok = False Then
-            errormessage.AppendLine("paymentExpressResult:=")
+            errormessage.AppendLine("paymentExpressResult:=" & paymentExpressResult)
             Remoting.cPaySimpleLog.PSStartLogGroup(dl.GetConnection())
             Remoting.cPaySimpleLog.PSException(errormessage.ToString())
         End If
