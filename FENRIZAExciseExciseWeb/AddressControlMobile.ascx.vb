@@ -112,6 +112,7 @@ Public Class Controls_AddressControlMobile
             ' text back, so the stored value is the description. If nothing matches, the selection
             ' is unchanged.
             If Not IsNothing(Me.ddlSubCommunity.Items.FindByText(valueToSelect)) Then
+                Me.ddlSubCommunity.ClearSelection()
                 Me.ddlSubCommunity.Items.FindByText(valueToSelect).Selected = True
             End If
         End If
@@ -135,7 +136,7 @@ Public Class Controls_AddressControlMobile
             ShowMap.Visible = True
             ' Uses Address1, City, State and the first five characters of Zip, so "12345-6789"
             ' becomes "12345". Otherwise ShowMap keeps its existing visibility.
-            lnkShowMap.NavigateUrl = "http://www.google.com/maps?f=q&hl=en&q=" + _SourceFENRIZAObject.FieldByName(_AddressFieldMap.Address1).ToString + "," + _SourceFENRIZAObject.FieldByName(_AddressFieldMap.City).ToString + "," + _SourceFENRIZAObject.FieldByName(_AddressFieldMap.State).ToString + " " + Left(_SourceFENRIZAObject.FieldByName(_AddressFieldMap.Zip).ToString, 5) + "&ie=UTF8&z=15&om=1&iwloc=A"
+            lnkShowMap.NavigateUrl = "http://www.google.com/maps?f=q&hl=en&q=" + System.Web.HttpUtility.UrlEncode(_SourceFENRIZAObject.FieldByName(_AddressFieldMap.Address1).ToString + "," + _SourceFENRIZAObject.FieldByName(_AddressFieldMap.City).ToString + "," + _SourceFENRIZAObject.FieldByName(_AddressFieldMap.State).ToString + " " + Left(_SourceFENRIZAObject.FieldByName(_AddressFieldMap.Zip).ToString, 5)) + "&ie=UTF8&z=15&om=1&iwloc=A"
         End If
 
         If _AddressFieldMap.Name IsNot Nothing Then txtAddressName.Text = _SourceFENRIZAObject.FieldByName(_AddressFieldMap.Name).ToString
@@ -210,9 +211,9 @@ Public Class Controls_AddressControlMobile
 #Region "Page Level Functions"
 
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
-        ' Runs on every load, postbacks included. The empty parent means the contactowner hiding
+        ' Runs on the first load only, so posted values are kept. The empty parent means the contactowner hiding
         ' never applies here.
-        If _SourceFENRIZAObject IsNot Nothing Then PopulateFieldData(Nothing, String.Empty)
+        If Not Page.IsPostBack AndAlso _SourceFENRIZAObject IsNot Nothing Then PopulateFieldData(Nothing, String.Empty)
     End Sub
 
 #End Region
