@@ -792,11 +792,10 @@ Partial Public Class AdminPayment
             End If
 
             If decPayTotal <> Me.PaymentSelection1.Amount Then
-                If PaymentSelection1.PaymentType.ToUpper() = "CHECK" Or PaymentSelection1.PaymentType.ToUpper = "CREDIT" Then
+                If (PaymentSelection1.PaymentType.ToUpper() = "CHECK" Or PaymentSelection1.PaymentType.ToUpper = "CREDIT") AndAlso decPayTotal < Me.PaymentSelection1.Amount Then
                     If Not (strSelectOptionValue Is Nothing) Then
                         If strSelectOptionValue <> "0" Then
-                            bOK = True ' Ok and able to overpay when IsPopUpForAppliedAmountValue = False
-                            miscOverpay = True
+                            miscOverpay = True ' Able to overpay when IsPopUpForAppliedAmountValue = False
                         Else
                             lblError.InnerHtml = "[Select One] is not a Valid Return. Please select a valid Account and Return to allocate the overage."
                             bOK = False
@@ -1163,8 +1162,8 @@ Partial Public Class AdminPayment
             Dim sbPSLinkTxt As String = String.Empty
             Dim xUSAePayAPI As New USAePayAPI.USAePay()
 
-            If bNowPay Then sbPSLinkTxt = String.Format(String.Format("Pay {0} Now= for {1} {2}", decNewPayTotal.ToString("C"), 0, 1), intAccount, strClientName)
-            If Not bNowPay Then sbPSLinkTxt = String.Format(String.Format("Schedule {0} Payment for {1} {2}", decNewPayTotal.ToString("C"), 0, 1), intAccount, strClientName)
+            If bNowPay Then sbPSLinkTxt = String.Format("Pay {0} Now= for {1} {2}", decNewPayTotal.ToString("C"), intAccount, strClientName)
+            If Not bNowPay Then sbPSLinkTxt = String.Format("Schedule {0} Payment for {1} {2}", decNewPayTotal.ToString("C"), intAccount, strClientName)
             Remoting.cPaySimpleLog.PSMessage(intAccount.ToString(), "", sbPSLinkTxt, strTransactionRefNumbers)
 
             If bNowPay Then
@@ -1438,7 +1437,7 @@ Partial Public Class AdminPayment
                         raRPE(intCount) = CType(cReturn, ReturnPaymentEntry)
                         decAmountToPayExternalAPI += raRPE(intCount).Amount
                         decBalanceOfTaxes += raRPE(intCount).ReturnClass.Balance
-                        objExternalPaymentProviderProperties.Amount += decBalanceOfTaxes
+                        objExternalPaymentProviderProperties.Amount += raRPE(intCount).ReturnClass.Balance
 
                         If objExternalPaymentProviderProperties.accountName = String.Empty Then
                             Dim acct As New FENRIZA.Excise.Remoting.cAccount(DataLayer.DataBase, Globals)

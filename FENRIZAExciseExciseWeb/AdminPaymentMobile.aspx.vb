@@ -659,10 +659,9 @@ Partial Public Class AdminPaymentMobile
             End If
 
             If dcmTotalApplied <> PaymentSelection1.Amount Then
-                If PaymentSelection1.PaymentType.ToUpper = "CHECK" Then
+                If PaymentSelection1.PaymentType.ToUpper = "CHECK" AndAlso dcmTotalApplied < PaymentSelection1.Amount Then
                     If Not sValue Is Nothing Then
                         If sValue <> "0" Then
-                            bNeedScheduledPayment = True
                             bNeedsPaymentAccount = True
                         Else
                             lblError.InnerHtml = "[Select One] is not a Valid Return. Please select a valid Account and Return to allocate the overage."
@@ -1213,7 +1212,7 @@ Partial Public Class AdminPaymentMobile
                         objControls(iControlCount) = CType(iReturnControl, ReturnPaymentEntry)
                         dcmTotalApplied += objControls(iControlCount).Amount
                         lgPayment += objControls(iControlCount).ReturnClass.Balance
-                        objExternalPaymentProviderProperties.Amount += lgPayment
+                        objExternalPaymentProviderProperties.Amount += objControls(iControlCount).ReturnClass.Balance
                         If objExternalPaymentProviderProperties.accountName = String.Empty Then
                             Dim A1 As New cAccount(DataLayer.DataBase, Globals)
                             A1.Load(objControls(iControlCount).ReturnClass.AccountID)
