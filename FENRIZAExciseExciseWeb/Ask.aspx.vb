@@ -134,8 +134,10 @@ Partial Public Class Ask
                         ' the request.
                         ret.Save()
                         'redirect to the period page and send the msg
-                        Response.Redirect(ret.PeriodHyperlinkURL & "&createnew=1")
+                        Dim NewUrl As String = ret.PeriodHyperlinkURL & "&createnew=1"
                         ret.Dispose()
+                        acct.Dispose()
+                        Response.Redirect(NewUrl)
                     End If
                     acct.Dispose()
                 End If
@@ -164,8 +166,10 @@ Partial Public Class Ask
                         ret.TaxRate = CDec(ret.PeriodRate.TaxRatePercentageCustom(ret.AccountID, ret.ReturnYear, ret.ReturnMonth))
                         ret.Save()
                         'redirect to the period page and send the msg
-                        Response.Redirect(ret.PeriodHyperlinkURL & "&createnew=1")
+                        Dim NewUrl As String = ret.PeriodHyperlinkURL & "&createnew=1"
                         ret.Dispose()
+                        acct.Dispose()
+                        Response.Redirect(NewUrl)
                     End If
                     acct.Dispose()
                 End If
