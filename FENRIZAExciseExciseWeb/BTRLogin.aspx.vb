@@ -124,7 +124,8 @@ WHERE a.[Status] = 'A' and rp.[status] = 'A'
         CreateCookies(AccountNumberFilterCookie, accountnumber)
 
         Dim find As String
-        If accountnumber.Length > 9 Then
+        Dim accountId As Integer
+        If accountnumber.Length > 9 OrElse Not Integer.TryParse(accountnumber, accountId) Then
             find = " a.AmandaAccountNumber like @AccountNumber + '%'  Order By a.[Name] "
         Else
             find = " a.AccountID = @AccountNumber Order By a.[Name] "
