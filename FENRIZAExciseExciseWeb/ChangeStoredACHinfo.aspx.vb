@@ -240,7 +240,7 @@ Public Class ChangeStoredACHinfo
         End If
         'Private Key PassCode
         tmp = txtPrivateKeyPassCode.Text.Trim
-        If tmp.Length > 0 AndAlso tmp <> Globals.ACHInfo.ToPrivateKeyPassCode Then
+        If tmp.Length > 0 AndAlso Not String.Equals(tmp, Globals.ACHInfo.ToPrivateKeyPassCode, System.StringComparison.Ordinal) Then
             Globals.ACHInfo.ToPrivateKeyPassCode = tmp
             _Changed &= "Private Key File Name" & vbCrLf
         Else
