@@ -192,7 +192,7 @@ Partial Class CheckingAccountEntry
         Dim tempValue As Integer
         Dim validValue As Boolean = True
 
-        For i As Integer = 0 To routingNumber.Length - 2
+        For i As Integer = 0 To routingNumber.Length - 1
             If Not Integer.TryParse(routingNumber.Substring(i, 1), tempValue) Then validValue = False
         Next
         If Not validValue Then

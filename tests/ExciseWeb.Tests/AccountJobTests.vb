@@ -12,6 +12,7 @@ Public Class AccountJobTests
     <InlineData("111000026", False)>
     <InlineData("11100002", False)>
     <InlineData("11100x025", False)>
+    <InlineData("11100002x", False)>
     <InlineData("", False)>
     Public Sub ValidRoutingNumber_ChecksTheChecksum(psRouting As String, pbValid As Boolean)
         Assert.Equal(pbValid, CheckingAccountEntry.ValidRoutingNumber(psRouting))
