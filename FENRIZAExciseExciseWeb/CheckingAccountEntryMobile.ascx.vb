@@ -93,7 +93,7 @@ Partial Class CheckingAccountEntryMobile
         ' buttons are disabled and the text fields are read-only.
         If IsEmployee() Then
             Dim eAllowEdit As Boolean = True
-            If String.Compare(_AccountInfo.AccountType, "echeck", True) = 0 Then
+            If String.Compare(_AccountInfo.PaymentType, "echeck", True) = 0 Then
                 eAllowEdit = ExciseWebGlobal.CurrentUser.Rights.CanAccess("ModifyECheck")
             Else
                 'allow ACH edit
