@@ -123,15 +123,14 @@ Public Class CloseAccountingDay
 
             If _WorkStatus.ToLower = "done" Then
                 Dim timeSpan As TimeSpan = DateTime.Now.Subtract(_Rtn)
-                ' TimeSpan.Hours is the 0-23 hour part, not total hours, so 30 hours elapsed
-                ' displays as 6.
-                lblCloseAccountStatus.Text = String.Format("Completed by {0} {1} hours ago. (tblCloseOfDayControl)", _UserCodeRtn, timeSpan.Hours)
+                ' TimeSpan.TotalHours counts all elapsed hours, so 30 hours elapsed displays as 30.
+                lblCloseAccountStatus.Text = String.Format("Completed by {0} {1} hours ago. (tblCloseOfDayControl)", _UserCodeRtn, CInt(Math.Floor(timeSpan.TotalHours)))
             End If
             ' A WIP row disables the close button so a second close cannot start while one runs.
             ' With no active rows the label is left alone and the button stays enabled.
             If _WorkStatus.ToLower = "wip" Then
                 Dim timeSpan As TimeSpan = DateTime.Now.Subtract(_Rtn)
-                lblCloseAccountStatus.Text = String.Format("Closing in process started by {0} {1} hours ago. (tblCloseOfDayControl)", _UserCodeRtn, timeSpan.Hours)
+                lblCloseAccountStatus.Text = String.Format("Closing in process started by {0} {1} hours ago. (tblCloseOfDayControl)", _UserCodeRtn, CInt(Math.Floor(timeSpan.TotalHours)))
                 lblCloseAccountStatus.ForeColor = Drawing.Color.Red
                 btnCloseAccount.Enabled = False
                 btnCloseAccount.BackColor = Drawing.Color.Gray
@@ -354,8 +353,8 @@ Public Class CloseAccountingDay
             ' start with tomorrow.
             Dim _minDate As Date = _dt.AddDays(1)
             ' skip over weekends. fwiw they are never set as holidays.
-            If _minDate.DayOfWeek = DayOfWeek.Saturday Then _minDate = _dt.AddDays(2)
-            If _minDate.DayOfWeek = DayOfWeek.Sunday Then _minDate = _dt.AddDays(1)
+            If _minDate.DayOfWeek = DayOfWeek.Saturday Then _minDate = _dt.AddDays(3)
+            If _minDate.DayOfWeek = DayOfWeek.Sunday Then _minDate = _dt.AddDays(2)
             wdcNextDayTelerik.SelectedDate = _minDate
             ' On the first load the picker allows tomorrow through 61 days after the current day.
             wdcNextDayTelerik.MinDate = _dt.AddDays(1)
@@ -568,11 +567,10 @@ Public Class CloseAccountingDay
                 sendToEmail = _redirect
             End If
             Dim mailcoll As New System.Net.Mail.MailAddressCollection()
-            ' Only semicolons separate addresses here. A comma-separated list stays one item,
-            ' which does not give separate recipients.
-            Dim myEmails As String() = sendToEmail.Split(";"c)
+            ' Commas and semicolons both separate addresses here, and each piece is trimmed.
+            Dim myEmails As String() = sendToEmail.Replace(",", ";").Split(";"c)
             For Each Item As String In myEmails
-                If Item.Contains("@") Then mailcoll.Add(New System.Net.Mail.MailAddress(Item, String.Format("{0} Email", _dataLayer.Settings.CountyName)))
+                If Item.Contains("@") Then mailcoll.Add(New System.Net.Mail.MailAddress(Item.Trim, String.Format("{0} Email", _dataLayer.Settings.CountyName)))
             Next
             _sndmail.EmailTo = mailcoll
             _sndmail.EmailSubject = "Excise Scheduled Payments for " & _dataLayer.Settings.CountyName
@@ -712,8 +710,8 @@ Public Class CloseAccountingDay
             ' start with tomorrow.
             Dim _minDate As Date = _PriorDay.AddDays(1)
             ' max of 2 weeks.
-            If _minDate.DayOfWeek = DayOfWeek.Saturday Then _minDate = _PriorDay.AddDays(2)
-            If _minDate.DayOfWeek = DayOfWeek.Sunday Then _minDate = _PriorDay.AddDays(1)
+            If _minDate.DayOfWeek = DayOfWeek.Saturday Then _minDate = _PriorDay.AddDays(3)
+            If _minDate.DayOfWeek = DayOfWeek.Sunday Then _minDate = _PriorDay.AddDays(2)
             wdcNextDayTelerik.SelectedDate = _minDate
             wdcNextDayTelerik.MinDate = _PriorDay.AddDays(1)
             ' After a close the range is 15 days, not the 61 allowed on the first page load.
@@ -741,7 +739,7 @@ Public Class CloseAccountingDay
     Private Sub SetPercentDone(ByVal pnCurrentItem As Integer, ByVal pnTotalItems As Integer)
         Dim _uploadProgress As Telerik.Web.UI.RadProgressContext = Telerik.Web.UI.RadProgressContext.Current
 
-        _uploadProgress("PrimartyTotal") = pnTotalItems.ToString
+        _uploadProgress("PrimaryTotal") = pnTotalItems.ToString
         _uploadProgress("SecondaryTotal") = pnTotalItems.ToString
         _uploadProgress("PrimaryValue") = pnCurrentItem.ToString
         ' VB "/" divides as Double, so a total of zero gives NaN or Infinity text instead of an
@@ -775,8 +773,8 @@ Public Class CloseAccountingDay
     Protected Sub btnDisplayFile_Click(sender As Object, e As EventArgs) Handles btnDisplayFile.Click
         WriteToErroLog("Info 1", "DisplayAch Begin")
         Dim _ach As New cAccountingDate(DataLayer.DataBase, Globals)
-        ' The list is empty when no day is closed yet, and then this conversion throws before any
-        ' response is written.
+        ' The list is empty when no day is closed yet, and then there is no file to show.
+        If ddlAccountingDateID.SelectedValue = String.Empty Then Exit Sub
         _ach.Load(CInt(ddlAccountingDateID.SelectedValue.ToString))
         Try
             Dim BFdata As String = ""
