@@ -785,7 +785,7 @@ Partial Class Controls_ContactInfo
                     Loop
                     Dim objUser As cUser = DataLayerHelper.GetUserByCode(txtUserCode.Text)
                     Dim lUserID As Integer = objUser.UserID
-                    If lUserID = 0 Then
+                    If lUserID = 0 OrElse (_bEditUserCode AndAlso lUserID <> _ChangePasswordUserID) Then
                     Else
                         'call a new function to update password and guid then use password to relogin to obtain a valid user guid and userid
                         If Password1Validator.IsValid Then
@@ -857,6 +857,10 @@ Partial Class Controls_ContactInfo
 
                 If user.LoadUserByLoginName(txtUserCode.Text) Then
                     If user.UserID <> _ChangePasswordUserID Then
+                        Loginvalidator.ErrorMessage = "This login name is already in use."
+                        If Not args Is Nothing Then
+                            args.IsValid = False
+                        End If
                     End If
                 End If
             End If
@@ -874,7 +878,16 @@ Partial Class Controls_ContactInfo
         Dim user As New cUser(DataLayer.DataBase, Globals)
 
         If user.LoadUserByLoginName(txtUserCode.Text) Then
-            If user.Password.Trim.ToLower <> txtOldPassword.Text.Trim.ToLower Then
+            Dim pwOld As FENRIZA.Shared.Utilities.Password = New FENRIZA.Shared.Utilities.Password(txtOldPassword.Text.Replace("'", ""), user.UserGUID)
+            Dim sStored As String = user.Password.Trim()
+            ' A UserGUID of 0 means the password is stored as typed; otherwise as the salted hash.
+            Dim bMatch As Boolean
+            If user.UserGUID = 0 Then
+                bMatch = sStored.ToLower = txtOldPassword.Text.Trim.ToLower
+            Else
+                bMatch = String.Equals(sStored, pwOld.ComputeSaltedHash_DratarelExcise(), StringComparison.Ordinal) OrElse String.Equals(sStored, pwOld.ComputeSaltedHash(), StringComparison.Ordinal)
+            End If
+            If Not bMatch Then
                 OldPasswordValidator.IsValid = False
                 If Not args Is Nothing Then
                     args.IsValid = False
@@ -954,7 +967,7 @@ Partial Class Controls_ContactInfo
         RaiseEvent ButtonClickDemo(sender, e)
     End Sub
 
-    Private Shared CalculateUSerSummaryOfUserId As Integer = 0
+    Private CalculateUSerSummaryOfUserId As Integer = 0
 
 
 End Class

@@ -228,8 +228,8 @@ Public Class Profile
         If Not IsPostBack Then
             mUserInfo = Me.DataLayer.Globals.Users(_UserID)
             ContactInfo1.SetUserClass(mUserInfo)
-            ContactInfo1.ChangePasswordUserID = _UserID
         End If
+        ContactInfo1.ChangePasswordUserID = _UserID
 
         If IsEmployee() Then
             lblEditRegister.Visible = CurrentUser.Rights.OnlyCanAccess("EditRequiredFields")
