@@ -494,7 +494,7 @@ Partial Class Controls_ContactInfoMobile
                     Password1Validator.IsValid = False
                     Password1Validator.Text = "*"
                     args.IsValid = False
-                Else
+                ElseIf args.IsValid Then
                     Dim strPassword As String = txtPassword1.Text
                     Dim intNewGuid As Integer = FENRIZA.Shared.Utilities.Password.CreateRandomSalt()
                     Dim oPassword = New FENRIZA.Shared.Utilities.Password(strPassword, intNewGuid)
@@ -549,7 +549,7 @@ Partial Class Controls_ContactInfoMobile
             Else
                 If oUser.LoadUserByLoginName(txtUserCode.Text) Then
                     If oUser.UserID <> _ChangePasswordUserID Then
-                        OldPasswordValidator.IsValid = False
+                        Loginvalidator.IsValid = False
                         args.IsValid = False
                         Loginvalidator.ErrorMessage = "That Login Name already exists, try another."
                     End If
@@ -563,7 +563,15 @@ Partial Class Controls_ContactInfoMobile
         Else
             Dim oUser As New cUser(DataLayer.DB, DataLayer.Globals)
             If oUser.LoadUserByLoginName(txtUserCode.Text) Then
-                If oUser.Password.Trim.ToLower <> txtOldPassword.Text.Trim.ToLower Then
+                Dim oOld As New FENRIZA.Shared.Utilities.Password(txtOldPassword.Text, oUser.UserGUID)
+                ' A UserGUID of 0 means the password is stored as typed; otherwise as the salted hash.
+                Dim bMatch As Boolean
+                If oUser.UserGUID = 0 Then
+                    bMatch = oUser.Password.Trim.ToLower = txtOldPassword.Text.Trim.ToLower
+                Else
+                    bMatch = String.Equals(oUser.Password.Trim, oOld.ComputeSaltedHash_DratarelExcise, StringComparison.Ordinal) OrElse String.Equals(oUser.Password.Trim, oOld.ComputeSaltedHash, StringComparison.Ordinal)
+                End If
+                If Not bMatch Then
                     OldPasswordValidator.IsValid = False
                     args.IsValid = False
                 End If
