@@ -87,15 +87,15 @@ Partial Public Class CountyHome
         Dim tLastSuccessDate As Date = Now.AddDays(-10)
         Dim cDL = DataLayer
         Try
-            Dim connection As SqlClient.SqlConnection = New SqlClient.SqlConnection(ExciseWebGlobal.GetDataLayer().GetConnection)
+            Using connection As SqlClient.SqlConnection = New SqlClient.SqlConnection(ExciseWebGlobal.GetDataLayer().GetConnection)
             connection.Open()
             Dim command As SqlClient.SqlCommand = New SqlClient.SqlCommand("Select TOP(1) FinishTime from [tblBatchLog] (nolock) where [Name] = 'general' and [Status]='SUCCESS' order by FinishTime desc ", connection)
-            Dim Reader As SqlClient.SqlDataReader = command.ExecuteReader()
+            Using Reader As SqlClient.SqlDataReader = command.ExecuteReader()
             Do While Reader.Read()
                 tLastSuccessDate = Convert.ToDateTime(Reader("FinishTime"))
             Loop
-            Reader.Close()
-            connection.Close()
+            End Using
+            End Using
         Catch ex As Exception
         End Try
 
