@@ -635,7 +635,7 @@ Public Class DataLayerHelper
     Public Shared Function GetCurrentAccountingDate() As Remoting.cAccountingDate
         Dim dl As Remoting.ExciseDataLayer = ExciseWebGlobal.GetDataLayer()
         Dim accountingDate As New Remoting.cAccountingDate(dl.DataBase, dl.Globals)
-        Dim sql As String = "Select top(1) * from tblAccountingDate (nolock) order by starttime asc "
+        Dim sql As String = "Select top(1) * from tblAccountingDate (nolock) order by starttime desc "
         accountingDate.Load(sql)
         Return accountingDate
     End Function
@@ -714,7 +714,7 @@ Public Class DataLayerHelper
 
     Public Shared Function GetSnapshotReturnYoungest(accountid As Integer, returntype As String) As Remoting.cSnapshotReturn
         Dim dl As Remoting.ExciseDataLayer = ExciseWebGlobal.GetDataLayer()
-        Dim sql As String = String.Format("Select top(1) * from [tblSnapshotReturn] (nolock) where accountid={0} and [status]='{1}' ", accountid, Replace(returntype, "'", "''"))
+        Dim sql As String = String.Format("Select top(1) * from [tblSnapshotReturn] (nolock) where accountid={0} and [status]='{1}' order by SnapshotReturnID desc ", accountid, Replace(returntype, "'", "''"))
         Dim snap As New Remoting.cSnapshotReturn(dl.DataBase, dl.Globals)
         snap.Load(sql)
         Return snap
@@ -794,7 +794,7 @@ Public Class DataLayerHelper
     ''' </summary>
     Public Shared Function SelectYoungestGrouptID(sourceTable As String, SourceTableId As Integer, reason As String) As Integer
         Dim dl As Remoting.ExciseDataLayer = ExciseWebGlobal.GetDataLayer()
-        Dim sql As String = String.Format("Select max(groupID) from tblSnapshotGroup where Sourcetable ='{0}' and reason='{1}';", Replace(sourceTable, "'", "''"), Replace(reason, "'", "''"))
+        Dim sql As String = String.Format("Select isnull(max(groupID),0) from tblSnapshotGroup where Sourcetable ='{0}' and reason='{1}';", Replace(sourceTable, "'", "''"), Replace(reason, "'", "''"))
         Return Convert.ToInt32(dl.DataBase.ExecuteScalar(sql))
     End Function
 

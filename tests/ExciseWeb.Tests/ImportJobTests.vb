@@ -77,4 +77,31 @@ Public Class ImportJobTests
         IO.File.Delete(file)
     End Sub
 
+    ' The payment import (ImportPaymentsConduct, ImportPayments.aspx) dates a payment as of the current accounting
+    ' day, DataLayerHelper.GetCurrentAccountingDate: the day started last. Two days of their own years ahead.
+    <Fact>
+    Public Sub CurrentAccountingDay_IsTheOneStartedLast()
+        Dim days As New cAccountingDates(_dl.DataBase, _dl.Globals)
+        Dim made As New List(Of cAccountingDate)
+        Try
+            For i As Integer = 0 To 1
+                Dim d As Date
+                Do
+                    d = New Date(2040, 1, 1).AddDays(New Random().Next(0, 7300))
+                Loop While days.DoesAccountingDateExist(d)
+                Dim day As cAccountingDate = days.CreateNewAccountingDate(d)
+                day.StartTime = day.StartTime.AddMinutes(i)
+                day.Save()
+                made.Add(day)
+            Next
+            SiteRequest.NewContext("ImportPayments.aspx", _dl)
+            Assert.Equal(made(1).ID, DataLayerHelper.GetCurrentAccountingDate().ID)
+        Finally
+            System.Web.HttpContext.Current = Nothing
+            For Each day As cAccountingDate In made
+                day.Delete(True)
+            Next
+        End Try
+    End Sub
+
 End Class

@@ -172,4 +172,13 @@ Public Class RenewLicenseJobTests
             End Sub)
     End Sub
 
+    ' The first renewal paid that archives its licence details (RenewLicense.aspx): no archive group yet, so the
+    ' youngest group is 0.
+    <Fact>
+    Public Sub SelectYoungestGroupID_NoGroupYet_IsZero()
+        Dim iGroup As Integer = -1
+        WithSite(Sub() iGroup = DataLayerHelper.SelectYoungestGrouptID("tblLicenseStatusDetail", 0, "NoGroupYet" & Tag))
+        Assert.Equal(0, iGroup)
+    End Sub
+
 End Class
