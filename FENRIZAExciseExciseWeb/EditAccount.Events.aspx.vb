@@ -122,9 +122,9 @@ Partial Public Class EditAccount
         End If
 
         If currentRentalProperty IsNot Nothing Then
-            ' This block runs after the one above. When a property is current, delete visibility
-            ' is set from CanUserEdit instead of staying hidden.
-            If Not ExciseWebGlobal.CurrentUser.Rights.OnlyCanAccess("DeleteProperties") Then
+            ' This block runs after the one above. When a property is current and the user has the
+            ' right, delete visibility is set from CanUserEdit.
+            If ExciseWebGlobal.CurrentUser.Rights.OnlyCanAccess("DeleteProperties") Then
                 PropertyNav.DeleteVisible = _Account.CanUserEdit
                 PropertyNav.DeleteConfirmMessage = "Are you sure you wish to delete the rental property " & currentRentalProperty.RentalPropertyName & " (" & currentRentalProperty.ID & ")"
             End If
@@ -473,6 +473,11 @@ DoTheSave:
         If IsEmployee() AndAlso InSupportMode = True Then
             _Account.Delete(True)
         Else
+            If Not CanCloseAccount(True) Then
+                Session("lblErrorText") = "This Account cannot be closed until 'Log-In' active is deselected.  Consider making the Account inactive."
+                Response.Redirect(Request.RawUrl)
+                Return
+            End If
 
             ' Returns active as of today are deactivated before the account is marked closed.
             _Account.DeactivateAllActiveReturns(FENRIZATime.Now.Date)
@@ -587,6 +592,7 @@ DoTheSave:
             currentPropertyDDLIndex = 0
             RentalPropertyEdit1.ReloadData = True
         Catch ex As Exception
+            RedisplayError("The rental property could not be deleted: " & ex.Message)
         End Try
     End Sub
     Private Sub PropertyNav_NextItem(ByVal sender As Object, ByVal e As FENRIZA.Excise.ExciseWeb.FENRIZANav.FENRIZANavEvent) Handles PropertyNav.NextItem
