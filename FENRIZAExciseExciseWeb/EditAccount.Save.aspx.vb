@@ -79,11 +79,11 @@ Partial Public Class EditAccount
             sbErrors.AppendLine(sbWarnings.ToString())
 
         End If
-        ' The quarterly clean-up runs only when no notice was built. This includes the case where
-        ' the notice is turned off by the setting below. On the first save that raises a notice,
+        ' The quarterly clean-up runs when no notice was built, or when the notice is turned off
+        ' by the setting above. On the first save that shows a notice,
         ' returns are left alone; on the repeated save the once-check yields no notice, so they
         ' are adjusted then.
-        If sbWarnings.Length = 0 Then
+        If sbWarnings.Length = 0 OrElse Not Settings.EnableAccountPaymentFrequencyChangeWarning Then
             SetReturnStatusForQuarterly(tAccount)
         End If
 
@@ -93,15 +93,15 @@ Partial Public Class EditAccount
         If Me.ddlPaymentFrequency.SelectedValue.ToUpper = "Q" Then
 
             ' Only active returns in the current year or later are considered, and the month test
-            ' below ignores the year. Example in May: a July return this year is made inactive, an
-            ' April return this year stays, and a February return next year also stays because 2 <
-            ' 5.
+            ' below applies only to the current year. Example in May: a July return this year is
+            ' made inactive, an April return this year stays, and a February return next year is
+            ' made inactive.
             For Each tr In tAccount.Returns.Where(Function(x) x.ReturnYear >= DateTime.Now.Year AndAlso x.Status = "A")
                 If tr.Status = "A" Then
                     If tr.ReturnMonth = 3 Or tr.ReturnMonth = 6 Or tr.ReturnMonth = 9 Or tr.ReturnMonth = 12 Then
                         Continue For ' already in the Q months
                     Else
-                        If tr.ReturnMonth >= DateTime.Now.Month Then
+                        If tr.ReturnYear > DateTime.Now.Year OrElse tr.ReturnMonth >= DateTime.Now.Month Then
                             'make it inactive. 
                             If Not tr.ConversionFlags.Contains("Monthly to Quarterly") Then
                                 tr.ConversionFlags = Truncate(tr.ConversionFlags & "Monthly to Quarterly", 249)
@@ -296,7 +296,9 @@ Partial Public Class EditAccount
                     End If
                 End If
             Else
-                Me._Account.CloseEffectiveDate = DateTime.MinValue
+                If Not (IsEmployee() AndAlso acctOriginalStatus = "A" AndAlso (("C" = _Account.Status) Or ("LIH" = _Account.Status) Or _Account.StatusDescription.Contains("living in"))) Then
+                    Me._Account.CloseEffectiveDate = DateTime.MinValue
+                End If
             End If
         Else
             Me._Account.CloseEffectiveDate = DateTime.MinValue
@@ -335,6 +337,7 @@ Partial Public Class EditAccount
                         End Using
 
                     Catch ex As Exception
+                        ExciseWebGlobal.LogMessage("The status change of account " & Me._Account.AccountID & " was not recorded in tblEventHistory.", ex, TraceEventType.Error, False)
 
                     End Try
 
