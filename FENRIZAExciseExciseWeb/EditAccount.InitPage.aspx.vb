@@ -107,8 +107,8 @@ Partial Public Class EditAccount
                     rcboUserCode.Text = userObj.UserCode
 
                     rcboUserCodeHidden.Items.Clear()
-                    For Each item As Telerik.Web.UI.RadComboBoxItem In rcboUserCodeHidden.Items
-                        rcboUserCodeHidden.Items.Add(item)
+                    For Each item As Telerik.Web.UI.RadComboBoxItem In rcboUserCode.Items
+                        rcboUserCodeHidden.Items.Add(New Telerik.Web.UI.RadComboBoxItem(item.Text, item.Value))
                     Next
                     rcboUserCodeHidden.SelectedValue = userObj.UserID
                     rcboUserCodeHidden.Text = userObj.UserCode
@@ -579,9 +579,9 @@ Partial Public Class EditAccount
 
         If (Not Page.IsPostBack) Then
             Try
-                ' Close dates before 1910 are treated as invalid, then cleared and saved on first
-                ' load.
-                If (_Account.CloseEffectiveDate.Year < 1910) Then
+                ' Set close dates before 1910 are treated as invalid, then cleared and saved on
+                ' first load. The unset default date (year 1) is left alone.
+                If (_Account.CloseEffectiveDate.Year > 1 AndAlso _Account.CloseEffectiveDate.Year < 1910) Then
                     'bad data put this in
                     _Account.CloseEffectiveDate = Nothing
                     _Account.Save()
