@@ -118,8 +118,8 @@ Partial Public Class EditAccount
         dtFlags.Columns.Add("DisplayOrder", GetType(Integer))
 
         Dim dr As DataRow = dtFlags.NewRow()
-        dr(0) = ""
-        dr(1) = "Select"
+        dr(0) = "Select"
+        dr(1) = ""
         dtFlags.Rows.Add(dr)
 
         Dim intDisplayOrder As Integer = 0
@@ -404,17 +404,20 @@ Partial Public Class EditAccount
                 value = value + "</tr>"
                 Response.Write(value)
             Loop
-            Response.Write("</table></body>")
+            If Not firstTime Then
+                Response.Write("</table></body>")
 
-            Response.End()
+                Response.End()
+            End If
         Catch ex As Exception
+            Throw
         Finally
             If Not conn Is Nothing Then
                 If conn.State = ConnectionState.Open Then
                     conn.Close()
                 End If
             End If
-            dr.Close()
+            If dr IsNot Nothing Then dr.Close()
         End Try
     End Sub
 
