@@ -78,6 +78,8 @@ Public Class EditAccountMobile
             Integer.TryParse(Request.QueryString("rpId").ToString, Me._CurrentRentalProperty)
         End If
 
+        If _Account Is Nothing Then Return
+
         btnSave.Enabled = ((Not IsEmployee()) OrElse _Account.CanUserEdit)
         btnDelete.Enabled = _Account.CanUserEdit
         lblEditRequiredFields.Visible = IsEmployee()
@@ -127,11 +129,12 @@ Public Class EditAccountMobile
                 If _CurrentRentalProperty > 0 Then
 
                     r = _Account.RentalProperties.GetByID(_CurrentRentalProperty)
+                    If r Is Nothing Then r = _Account.RentalProperties.Items(0)
                     RentalPropertyEdit1.RentalPropertyID = r.ID
 
                     Dim i As Integer = 1
                     For Each rp As cRentalProperty In _Account.RentalProperties
-                        If rp.ID = _CurrentRentalProperty Then
+                        If rp.ID = r.ID Then
                             PropertyNav.ActiveItem = i
                             Exit For
                         End If
@@ -181,7 +184,7 @@ Public Class EditAccountMobile
         If Not ExciseWebGlobal.CurrentUser.Rights.OnlyCanAccess("DeleteProperties") Then PropertyNav.DeleteVisible = False
 
         If r IsNot Nothing Then
-            If Not ExciseWebGlobal.CurrentUser.Rights.OnlyCanAccess("DeleteProperties") Then
+            If ExciseWebGlobal.CurrentUser.Rights.OnlyCanAccess("DeleteProperties") Then
                 PropertyNav.DeleteVisible = _Account.CanUserEdit
                 PropertyNav.DeleteConfirmMessage = "Are you sure you wish to delete the rental property " & r.RentalPropertyName & " (" & CStr(r.ID) & ")"
             End If
@@ -331,13 +334,17 @@ Public Class EditAccountMobile
     Protected Sub btnCancel_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnCancel.Click
         Dim sessionData As AccountSummaryMobile.SummaryViewSettings = CType(Session("AccountSummaryData"), AccountSummaryMobile.SummaryViewSettings)
 
-        Response.Redirect("AccountSummary.aspx" & IIf(sessionData Is Nothing, "", sessionData.GenerateQuery).ToString)
+        Response.Redirect("AccountSummary.aspx" & If(sessionData Is Nothing, "", sessionData.GenerateQuery).ToString)
     End Sub
 
     Protected Sub btnDelete_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnDelete.Click
         If IsEmployee() AndAlso InSupportMode Then
             _Account.Delete(True) 'This is a fully automatic delete
         Else
+            If Not CanCloseAccount(True) Then
+                lblUserMessage.Text = "This Account cannot be closed until 'Log-In' active is deselected.  Consider making the Account inactive."
+                Exit Sub
+            End If
             _Account.DeactivateAllActiveReturns(FENRIZATime.Now().Date)
             _Account.Status = "C"
             _Account.CloseEffectiveDate = DataLayer.CurrentDate()
@@ -383,7 +390,7 @@ Public Class EditAccountMobile
             currentPropertyDDLIndex = 0
             RentalPropertyEdit1.ReloadData = True
         Catch ex As Exception
-            ' Don't care
+            lblUserMessage.Text = "The rental property could not be deleted."
         End Try
     End Sub
 
@@ -560,6 +567,7 @@ Public Class EditAccountMobile
                             End Using
                         End Using
                     Catch ex As System.Exception
+                        ExciseWebGlobal.LogMessage("The status change of account " & _Account.AccountID & " was not recorded in tblEventHistory.", ex, TraceEventType.Error, False)
                     End Try
 
                 End If
@@ -964,6 +972,7 @@ End Sub
         If CBool(Session("saved")) Then
             lblUserMessage.ForeColor = System.Drawing.Color.Maroon
             lblUserMessage.Text = "This new Account has been saved!"
+            Session("saved") = Nothing
         End If
         hfWorkingAccountNumber.Value = CStr(id)
 
@@ -1287,12 +1296,14 @@ End Sub
             End While
 
             'write the closing html (and body) tags
-            Response.Write("</table></body>")
-            Response.End()
+            If Not oFirstRowInWorksheet Then
+                Response.Write("</table></body>")
+                Response.End()
+            End If
 
         Catch ex As Exception
             If Not ex.Message.Contains("Thread was being aborted.") Then
-
+                lblUserMessage.Text = "The rental properties could not be exported."
             End If
         Finally
 
