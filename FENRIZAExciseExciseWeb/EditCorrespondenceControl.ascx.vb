@@ -85,7 +85,6 @@ Partial Class EditCorrespondenceControl
             If correspondenceID > 0 And removeValue = 1 Then
                 Dim delCorr As cCorrespondence = DataLayerHelper.GetCorresondence(correspondenceID)
                 If delCorr.CorrespondenceID > 0 Then
-                    sReturn = True
                     Dim url As String = Request.Url.AbsoluteUri
                     Dim index As Integer = url.IndexOf("?", StringComparison.OrdinalIgnoreCase)
                     If index >= 0 Then
@@ -93,6 +92,7 @@ Partial Class EditCorrespondenceControl
                         redirectAfterDelete = String.Format("{0}?accountid={1}", url, delCorr.AccountID)
                     End If
                     delCorr.Delete(True)
+                    sReturn = True
                 End If
             End If
         Catch ex As System.Exception
@@ -282,7 +282,7 @@ Partial Class EditCorrespondenceControl
         If sMembershipRoles.IndexOf(",") >= 0 Then
             Dim aMember() As String = sMembershipRoles.Split(","c)
             For Each sMember As String In aMember
-                If CurrentUserMemberships.IndexOf(sMember.Trim) > 0 Then
+                If CurrentUserMemberships.IndexOf(sMember.Trim) >= 0 Then
                     bAllowByMember = True
                     Exit For
                 End If
@@ -525,7 +525,7 @@ Partial Class EditCorrespondenceControl
         If Not tAccount Is Nothing Then
             Me.lblUser.Text = tExciseDB.GetUserCodeString(tAccount.UserID, "Unknown")
         Else
-            Me.lblUser.Text = "User #" & tUser.UserID & " not found in db!"
+            Me.lblUser.Text = "Account #" & psCorrespondence.AccountID & " not found in db!"
         End If
         Me.hlPrint.NavigateUrl = "~/ShowCorrespondence.aspx?cor=" & psCorrespondence.ID
         Me.hlLabelPrint.NavigateUrl = "~/ShowLabels.aspx?cor=" & psCorrespondence.ID
@@ -536,7 +536,9 @@ Partial Class EditCorrespondenceControl
         If psCorrespondence.SendMethods.ToLower.Contains("email") Then Me.chkEmail.Checked = True
         If psCorrespondence.SendMethods.ToLower.Contains("print") Then Me.chkPrint.Checked = True
 
-        Me.lblAccount.Text = tAccount.ID & " - " & tAccount.Name
+        If Not tAccount Is Nothing Then
+            Me.lblAccount.Text = tAccount.ID & " - " & tAccount.Name
+        End If
 
         Dim tLetterTemplate As New FENRIZA.Excise.Remoting.cLetterTemplate(tExciseDB.DB, tExciseDB.Globals)
         tLetterTemplate.LoadByTemplateKey(psCorrespondence.TemplateKey)
@@ -803,6 +805,7 @@ Partial Class EditCorrespondenceControl
                 Dim nCountDocs As Integer = 0
                 Dim tDoc As ABCpdf9.Doc = New ABCpdf9.Doc
                 Dim tImg As New ABCpdf9.XImage
+                Try
                 MakeNFilesIntoOnePDF(True, "PDF", nFirstID, nCountDocs, tDoc, tImg, countRtf, countHTML)
                 Dim sCurrentTimeTag = System.DateTime.Now.ToString("MMddyyyy HH_mm")
                 rtfFullRawPath = String.Format("{0}\{1}_{2}_{3}.pdf", System.IO.Path.GetTempPath(), tCorrespondence.AccountID, tCorrespondence.Subject, sCurrentTimeTag).Replace(" ", "_")
@@ -817,8 +820,10 @@ Partial Class EditCorrespondenceControl
 
                 Catch ex As System.Exception
                 End Try
+                Finally
                 tDoc.Dispose()
                 tImg.Dispose()
+                End Try
             End If
 
         End If
@@ -842,6 +847,7 @@ Partial Class EditCorrespondenceControl
                 Me.lblError.Visible = True
             End Try
         End If
+        SyncLock _pdfFilesToDelete
         _pdfFilesToDelete.Add(rtfFullRawPath)
         Dim countOfUsedFiles As Integer = _pdfFilesToDelete.Count
         For loopToDelete = countOfUsedFiles To 1 Step -1
@@ -857,6 +863,7 @@ Partial Class EditCorrespondenceControl
             End If
 
         Next
+        End SyncLock
 
     End Sub
 
@@ -1043,13 +1050,12 @@ Partial Class EditCorrespondenceControl
                             tCorrespondence.PrintStatus = "PRINTED"
                         End If
                         tCorrespondence.PrintCount += 1
-                        tCorrespondence.Save()
                         If tCorrespondence.SendMethods.ToLower.Contains("email") And bSendingPrintJob Then
                             If tCorrespondence.EmailStatus <> "FINALIZED" Then
                                 tCorrespondence.EmailStatus = "SENT"
                             End If
-                            tCorrespondence.EmailStatus = "SENT"
                         End If
+                        tCorrespondence.Save()
                     End If
 
                 End If
