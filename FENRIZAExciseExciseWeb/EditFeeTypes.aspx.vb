@@ -33,6 +33,7 @@ Public Class EditFeeTypes
 		' handler rebinds it.
 		If Not (Page.IsPostBack) Then
 			Dim dSource As DataTable = tFeeTypes.GetDataTable()
+			Session("FeeTypeSource") = dSource
 			grvItems.DataSource = dSource
 			grvItems.DataBind()
 
@@ -53,8 +54,13 @@ Public Class EditFeeTypes
 		FeeType.ProgramControl = ""
 
 		FeeType.Save()
-		' One past the last shown row. With 5 rows shown, index 5 opens for editing.
-		grvItems.EditIndex = grvItems.Rows.Count
+		' The new record is the last row, so open it (on the last page when the grid pages) in edit mode.
+		Dim iLast As Integer = tFeeTypes.GetDataTable().Rows.Count - 1
+		If grvItems.AllowPaging Then
+			grvItems.PageIndex = iLast \ grvItems.PageSize
+			iLast = iLast Mod grvItems.PageSize
+		End If
+		grvItems.EditIndex = iLast
 		FillGrid()
 	End Sub
 
@@ -102,8 +108,8 @@ Public Class EditFeeTypes
 
 	Protected Sub grvItems_PageIndexChanging(sender As Object, e As GridViewPageEventArgs) Handles grvItems.PageIndexChanging
 		dvData = CType(Session("FeeTypeSource"), DataTable)
+		grvItems.PageIndex = e.NewPageIndex
 		grvItems.DataSource = dvData
 		grvItems.DataBind()
-		grvItems.PageIndex = e.NewPageIndex
 	End Sub
 End Class
