@@ -53,6 +53,7 @@ Partial Class EditKeyValues
         FillGrid()
         'set edit box to the current object
         grvItems.EditIndex = grvItems.Rows.Count - 1
+        FillGrid()
     End Sub
 
     Protected Sub grvItems_RowEditing(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.GridViewEditEventArgs) Handles grvItems.RowEditing
