@@ -60,9 +60,9 @@ Public Class EditReturnItems
 
 	Protected Sub grvItems_RowDeleting(sender As Object, e As GridViewDeleteEventArgs) Handles grvItems.RowDeleting
 		returnItem = tReturns.GetByID(CType(grvItems.DataKeys(e.RowIndex).Value, Integer))
-		' EditIndex is left unchanged after a delete, so an open edit row may shift onto another
-		' record.
+		' Any open edit row is closed after a delete, so it cannot shift onto another record.
 		returnItem.Delete(True)
+		grvItems.EditIndex = -1
 		FillGrid()
 	End Sub
 
