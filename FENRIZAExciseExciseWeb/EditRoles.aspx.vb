@@ -303,6 +303,24 @@ Public Class EditRoles
         role.Save()
     End Sub
 
+    Private Sub CopyRights(ByVal fromRoleID As Integer, ByVal toRoleID As Integer)
+        Dim cmd As DbCommand = DataLayer.DataBase.GetCommand("SELECT RightID, rightpermission FROM tblRoleRight WITH(NOLOCK) Where RoleID = @RoleID")
+        cmd.Parameters.Add(DataLayer.DataBase.Param("RoleID", fromRoleID))
+        For Each row As DataRow In DataLayer.DataBase.ExecuteDataSet(cmd).Tables(0).Rows
+            cmd = DataLayer.DataBase.GetStoredProcCommand("tblRoleRight_Insert ")
+            cmd.Parameters.Add(DataLayer.DataBase.Param("RoleRightID", 0))
+            cmd.Parameters.Add(DataLayer.DataBase.Param("RoleID", toRoleID))
+            cmd.Parameters.Add(DataLayer.DataBase.Param("RightID", row("RightID")))
+            cmd.Parameters.Add(DataLayer.DataBase.Param("RightPermission", row("rightpermission")))
+            cmd.Parameters.Add(DataLayer.DataBase.Param("CreateByUserID", DataLayer.CurrentUserID))
+            cmd.Parameters.Add(DataLayer.DataBase.Param("CreateDate", DateTime.Now))
+            cmd.Parameters.Add(DataLayer.DataBase.Param("ModifyByUserID", DataLayer.CurrentUserID))
+            cmd.Parameters.Add(DataLayer.DataBase.Param("ModifyDate", DateTime.Now))
+            DataLayer.DataBase.ExecuteScalar(cmd)
+            ExciseWebGlobal.LastGlobalLoadTime = FENRIZATime.Now
+        Next
+    End Sub
+
     '------------------------------------------------------------------------------------------------------
     Protected Sub grvRights_RowDataBound(sender As Object, e As GridViewRowEventArgs) _
         Handles grvRights.RowDataBound
@@ -434,11 +452,10 @@ Public Class EditRoles
                     text = text & number.ToString()
                     copyToRole.RoleName = text
                     copyToRole.RoleDescription = "Copy of " & copyFromRole.RoleDescription
+                    copyToRole.MembershipGroup = copyFromRole.MembershipGroup
                     copyToRole.Save()
-                    ' The copy's rights and memberships come from the check boxes now in the
-                    ' grids, not from copyFromRole.
-                    SaveRights(copyToRole.RoleID)
-                    SaveMemberships(copyToRole.RoleID)
+                    ' The copy's rights and memberships are taken from copyFromRole as stored.
+                    CopyRights(copyFromRole.RoleID, copyToRole.RoleID)
                     FillGrid()
                     Try
                         grvItems.EditIndex = grvItems.Rows.Count
@@ -460,9 +477,9 @@ Public Class EditRoles
                 text = text & number.ToString()
                 copyToRole.RoleName = text
                 copyToRole.RoleDescription = "Copy of " & copyFromRole.RoleDescription
+                copyToRole.MembershipGroup = copyFromRole.MembershipGroup
                 copyToRole.Save()
-                SaveRights(copyToRole.RoleID)
-                SaveMemberships(copyToRole.RoleID)
+                CopyRights(copyFromRole.RoleID, copyToRole.RoleID)
                 FillGrid()
                 Try
                     grvItems.EditIndex = grvItems.Rows.Count
@@ -487,11 +504,12 @@ Public Class EditRoles
                 ' protected as well.
                 If sRole = "Administrator" Or sRole = "Anonymous" Or sRole = "Taxpayer" Or
                    sRole = "AdministratorCashCreditManager" Then
-                    CType(e.Row.FindControl("delete"), LinkButton).Enabled = False
+                    ' RowCreated has replaced the Delete link of these rows with plain text.
+                    If e.Row.FindControl("delete") IsNot Nothing Then CType(e.Row.FindControl("delete"), LinkButton).Enabled = False
                 End If
 
                 ' A TextBox in the name cell means this row is in edit.
-                If TypeOf e.Row.Cells(2).Controls(0) Is TextBox Then
+                If e.Row.Cells(2).Controls.Count > 0 AndAlso TypeOf e.Row.Cells(2).Controls(0) Is TextBox Then
                     If (DirectCast(e.Row.Cells(2).Controls(0), TextBox).Text = "Anonymous") Then
                         For Each ctrl As Control In e.Row.Cells(0).Controls
                             Try
