@@ -211,6 +211,7 @@ Public Class SendLetter
 
                 btnSave.Enabled = False
                 btnEmail.Enabled = False
+                Exit Sub
             Else
                 ' the default letter was created, so redirect the user to the editcorrespondence page so they can see what it makes.
                 Response.Redirect("~/EditCorrespondence.aspx?id=" & lvCorrespondence.ID & "&AccountId=" & _AccountID)
