@@ -41,7 +41,7 @@ Public Partial Class EditTemplates
         Me.ddlTemplates.DataTextField = "TemplateDescription"
         Me.ddlTemplates.DataBind()
 
-        If Me.ActiveTemplateKey = "" Then
+        If Me.ActiveTemplateKey = "" OrElse Me.ddlTemplates.Items.FindByValue(Me.ActiveTemplateKey) Is Nothing Then
             If obj.Count() > 0 Then
                 Me.ActiveTemplateKey = obj.Items(0).TemplateKey
 
