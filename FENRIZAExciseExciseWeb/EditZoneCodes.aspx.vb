@@ -76,7 +76,12 @@ Public Class EditZoneCodes
 		returnItem.Description = CType(grvItems.Rows(e.RowIndex).Cells(4).Controls(0), TextBox).Text
 		' CBool throws on blank or other text, so the zone is not saved. "True", "False" or a
 		' number such as "0" are accepted.
-		returnItem.Acitve = CBool(CType(grvItems.Rows(e.RowIndex).Cells(5).Controls(0), TextBox).Text)
+		Try
+			returnItem.Acitve = CBool(CType(grvItems.Rows(e.RowIndex).Cells(5).Controls(0), TextBox).Text)
+		Catch ex As InvalidCastException
+			e.Cancel = True
+			Exit Sub
+		End Try
 		returnItem.Save(FENRIZALib.FENRIZATime.Now)
 		ExciseWebGlobal.LastGlobalLoadTime = FENRIZALib.FENRIZATime.Now
 		grvItems.EditIndex = -1
