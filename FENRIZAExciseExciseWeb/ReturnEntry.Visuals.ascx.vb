@@ -238,9 +238,11 @@ Partial Public Class ReturnEntry
             End If
             Dim dLastPayDate As Date = Me._Return.GetLastPaymentDate
             If dLastPayDate > CDate(Nothing).Date Then
-                DaysLate = (dLastPayDate - Date.Now.Date).Days
-                Me.lblReturnStatus.Text = Me.lblReturnStatus.Text & String.Format(", -{0} from last payment", DaysLate)
-                Me.lblReturnStatus.BackColor = System.Drawing.Color.IndianRed
+                DaysLate = (dLastPayDate - Me._Return.DueDate).Days
+                If DaysLate > 0 Then
+                    Me.lblReturnStatus.Text = Me.lblReturnStatus.Text & String.Format(", -{0} from last payment", DaysLate)
+                    Me.lblReturnStatus.BackColor = System.Drawing.Color.IndianRed
+                End If
             End If
         End If
 
@@ -281,11 +283,9 @@ Partial Public Class ReturnEntry
             Me.GridPaymentsForReturn1.ReturnClass = Nothing
         End If
 
-        ' Date changes during an amend are allowed by the setting, or for any user whose code
-        ' contains "admin" in any case, or with RoleID 1.
+        ' Date changes during an amend are allowed by the setting, or with RoleID 1.
         Dim Allowruntodate As Boolean = Settings.EnableAsOfChangesAmend
-        If ExciseWebGlobal.CurrentUser().UserCode.ToLower.Contains("admin") Or
-            ExciseWebGlobal.CurrentUser().RoleID = 1 Then Allowruntodate = True
+        If ExciseWebGlobal.CurrentUser().RoleID = 1 Then Allowruntodate = True
         ' Paid off is checked first, so a paid-off return that is not being amended stays
         ' locked even for users allowed to change dates.
         If Me._Return.IsPaidOff And Not Me._Return.AmendMode Then
@@ -303,7 +303,7 @@ Partial Public Class ReturnEntry
         ' at once. An empty picker is first set to now.
         If Not IsPostBack Then
             If Me._Return.AmendMode Then
-                If Me._Return.AsOfDate <> Me.rdpPostMarkDate.SelectedDate Then
+                If Not Me.rdpPostMarkDate.SelectedDate.HasValue OrElse Me._Return.AsOfDate <> Me.rdpPostMarkDate.SelectedDate.Value Then
                     If Me.rdpPostMarkDate.SelectedDate Is Nothing Then
                         Me.rdpPostMarkDate.SelectedDate = Date.Now
                     End If
@@ -315,7 +315,7 @@ Partial Public Class ReturnEntry
 
         If Not Me.Page.IsPostBack Then
             'set penalty visuals if the return is late
-            If Not DataLayer.Settings.BTOnlyNo_R_Returns AndAlso Me.rdpPostMarkDate.SelectedDate.Value > Me._Return.DueDate Then
+            If Not DataLayer.Settings.BTOnlyNo_R_Returns AndAlso Me.rdpPostMarkDate.SelectedDate.HasValue AndAlso Me.rdpPostMarkDate.SelectedDate.Value > Me._Return.DueDate Then
                 Me.rdpPostMarkDate.ForeColor = Drawing.Color.Red
                 If Not Me._Return.WaivePenalty Then
                     ' The displayed penalty is the larger of MinPenaltyAmount and the computed

@@ -1086,9 +1086,11 @@ Partial Class ReturnEntryMobile
                 Dim fPaymentLKP As Date 'for last payment interest month display
                 fPaymentLKP = _Return.GetLastPaymentDate
                 If fPaymentLKP > Date.MinValue.Date Then
-                    nDaysLate = (fPaymentLKP - Date.Now.Date).Days
-                    lblReturnStatus.Text += String.Format(", -{0} from last payment", nDaysLate)
-                    lblReturnStatus.BackColor = Color.IndianRed
+                    nDaysLate = (fPaymentLKP - _Return.DueDate).Days
+                    If nDaysLate > 0 Then
+                        lblReturnStatus.Text += String.Format(", -{0} from last payment", nDaysLate)
+                        lblReturnStatus.BackColor = Color.IndianRed
+                    End If
                 End If
             End If
 
@@ -1138,7 +1140,7 @@ Partial Class ReturnEntryMobile
             ' In amend mode a differing picker date is written to AsOfDate and saved while the
             ' visuals are being set; a null picker becomes now.
             If _Return.AmendMode Then
-                If _Return.AsOfDate <> rdpPostMarkDate.SelectedDate Then
+                If Not rdpPostMarkDate.SelectedDate.HasValue OrElse _Return.AsOfDate <> rdpPostMarkDate.SelectedDate.Value Then
                     If rdpPostMarkDate.SelectedDate Is Nothing Then
                         rdpPostMarkDate.SelectedDate = Date.Now
                     End If
@@ -1152,7 +1154,7 @@ Partial Class ReturnEntryMobile
                 ' This first-load check reads SelectedDate.Value, so the picker must already hold
                 ' a date. If late and not waived, the penalty is at least MinPenaltyAmount: a
                 ' minimum of 25 raises a stored 10 to 25 but keeps a stored 40.
-                If rdpPostMarkDate.SelectedDate.Value > _Return.DueDate Then
+                If rdpPostMarkDate.SelectedDate.HasValue AndAlso rdpPostMarkDate.SelectedDate.Value > _Return.DueDate Then
                     rdpPostMarkDate.ForeColor = Drawing.Color.Red
                     If Not _Return.WaivePenalty Then
                         txtPlusPenalty.Text = MinPenaltyAmount
