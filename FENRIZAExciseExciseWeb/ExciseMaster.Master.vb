@@ -236,7 +236,7 @@ GetOutOfHere:
 				hlNewAccount.NavigateUrl = "~/EditAccount.aspx?AddNew=1"
 
 				Dim sDlgMsg As New System.Text.StringBuilder(250)
-				sDlgMsg.AppendFormat("Are you sure you want to add a new account to user: " & ExciseWebGlobal.ActiveAdminUser.UserName & "?  (" & ExciseWebGlobal.ActiveAdminUser.UserCode & "){0}", Environment.NewLine)
+				sDlgMsg.AppendFormat("Are you sure you want to add a new account to user: {0}?  ({1}){2}", ExciseWebGlobal.ActiveAdminUser.UserName, ExciseWebGlobal.ActiveAdminUser.UserCode, Environment.NewLine)
 				sDlgMsg.AppendFormat("You are responsible for remitting a return and taxes for any account you create.{0}", Environment.NewLine)
 				sDlgMsg.AppendFormat("Do NOT click OK if you merely want to add a property to an existing account.  You can do that by{0}", Environment.NewLine)
 				sDlgMsg.AppendFormat("opening the existing account.")
@@ -438,7 +438,7 @@ GetOutOfHere:
 				ctrl = DirectCast(ctl, WebControl)
 				If ctrl.Enabled = False Then
 					ctrl.BackColor = Color.Gray
-					ctrl.ToolTip &= " Rights have not been granted to this option."
+					If Not ctrl.ToolTip.Contains(" Rights have not been granted to this option.") Then ctrl.ToolTip &= " Rights have not been granted to this option."
 				Else
 					ctrl.BackColor = Color.White
 					If Not String.IsNullOrWhiteSpace(ctrl.ToolTip) Then
@@ -517,7 +517,7 @@ GetOutOfHere:
 
 			End With
 		End If
-		liMomix.Visible = True
+		liMomix.Visible = False
 		If DB.Settings.CountyName.ToLower = "vellelor" Then
 			liMomix.Visible = True
 			liMomix.Enabled = ExciseWebGlobal.CurrentUser().Rights.CanAccess("ViewMomix")
@@ -615,13 +615,13 @@ GetOutOfHere:
 				If i >= directories.Length Then
 					i = 0
 				End If
-				Do While Not Left(directories(i), 1) = "." ' Ignore system directories
+				Do ' Ignore system directories
 					cnt += 1
 					If i >= directories.Length Then
 						i = 0
 					End If
 					stemp = Path.GetFileName(directories(i))
-					If Not Left(directories(i), 1) = "." OrElse cnt > directories.Length Then
+					If Not Left(Path.GetFileName(directories(i)), 1) = "." OrElse cnt > directories.Length Then
 						Exit For
 					End If
 					i += 1
