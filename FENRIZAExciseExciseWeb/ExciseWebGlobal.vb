@@ -519,7 +519,7 @@ Public Module ExciseWebGlobal
                 If _userType = "4" And LogedUser.Rights.CanAccess("EditTaxPayerProfile") Then
                     result = True
                 Else
-                    If (LogedUser.Rights.CanAccess("EditStaffProfile")) Then
+                    If _userType <> "4" AndAlso LogedUser.Rights.CanAccess("EditStaffProfile") Then
                         result = True
                     End If
                 End If
@@ -1001,7 +1001,7 @@ Public Module ExciseWebGlobal
             End If
 
             If sMessage <> "" Then
-                LogException(oHTTPContext.Error.InnerException, sMessage, TraceEventType.Error)
+                LogException(If(oHTTPContext.Error.InnerException, oHTTPContext.Error), sMessage, TraceEventType.Error)
             End If
 
             'RG4963 Send the user to the error page
@@ -1341,13 +1341,13 @@ Public Module ExciseWebGlobal
         If callingPage = "btrlogin" Then
 
             'btr Only accounts should be acrive to login
-            If loRemote.Settings.BTOnlyNo_R_Returns Then
-                If isPasswordValid = False OrElse loTempUser Is Nothing Then
-                    account = DataLayerHelper.GetAccountBySql(String.Format("Select top(1) * from tblAccount nolock where userid={0}  ", loTempUser.UserID))
-                    If account.Status <> "A" Then
-                        message = String.Format(" User {0} Account {1} is inactive.", loTempUser.UserCode, account.Description)
-                        authorizeAccount = True
-                    End If
+            If isPasswordValid = False OrElse loTempUser Is Nothing Then
+                authorizeAccount = True
+            ElseIf loRemote.Settings.BTOnlyNo_R_Returns Then
+                account = DataLayerHelper.GetAccountBySql(String.Format("Select top(1) * from tblAccount nolock where userid={0}  ", loTempUser.UserID))
+                If account.Status <> "A" Then
+                    message = String.Format(" User {0} Account {1} is inactive.", loTempUser.UserCode, account.Description)
+                    authorizeAccount = True
                 End If
             End If
         End If
@@ -1420,6 +1420,8 @@ Public Module ExciseWebGlobal
                 LogException(ex, "Unable to Log Login attempt to tblLogin for login " & psUserName, TraceEventType.Warning)
                 LastGlobalLoadTime = FENRIZATime.Now()
                 result = "Login failed (system issue).  Please try again."
+                FormsAuthentication.SignOut()
+                Return result
             End Try
 
 
@@ -1472,6 +1474,7 @@ Public Module ExciseWebGlobal
                 email.EmailSubject = "Excise for " & dl.Settings.CountyName & ": Receipt #" & pPayment.ID.ToString
                 Dim smtpTSL = New FENRIZA.Shared.cEmailTslProperties(dl.Settings.SendEmailViaTSL, dl.Settings.SendEmailViaTSLDomainName, dl.Settings.SendEmailViaTSLSmtpSSL)
                 email.Send(smtpTSL)
+                Return True
             Catch ex As Exception
                 LogMessage("Failed to generate payment Email from url " & sRequestURL & " emailing to " & psToEmail & " - " & ex.Message, ex, TraceEventType.Warning, False)
             End Try
@@ -1488,11 +1491,13 @@ Public Module ExciseWebGlobal
 
         sRequestURL = "http" & IIf(System.Web.HttpContext.Current.Request.IsSecureConnection, "s", "").ToString & "://" & sServerName & sAppPath & "/ReceiptPf.aspx?id=" & pPayment.ID.ToString & "&Auth=RECEIPT_AUTH_KEY_PLACEHOLDER"
         Dim httpRequest As System.Net.HttpWebRequest = CType(System.Net.WebRequest.Create(sRequestURL), System.Net.HttpWebRequest)
-        Dim httpResponse As System.Net.HttpWebResponse = CType(httpRequest.GetResponse, System.Net.HttpWebResponse)
-        Dim objStream As System.IO.Stream = httpResponse.GetResponseStream
-        Dim strEncoding As System.Text.Encoding = System.Text.Encoding.GetEncoding("utf-8")
-        Dim sr As New System.IO.StreamReader(objStream, strEncoding)
-        emailBody = sr.ReadToEnd
+        Using httpResponse As System.Net.HttpWebResponse = CType(httpRequest.GetResponse, System.Net.HttpWebResponse)
+            Dim objStream As System.IO.Stream = httpResponse.GetResponseStream
+            Dim strEncoding As System.Text.Encoding = System.Text.Encoding.GetEncoding("utf-8")
+            Using sr As New System.IO.StreamReader(objStream, strEncoding)
+                emailBody = sr.ReadToEnd
+            End Using
+        End Using
         emailBody = emailBody & "<style type='text/css'>body{padding: 20px;}th, td, p, body, div, span{font-family: verdana, tahoma, arial; font-size: 11px;}.receiptSummary{margin-bottom: 20px;border: solid 1px #AFCBBA;width: 400px;}.receiptSummary th{background-color: #3E604C;color: #ffffff;font-weight: bold;font-size: 13px;padding: 5px;}.receiptPayments{margin-bottom: 20px;border: solid 1px #AFCBBA;width: 400px;}.receiptPaymentsTitle{background-color: #3E604C;color: #ffffff;font-weight: bold;font-size: 13px;padding: 5px;}.receiptPayments{margin-bottom: 20px;border: solid 1px #AFCBBA;width: 400px;}.receiptPaymentsTitle{background-color: #3E604C;color: #ffffff;font-weight: bold;font-size: 13px;padding: 5px;}</style>"
 
     End Sub

@@ -113,6 +113,15 @@ Public Class SignInJobTests
         Assert.True(lookup.Wait(TimeSpan.FromSeconds(30)))
     End Sub
 
+    ' BTRLogin's sign-in, too, refuses a password that does not match.
+    <Fact>
+    Public Sub SignIn_Btrlogin_WrongPassword_Fails()
+        Dim u = NewUser(True, True)
+        Dim sRedirect As String = Nothing
+        Assert.StartsWith("Login failed.", SignIn(u, "Wrong2026", False, "btrlogin", sRedirect))
+        Assert.Equal(0, CInt(Scalar("SELECT ISNULL(LoginCount, 0) FROM tblUser WHERE UserID = @UserID", u)))
+    End Sub
+
     ' A temporary (unhashed) password sends the taxpayer to UpdateProfile, a missing EULA to EULA;
     ' both return a text so that the caller's own redirect to the home page does not replace them.
     <Theory>

@@ -88,6 +88,25 @@ Public Class StaffJobTests
         Assert.Equal(pbExpected, sMessage = "")
     End Sub
 
+    ' By membership: a taxpayer's profile (role 3, group 4) needs EditTaxPayerProfile; EditStaffProfile is for staff only.
+    <Theory>
+    <InlineData("EditStaffProfile", False)>
+    <InlineData("EditTaxPayerProfile", True)>
+    Public Sub CanEditAnotherUser_TaxpayerNeedsTaxpayerRight(psRight As String, pbExpected As Boolean)
+        Dim bResult As Boolean, sMessage As String = ""
+        OnSite(
+            Sub(dl)
+                dl.Settings.EnableUserProfileSecurityLevels = False
+                Dim target = NewUser(3)
+                ExciseWebGlobal.CurrentUser().UserID = NewUser(1).UserID
+                ExciseWebGlobal.CurrentUser().UserType = "Employee"
+                ExciseWebGlobal.CurrentUser().Rights = New FENRIZALib.FENRIZARights()
+                ExciseWebGlobal.CurrentUser().Rights.Add(psRight, FENRIZALib.FENRIZARight.PermissionFull)
+                bResult = ExciseWebGlobal.CanEditAnotherUser(target.UserID, sMessage)
+            End Sub)
+        Assert.Equal(pbExpected, bResult)
+    End Sub
+
 End Class
 
 ' A request to a page of the site's folder, with a session, as the host would give it (Server.MapPath, Redirect).
