@@ -21,15 +21,16 @@ Public Class FileHandler
             Dim compacti As Integer = 0
             Dim localFilename As String = String.Empty
 
-            For Each key As String In files
+            For i As Integer = 0 To files.Count - 1
                 Try
-                    Dim postedFile As HttpPostedFile = files(key)
+                    Dim postedFile As HttpPostedFile = files(i)
                     localFilename = Path.GetFileName(postedFile.FileName)
-                    localFilename = context.Server.MapPath("~/uploads/" & localFilename)
+                    localFilename = context.Server.MapPath("~/uploads/" & context.Session.SessionID & "/" & localFilename)
                     If (localFilename.ToLower.EndsWith(".pdf")) Or localFilename.ToLower.EndsWith(".docx") Then
                         If File.Exists(localFilename) Then
                             File.Delete(localFilename)
                         End If
+                        Directory.CreateDirectory(Path.GetDirectoryName(localFilename))
                         postedFile.SaveAs(localFilename)
                         fileNames(compacti) = localFilename
                         compacti += 1
