@@ -199,9 +199,10 @@ Public Class ForgotPassword
         End If
 
         Dim emailSent As New Dictionary(Of String, String)
+        Dim bSendFailed As Boolean = False
         Dim sPassword As String = FENRIZA.Shared.Utilities.Password.CreateRandomPassword(10)
         For Each user As Remoting.cUser In oUsers
-            If user.EMailAddress <> "" Then
+            If user.EMailAddress <> "" AndAlso user.Active Then
                 Dim nUserGUID As Integer = CreateRandomSalt()
                 Dim oPassword As New FENRIZA.Shared.Utilities.Password(sPassword, nUserGUID)
                 Dim sComputedSaltedHash As String = oPassword.ComputeSaltedHash_DratarelExcise
@@ -257,12 +258,18 @@ Public Class ForgotPassword
                     Dim tsl As New FENRIZA.Shared.cEmailTslProperties(ExciseWebGlobal.GetDataLayer.Settings.SendEmailViaTSL, ExciseWebGlobal.GetDataLayer.Settings.SendEmailViaTSLDomainName, ExciseWebGlobal.GetDataLayer.Settings.SendEmailViaTSLSmtpSSL, False)
                     email.Send(tsl)
                 Catch ex As Exception
+                    bSendFailed = True
                     ExciseWebGlobal.LogException(ex, "Email to" & user.EMailAddress, Diagnostics.TraceEventType.Error)
                 End Try
 
             End If
 
         Next
+        If bSendFailed Then
+            lblErrorEmail.InnerText = "Your password was reset but the email with your login information could not be sent.  Please contact the county."
+            lblErrorEmail.Visible = True
+            Exit Sub
+        End If
 
 
         lblSecurityQuestionInfo.Visible = False
@@ -353,8 +360,7 @@ Public Class ForgotPassword
             email.EmailFrom = New MailAddress(oDl.Settings.EmailFromAddress, oDl.Settings.EmailFromName)
             email.EmailBodyIsHtml = False
             email.EmailBody = "This email was sent to you because you changed your password by providing your user name and answering your security question.  Should you have any questions, please contact the county." & vbCrLf & vbCrLf &
-        "User Code: " & oUser.UserCode & vbCrLf &
-        "Password: " & sPassword
+        "User Code: " & oUser.UserCode
             Try
                 Dim tsl As New FENRIZA.Shared.cEmailTslProperties(oDl.Settings.SendEmailViaTSL, oDl.Settings.SendEmailViaTSLDomainName, oDl.Settings.SendEmailViaTSLSmtpSSL, False)
                 email.Send(tsl)

@@ -118,8 +118,9 @@ Public Class ForgotPasswordMobile
 						If Not (lFailed) Then
 							Response.Redirect(urlContact)
 						End If
+						Dim lSendFailed As Boolean = False
 						For Each lUser As cUser In lUsers
-							If lUser.EMailAddress <> "" Then
+							If lUser.EMailAddress <> "" AndAlso lUser.Active Then
 								Dim lNewPassword As String = fenriza.Shared.Utilities.Password.CreateRandomPassword(10)
 								lUser.Password = lNewPassword
 								lUser.UserGUID = 0
@@ -156,11 +157,17 @@ Public Class ForgotPasswordMobile
 										Dim lTlsProperties As New cEmailTslProperties(.Settings.SendEmailViaTSL, .Settings.SendEmailViaTSLDomainName, .Settings.SendEmailViaTSLSmtpSSL, False)
 										lEmail.Send(lTlsProperties)
 									Catch ex As Exception
+										lSendFailed = True
 										ExciseWebGlobal.LogException(ex, "Email to" & lUser.EMailAddress, TraceEventType.Error)
 									End Try
 								End With
 							End If
 						Next
+						If lSendFailed Then
+							lblErrorEmail.InnerText = "Your password was reset but the email with your login information could not be sent.  Please contact the county."
+							lblErrorEmail.Visible = True
+							Exit Sub
+						End If
 						lblSecurityQuestionInfo.Visible = False
 						tblSecurityQuestion.Visible = False
 						icForgotPasswordTop.Visible = False
@@ -238,7 +245,7 @@ Public Class ForgotPasswordMobile
 							lEmail.EmailTo = lEmailToAddress
 							lEmail.EmailFrom = New MailAddress(lSettings.Settings.EmailFromAddress, lSettings.Settings.EmailFromName)
 							lEmail.EmailBodyIsHtml = False
-							lEmail.EmailBody = "This email was sent to you because you changed your password by providing your user name and answering your security question.  Should you have any questions, please contact the county." & vbCrLf & vbCrLf & "User Name: " & lUser.UserCode & vbCrLf & "Password: " & lNewPassword
+							lEmail.EmailBody = "This email was sent to you because you changed your password by providing your user name and answering your security question.  Should you have any questions, please contact the county." & vbCrLf & vbCrLf & "User Name: " & lUser.UserCode
 							Try
 								Dim lTlsProperties As New cEmailTslProperties(lSettings.Settings.SendEmailViaTSL, lSettings.Settings.SendEmailViaTSLDomainName, lSettings.Settings.SendEmailViaTSLSmtpSSL, False)
 								lEmail.Send(lTlsProperties)
