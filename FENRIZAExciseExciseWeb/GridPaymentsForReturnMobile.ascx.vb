@@ -89,6 +89,7 @@ Partial Class GridPaymentsForReturnMobile
         ' thead. This relies on the grid having been bound, so that its first child is the
         ' rendered table and row 0 is the header.
         dgdPaymentAlloc.UseAccessibleHeader = True
+        If dgdPaymentAlloc.Controls.Count = 0 Then Exit Sub
         Dim z As Web.UI.WebControls.Table = dgdPaymentAlloc.Controls(0)
         z.Rows(0).TableSection = Web.UI.WebControls.TableRowSection.TableHeader
     End Sub
