@@ -35,7 +35,7 @@ Public Class GridResults
             Case "tblFieldDefault"
                 Dim xt As Integer
                 For xt = 0 To 2
-                    _DataProvided.Tables(0).Columns(xt).ReadOnly = True
+                    _DataProvided.Tables(tbl).Columns(xt).ReadOnly = True
                 Next
             Case Else
         End Select
@@ -87,7 +87,7 @@ Public Class GridResults
             tbl = FENRIZALib.Conversion.CIntFromObj((Request.QueryString("tbl").ToString()))
             edit = FENRIZALib.StringUtils.GetString(Request.QueryString("edit"), "")
             If edit IsNot Nothing AndAlso Not System.Text.RegularExpressions.Regex.IsMatch(edit, "^\w*$") Then edit = String.Empty
-            If (String.Compare(edit, "tblFieldDefault", True) = 0) Then
+            If edit <> String.Empty Then
                 If Not ExciseWebGlobal.CurrentUser().Rights.OnlyCanAccess("EditRequiredFields") Then
                     Response.ClearContent()
                     Response.Write("This user does not have the Right to Access Field Defaults editor.")
@@ -97,7 +97,7 @@ Public Class GridResults
                 End If
             End If
 
-            lblTitle.Text = FENRIZALib.StringUtils.GetString(Request.QueryString("title"), "")
+            lblTitle.Text = Server.HtmlEncode(FENRIZALib.StringUtils.GetString(Request.QueryString("title"), ""))
             If lblTitle.Text <> "" Then Me.Title = lblTitle.Text
 
 
@@ -115,7 +115,8 @@ Public Class GridResults
                     Next
                     DataProvided = pQ.RunQuery(Request.Url.ToString())
                 End If
-            Catch
+            Catch ex As Exception
+                RadGridDisplayResults.Controls.Add(New LiteralControl("Unable to load results. Reason: " & ex.Message))
                 Return
             End Try
         End If
@@ -171,6 +172,7 @@ Public Class GridResults
         Catch ex As Exception
             RadGridDisplayResults.Controls.Add(New LiteralControl("Unable to insert item. Reason: " & ex.Message))
             e.Canceled = True
+            Return
         End Try
         RadGridDisplayResults.Controls.Add(New LiteralControl("Item Inserted"))
     End Sub 'DoInsert
@@ -207,6 +209,7 @@ Public Class GridResults
             row.CancelEdit()
             RadGridDisplayResults.Controls.Add(New LiteralControl("Unable to update item. Reason: " & ex.Message))
             e.Canceled = True
+            Return
         End Try
         RadGridDisplayResults.Controls.Add(New LiteralControl("Item updated"))
 
@@ -237,11 +240,13 @@ Public Class GridResults
             Dim item As GridDataItem = CType(e.Item, GridDataItem)
         ElseIf (TypeOf e.Item Is GridEditableItem) AndAlso (e.Item.IsInEditMode) Then
             Dim editedItem As GridEditableItem = CType(e.Item, GridEditableItem)
-            With editedItem
-                .Item("TableName").Enabled = False
-                .Item("FieldName").Enabled = False
-                .Item("FieldDefaultID").Enabled = False
-            End With
+            If (String.Compare(edit, "tblFieldDefault", True) = 0) Then
+                With editedItem
+                    .Item("TableName").Enabled = False
+                    .Item("FieldName").Enabled = False
+                    .Item("FieldDefaultID").Enabled = False
+                End With
+            End If
         End If
     End Sub
 End Class
