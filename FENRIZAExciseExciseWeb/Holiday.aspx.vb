@@ -17,7 +17,8 @@ Partial Class Holiday
             Remoting.cHoliday.Reset()
             Remoting.cHoliday.CreateDefaultRows(ExciseWebGlobal.GetDataLayer().DataBase)
         Catch ex As Exception
-
+            ExciseWebGlobal.LogException(ex, "Holiday default rows could not be loaded", TraceEventType.Error)
+            Label1.Text = "The special dates could not be loaded."
         End Try
 
 
