@@ -324,7 +324,7 @@ Partial Class ImageManager
         If cDoc.ID > 0 Then
             cDoc.Delete(True)
         End If
-        PopulateGrid(dgdImages.PageIndex, False)
+        PopulateGrid(dgdImages.PageIndex, True)
 
     End Sub
 
@@ -334,7 +334,7 @@ Partial Class ImageManager
     End Sub
 
     Private Sub lbRefresh_Click(sender As Object, e As EventArgs) Handles lbRefresh.Click
-        PopulateGrid(dgdImages.PageIndex, False)
+        PopulateGrid(dgdImages.PageIndex, True)
     End Sub
 
 End Class
