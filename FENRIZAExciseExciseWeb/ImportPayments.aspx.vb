@@ -17,7 +17,7 @@ Inherits FENRIZA.Excise.ExciseWeb.ExcisePage
             Me.lblErrorText.Text = String.Empty
         End If
         If Not IsEmployee() Then
-            Response.Redirect("~/login.aspx", False)
+            Response.Redirect("~/login.aspx", True)
         End If
         If Not IsPostBack Then
             Dim tDataLayer As ExciseDataLayer = ExciseWebGlobal.GetDataLayer
@@ -426,6 +426,9 @@ Inherits FENRIZA.Excise.ExciseWeb.ExcisePage
         If remainingCashWithClerk > 0 Then
             tAccount.AvailableCredit += remainingCashWithClerk
             tAccount.Save()
+            tExciseExternalPayment.Status = "OK"
+            tExciseExternalPayment.ModifyDate = DateTime.Now
+            tExciseExternalPayment.Save()
             ' update postmark dates
             Dim returnIdsToPayFor2 = tImporPaymentdConduct.GetReturnsToPayForWithThisCheck(tCreditCardAdditionalInfo)
             SetThePostMarkDate(False, tCreditCardAdditionalInfo, returnIdsToPayFor2)
@@ -435,7 +438,7 @@ Inherits FENRIZA.Excise.ExciseWeb.ExcisePage
     Private Shared Sub SetThePostMarkDate(setDate As Boolean, tCreditCardAdditionalInfo As CreditCardAdditionalInfo, lstReturnid As List(Of Integer))
         For Each id As Integer In lstReturnid
             Dim tReturn = DataLayerHelper.GetReturnById(id)
-            If tReturn.AsOfDate <> tCreditCardAdditionalInfo.DistributionDate Then
+            If Not setDate OrElse tReturn.AsOfDate <> tCreditCardAdditionalInfo.DistributionDate Then
                 Dim updateOk As Boolean = False
                 If tReturn.Status = "A" And tReturn.ReturnType = "LF" Then
                     updateOk = True
