@@ -26,8 +26,8 @@ Public Class ImportProperties1
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         Populate()
         btnUpload.Visible = divUploadPicker.Visible
-        ' ProcessUpload sets "Working" earlier in this same request, so any request that reached
-        ' the import renders "Complete".
+        ' ProcessUpload leaves "Working" in place earlier in this same request only when the
+        ' import succeeded, so only a successful import renders "Complete".
         If btnUpload.Text = "Working" Then btnUpload.Text = "Complete"
     
     End Sub
@@ -51,6 +51,7 @@ Public Class ImportProperties1
                 ' Non-employees may use only their own accounts or their parent user's accounts.
                 If ExciseWebGlobal.IsEmployee() = False AndAlso testAccount.UserID <> el.CurrentUserID AndAlso testAccount.UserID <> el.CurrentUser.ParentId Then
                     _error.Append("Account Number # " & _AccountID & " does not belong to the current user!")
+                    testAccount.Dispose()
                     divUploadPicker.Visible = False
                 Else
                     _MasterAccount = testAccount
@@ -165,6 +166,8 @@ Public Class ImportProperties1
                 End Try
 
                 If psbError.Length = 0 Then
+                    Dim _btnText As String = btnUpload.Text
+                    Dim _btnEnabled As Boolean = btnUpload.Enabled
                     Try
                         btnUpload.Enabled = False
                         btnUpload.Text = "Working"
@@ -188,7 +191,15 @@ Public Class ImportProperties1
                         ExciseWebGlobal.LogException(ex, msg, TraceEventType.Warning)
                         psbError.AppendLine(Server.HtmlEncode(msg))
                     End Try
+                    If psbError.Length > 0 Then
+                        btnUpload.Enabled = _btnEnabled
+                        btnUpload.Text = _btnText
+                    End If
                 End If
+                Try
+                    System.IO.File.Delete(_tempPath)
+                Catch
+                End Try
                 If psbError.Length = 0 Then _ret = True
 
             End If
