@@ -85,6 +85,11 @@ Public Class ImportSuspectAccounts
             End If
         End If
 
+        If sbError.Length > 0 Then
+            divError.Controls.AddAt(0, New LiteralControl(Server.HtmlEncode(sbError.ToString).Replace(vbCrLf, "<br/>")))
+            divError.Visible = True
+        End If
+
     End Sub
 
     Protected Function ProcessUpload(ByVal psbError As StringBuilder) As Boolean
@@ -105,9 +110,9 @@ Public Class ImportSuspectAccounts
         ' Each stage runs only while psbError is still empty, so any message appended earlier
         ' skips all later steps.
         If psbError.Length = 0 Then
-            ' GetRandomFileName returns a bare name with no folder, so the file is saved relative
-            ' to the process's current directory.
-            _TemporaryFile = System.IO.Path.GetRandomFileName
+            ' GetRandomFileName returns a bare name with no folder, so it is placed in the
+            ' temporary folder.
+            _TemporaryFile = System.IO.Path.Combine(System.IO.Path.GetTempPath, System.IO.Path.GetRandomFileName)
 
             Try
                 _input.SaveAs(_TemporaryFile, True)
@@ -126,15 +131,14 @@ Public Class ImportSuspectAccounts
 
                 Dim _OleDbConnection As System.Data.OleDb.OleDbConnection = Nothing
                 Try
-                    ' Because this field is Shared, the last file name is kept across requests and
-                    ' users; an upload whose name matches it adds an error, which stops the
-                    ' import.
-                    If _input.FileName = _fileJustUploaded Then
-                        psbError.AppendLine("File " & _fileJustUploaded & " was just uploaded.")
-                        _fileJustUploaded = String.Empty
+                    ' The last file name is kept in the user's session; an upload whose name
+                    ' matches it adds an error, which stops the import.
+                    If _input.FileName = CStr(Session("ImportSuspectAccounts_fileJustUploaded")) Then
+                        psbError.AppendLine("File " & _input.FileName & " was just uploaded.")
+                        Session("ImportSuspectAccounts_fileJustUploaded") = String.Empty
+                    Else
+                        Session("ImportSuspectAccounts_fileJustUploaded") = _input.FileName
                     End If
-
-                    _fileJustUploaded = _input.FileName
 
                     'http://www.codeproject.com/KB/aspnet/ASPNET20WebControls.aspx#_Toc182119557
 
@@ -194,6 +198,11 @@ Public Class ImportSuspectAccounts
                     _Valid = True
                 End If
             End If
+            Try
+                System.IO.File.Delete(_TemporaryFile)
+            Catch
+
+            End Try
         End If
         Return _Valid
     End Function
