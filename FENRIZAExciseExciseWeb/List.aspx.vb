@@ -47,7 +47,7 @@ Partial Public Class List
     ''' </summary>
     Public Sub InitSearch()
         Dim oUser As FENRIZAUser = ExciseWebGlobal.CurrentUser
-        If oUser.UserLogin = "_Anon" AndAlso Session("PetitionerTID") Is Nothing Then
+        If oUser IsNot Nothing AndAlso oUser.UserLogin = "_Anon" AndAlso Session("PetitionerTID") Is Nothing Then
             Response.Redirect("~/default.aspx")
         End If
         Dim o As Remoting.ExciseDataLayer = ExciseWebGlobal.GetDataLayer()
@@ -180,7 +180,7 @@ Partial Public Class List
 
             ' The first cell of the row is taken as the record key.
             Dim sPK As String = e.Row.Cells(0).Value.ToString
-            Server.Transfer("PetitionView.aspx?PetitionId=" & sPK & "&PetitionID=")
+            Server.Transfer("PetitionView.aspx?PetitionId=" & sPK)
 
 
         End If
