@@ -84,11 +84,11 @@ Partial Class MailInFormGenerator
 								' Provide for the page break.
 								pnlPageBreak = New Panel
 								lblPageBreak = New Label
-								lblPageBreak.ID = $"PageBreakLabel_{intCount}"
+								lblPageBreak.ID = $"PageBreakLabel_{phReturns.Controls.Count}"
 								lblPageBreak.Text = "-"
 								lblPageBreak.Style.Add("visibility", "hidden")
 								pnlPageBreak.Controls.Add(lblPageBreak)
-								pnlPageBreak.ID = $"PageBreakPanel_{intCount}"
+								pnlPageBreak.ID = $"PageBreakPanel_{phReturns.Controls.Count}"
 								pnlPageBreak.Style.Add("page-break-before", "always")
 								phReturns.Controls.Add(pnlPageBreak)
 								DetailsCount = MaxDetails
