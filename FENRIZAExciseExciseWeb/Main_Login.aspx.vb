@@ -120,7 +120,7 @@ Partial Class Main_Login
                 End If
                 lblError.Visible = True
             Else
-                If Request.QueryString("url") IsNot Nothing Then
+                If Request.QueryString("url") IsNot Nothing AndAlso IsLocalUrl(Request.QueryString("url")) Then
                     Response.Redirect(Request.QueryString("url"))
                 Else
                     Response.Redirect(ExciseWebGlobal.ProperHomePage(), False)
@@ -134,6 +134,15 @@ Partial Class Main_Login
         Server.Transfer("~/ForgotAccount.aspx")
 
     End Sub
+
+    Private Function IsLocalUrl(ByVal url As String) As Boolean
+        If String.IsNullOrEmpty(url) Then Return False
+        If url.StartsWith("//") OrElse url.StartsWith("/\") OrElse url.StartsWith("\") Then Return False
+        Dim target As Uri = Nothing
+        If Uri.TryCreate(url, UriKind.Relative, target) Then Return True
+        ' ProperHomePage sends here with the whole address of the page asked for.
+        Return Uri.TryCreate(url, UriKind.Absolute, target) AndAlso (target.Scheme = Uri.UriSchemeHttp OrElse target.Scheme = Uri.UriSchemeHttps) AndAlso String.Equals(target.Host, Request.Url.Host, StringComparison.OrdinalIgnoreCase)
+    End Function
 
     Private Sub InsertControl1_PreRenderContent(ByRef psContent As String) Handles InsertControl1.PreRenderContent, LoginHeader.PreRenderContent, InsertControl2.PreRenderContent
         psContent = ExciseWebGlobal.DoStandardTextReplacement(psContent, Me.Page)
