@@ -123,13 +123,13 @@ Partial Class ManagedByDetail
         Dim item As GridDataItem = DirectCast(e.Item, GridDataItem)
         Dim MyAccountID As Integer = FENRIZALib.Conversion.CIntFromObj(DirectCast(e.Item.OwnerTableView.DataKeyValues(item.ItemIndex), System.Collections.Hashtable)("AccountID"))
 
-        If MyAccountID > 0 Then
+        If MyAccountID > 0 AndAlso Not _Account Is Nothing AndAlso _Account.CanUserEdit Then
             Dim oManaged As cManagedAccount = New cManagedAccount(DataLayer.DataBase, DataLayer.Globals)
             oManaged.LoadByAccountIDAndManagedByAccountID(_Account.ID, MyAccountID)
             If oManaged.ID > 0 Then
                 Try
                     With DataLayer
-                        Dim sXMLOut As String = String.Format("<ManagedAccountID>{0}</ManagedAccountID><AccountID>{1}</AccountID><ManagedByAccountId>{2}</ManagedByAccountId><CreateByUserID>{3}</CreateByUserID><CreateDate>{4}</CreateDate><CurrentUser>{5}</CurrentUser>", oManaged.ManagedByAccountId, _Account.ID, oManaged.ManagedByAccountId, .CurrentUserID, DateTime.Now.ToString, .CurrentUser)
+                        Dim sXMLOut As String = String.Format("<ManagedAccountID>{0}</ManagedAccountID><AccountID>{1}</AccountID><ManagedByAccountId>{2}</ManagedByAccountId><CreateByUserID>{3}</CreateByUserID><CreateDate>{4}</CreateDate><CurrentUser>{5}</CurrentUser>", oManaged.ID, _Account.ID, oManaged.ManagedByAccountId, .CurrentUserID, DateTime.Now.ToString, .CurrentUser)
                         Dim myAudit As New cAudit(ExciseWebGlobal.GetDataLayer().DataBase)
                         myAudit.NewXML = sXMLOut
                         myAudit.SourceTableName = "tblAccount"
@@ -209,7 +209,7 @@ Partial Class ManagedByDetail
 
                     Try
                         With DataLayer
-                            Dim sAuditXML As String = String.Format("<ManagedAccountID>{0}</ManagedAccountID><AccountID>{1}</AccountID><ManagedByAccountId>{2}</ManagedByAccountId><CreateByUserID>{3}</CreateByUserID><CreateDate>{4}</CreateDate>", oManaged.ManagedByAccountId, _Account.ID, oManaged.ManagedByAccountId, oManaged.CreateByUserID, DateTime.Now.ToString)
+                            Dim sAuditXML As String = String.Format("<ManagedAccountID>{0}</ManagedAccountID><AccountID>{1}</AccountID><ManagedByAccountId>{2}</ManagedByAccountId><CreateByUserID>{3}</CreateByUserID><CreateDate>{4}</CreateDate>", oManaged.ID, _Account.ID, oManaged.ManagedByAccountId, oManaged.CreateByUserID, DateTime.Now.ToString)
                             Dim myAudit As New cAudit(ExciseWebGlobal.GetDataLayer().DataBase)
                             myAudit.NewXML = sAuditXML
                             myAudit.SourceTableName = "tblAccount"
