@@ -36,6 +36,7 @@ Public Class ManagementPaymentInfo
             ' Non-employees may only view an account they own directly or one owned by their
             ' parent user.
             If (Not IsEmployee()) AndAlso (_Account.UserID <> DataLayer.CurrentUserID) AndAlso ((_Account.UserID <> DataLayer.CurrentUser.ParentId)) Then
+                _Account.Dispose()
                 Response.Redirect(ProperHomePage())
                 Exit Sub
             End If
