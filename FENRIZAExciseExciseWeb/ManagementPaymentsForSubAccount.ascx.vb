@@ -52,7 +52,7 @@ Partial Public Class ManagementPaymentsForSubAccount
                 With DataLayer.LoadAccountByAccountID(pManagedByID)
                     If (.ID > 0) Then
                         Dim pReturn As cReturn = .Returns.GetReturnByYearMonthType(_ShortPeriod \ 100, _ShortPeriod Mod 100, Trim("R"))
-                        If Not pReturn Is Nothing AndAlso pReturn.Subreturns.HasSubItemForAccount(pSourceAccountID) Then
+                        If _ShortPeriod = 0 OrElse (Not pReturn Is Nothing AndAlso pReturn.Subreturns.HasSubItemForAccount(pSourceAccountID)) Then
                             ltlNoRecordsFound.Text = "<p>No payments have been made by this management company"
 
                             If _ShortPeriod <> 0 Then
