@@ -220,7 +220,7 @@ Partial Public Class MobileMasterPage
                 Me.hlPayTaxes.NavigateUrl = "AdminPayment.aspx?userid=" & ExciseWebGlobal.ActiveAdminUserID
                 Me.hlNewAccount.NavigateUrl = "~/EditAccount.aspx?AddNew=1"
                 Dim builder As New System.Text.StringBuilder(250)
-                builder.AppendFormat("Are you sure you want to add a new account to user: " & ExciseWebGlobal.ActiveAdminUser.UserName & "?  (" & ExciseWebGlobal.ActiveAdminUser.UserCode & "){0}", Environment.NewLine)
+                builder.AppendFormat("Are you sure you want to add a new account to user: {0}?  ({1}){2}", ExciseWebGlobal.ActiveAdminUser.UserName, ExciseWebGlobal.ActiveAdminUser.UserCode, Environment.NewLine)
                 builder.AppendFormat("You are responsible for remitting a return and taxes for any account you create.{0}", Environment.NewLine)
                 builder.AppendFormat("Do NOT click OK if you merely want to add a property to an existing account.  You can do that by{0}", Environment.NewLine)
                 builder.AppendFormat("opening the existing account.")
