@@ -268,9 +268,10 @@ Partial Public Class MultiNote
             Dim nc As cNoteCategory = Nothing
 
             If note.NoteText.Length > 82 Then
-                item("NoteText").Text = note.NoteText.Substring(0, 82) & "... (More)"
+                item("NoteText").Text = HttpUtility.HtmlEncode(note.NoteText.Substring(0, 82)) & "... (More)"
                 item("NoteText").ToolTip = "Last Modified: " & note.ModifyDate.ToString & " by " & note.ModifiedUsername("(Unknown)") & vbCrLf & "--" & Left(note.NoteText, 1000) & vbCrLf & "*** Click View To See Remainder of Note ***"
             Else
+                item("NoteText").Text = HttpUtility.HtmlEncode(note.NoteText)
                 item("NoteText").ToolTip = "Last Modified: " & note.ModifyDate.ToString & " by " & note.ModifiedUsername("(Unknown)")
             End If
 

@@ -231,9 +231,10 @@ Public Class ReturnMultiNote
             Dim lcCategory As cNoteCategory = New cNoteCategory(Me.DataLayer.DataBase, Me.Globals)
 
             If lcNote.NoteText.Length > 82 Then
-                lcItem("NoteText").Text = lcNote.NoteText.Substring(0, 82) & "... (More)"
+                lcItem("NoteText").Text = HttpUtility.HtmlEncode(lcNote.NoteText.Substring(0, 82)) & "... (More)"
                 lcItem("NoteText").ToolTip = "Last Modified: " & lcNote.ModifyDate.ToString & " by " & lcNote.ModifiedUsername("(Unknown)") & vbCrLf & "--" & Left(lcNote.NoteText, 1000) & vbCrLf & "*** Click View To See Remainder of Note ***"
             Else
+                lcItem("NoteText").Text = HttpUtility.HtmlEncode(lcNote.NoteText)
                 lcItem("NoteText").ToolTip = "Last Modified: " & lcNote.ModifyDate.ToString & " by " & lcNote.ModifiedUsername("(Unknown)")
             End If
 
