@@ -54,8 +54,8 @@ Partial Public Class PAODataLookup
             Session("EditAccountParcelCheck") = Nothing
         End If
 
-        Integer.TryParse(Request.QueryString("id").ToString(), _AccountId)
-        Integer.TryParse(Request.QueryString("rpId").ToString(), _RentalPropertyId)
+        Integer.TryParse(Request.QueryString("id"), _AccountId)
+        Integer.TryParse(Request.QueryString("rpId"), _RentalPropertyId)
 
     End Sub
 
@@ -93,7 +93,7 @@ Partial Public Class PAODataLookup
 
             retVal = messageText.ToString
             If retVal.Length > 255 Then
-                retVal = retVal.Substring(0, 254)
+                retVal = retVal.Substring(0, 255)
             End If
 
         End If
@@ -155,6 +155,9 @@ Partial Public Class PAODataLookup
                     If dupUsage > 0 Then
                         LblRecordResultWarning.Visible = True
                         LblRecordResultWarning.Text = String.Format("There are {0} duplicate usages in the displayed list.", dupUsage)
+                    Else
+                        LblRecordResultWarning.Visible = False
+                        LblRecordResultWarning.Text = String.Empty
                     End If
 
                     If oPAOData.Items.Count > 0 Then
@@ -167,7 +170,8 @@ Partial Public Class PAODataLookup
             End If
 
         Catch ex As Exception
-
+            ltlRecordResult.Text = "An error occurred while searching. Please try again."
+            Me.rptProperties.Visible = False
         End Try
 
     End Sub
