@@ -129,7 +129,7 @@ Public Class PagingNavigation
                 Me.divMainContainer.Controls.Add(hl)
             End If
         Next
-        If i < _totalPages - iBetween Then
+        If iEnd < _totalPages Then
             Dim lbl1 As New Label()
             lbl1.Text = " ... "
             Me.divMainContainer.Controls.Add(lbl1)
