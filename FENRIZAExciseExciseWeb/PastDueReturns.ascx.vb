@@ -78,7 +78,7 @@ Public Class PastDueReturns
             ' ReturnMonth.
             .DisplayLayout.AutoGenerateColumns = False
 
-            .DataSource = _Account.Returns.GetDataViewFiltered("Balance > 0")
+            .DataSource = _Account.Returns.GetDataViewFiltered(If(_PastDueOnly, "Balance > 0", ""))
             .DataBind()
         End With
 
