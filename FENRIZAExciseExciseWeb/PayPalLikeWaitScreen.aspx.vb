@@ -12,22 +12,22 @@ Public Class PayPalLikeWaitScreen
         ' =========================================================================================================
         If (ExciseWebGlobal.IsEmployee() = False) Then
 
-            idlblUserId.Text = FENRIZALib.StringUtils.GetString(Request.QueryString("userid"), "").Trim().ToUpper()
-            idlblAccountId.Text = FENRIZALib.StringUtils.GetString(Request.QueryString("accountid"), "").Trim().ToUpper()
+            idlblUserId.Text = Server.HtmlEncode(FENRIZALib.StringUtils.GetString(Request.QueryString("userid"), "").Trim().ToUpper())
+            idlblAccountId.Text = Server.HtmlEncode(FENRIZALib.StringUtils.GetString(Request.QueryString("accountid"), "").Trim().ToUpper())
 
-            idlblPaymentAmounts.Text = FENRIZALib.StringUtils.GetString(Request.QueryString("amountPerReturn"), "").Trim().ToUpper()
-            idlblTotalAmount.Text = FENRIZALib.StringUtils.GetString(Request.QueryString("totalAmount"), "").Trim().ToUpper()
-            idlblReturnIdsToBePaid.Text = FENRIZALib.StringUtils.GetString(Request.QueryString("returnids"), "").Trim().ToUpper()
+            idlblPaymentAmounts.Text = Server.HtmlEncode(FENRIZALib.StringUtils.GetString(Request.QueryString("amountPerReturn"), "").Trim().ToUpper())
+            idlblTotalAmount.Text = Server.HtmlEncode(FENRIZALib.StringUtils.GetString(Request.QueryString("totalAmount"), "").Trim().ToUpper())
+            idlblReturnIdsToBePaid.Text = Server.HtmlEncode(FENRIZALib.StringUtils.GetString(Request.QueryString("returnids"), "").Trim().ToUpper())
         End If
 
         If (ExciseWebGlobal.IsEmployee() = True) Then
 
-            idlblUserId.Text = Request.QueryString("userid").Trim().ToUpper()
-            idlblAccountId.Text = Request.QueryString("accountid").Trim().ToUpper()
+            idlblUserId.Text = Server.HtmlEncode(FENRIZALib.StringUtils.GetString(Request.QueryString("userid"), "").Trim().ToUpper())
+            idlblAccountId.Text = Server.HtmlEncode(FENRIZALib.StringUtils.GetString(Request.QueryString("accountid"), "").Trim().ToUpper())
 
-            idlblPaymentAmounts.Text = Request.QueryString("amountPerReturn").Trim().ToUpper()
-            idlblTotalAmount.Text = Request.QueryString("totalAmount").Trim().ToUpper()
-            idlblReturnIdsToBePaid.Text = Request.QueryString("returnids").Trim().ToUpper()
+            idlblPaymentAmounts.Text = Server.HtmlEncode(FENRIZALib.StringUtils.GetString(Request.QueryString("amountPerReturn"), "").Trim().ToUpper())
+            idlblTotalAmount.Text = Server.HtmlEncode(FENRIZALib.StringUtils.GetString(Request.QueryString("totalAmount"), "").Trim().ToUpper())
+            idlblReturnIdsToBePaid.Text = Server.HtmlEncode(FENRIZALib.StringUtils.GetString(Request.QueryString("returnids"), "").Trim().ToUpper())
         End If
 
         ' =========================================================================================================
