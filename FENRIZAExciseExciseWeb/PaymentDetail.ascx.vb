@@ -13,7 +13,7 @@ Public Class PaymentDetail
     Inherits ExciseWebControl
     Private _Payments As cPayments
     ''' <summary>
-    ''' Incremented only during rptPayment.DataBind, so it is valid only after that call in
+    ''' Updated only during rptPayment.DataBind, so it is valid only after that call in
     ''' Page_Load.
     ''' </summary>
     Private _VisiblePaymentCount As Integer = 0
@@ -202,8 +202,8 @@ Public Class PaymentDetail
                         Exit Sub
                     End If
                 End If
-                ' This count is taken before the AMENDED check below hides a row. A year with
-                ' only amended payments therefore still counts as having payments.
+                ' This count is taken before the AMENDED check below hides a row. That check
+                ' takes the row back off the count when it hides it.
                 _VisiblePaymentCount += 1
 
                 Dim objCashier As cUser = Nothing
@@ -420,6 +420,7 @@ Public Class PaymentDetail
                     If objPayment.PaymentType = "AMENDED" AndAlso Not InSupportMode Then
                         'We determined that we would simply not display the Amended records
                         e.Item.Visible = False
+                        _VisiblePaymentCount -= 1
                     End If
 
                 End If
