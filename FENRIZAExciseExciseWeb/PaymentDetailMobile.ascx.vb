@@ -71,7 +71,7 @@ Public Class PaymentDetailMobile
             Dim childView As DataView = rowView.CreateChildView("PaymentToAlloc")
             ' Only the first allocation's return decides where a payment sorts. A payment with no
             ' allocation is paired with an empty return.
-            If (childView.Table.Rows.Count > 0) Then
+            If (childView.Count > 0) Then
                 Dim alloc As Remoting.cPaymentAllocation = DataLayer.NewcPaymentAllocation(CInt(childView.Item(0).Item(2)))
                 Dim holder As cReturn = DataLayer.NewcReturn()
                 holder.Load(alloc.ReturnID)
@@ -297,10 +297,11 @@ Public Class PaymentDetailMobile
 
                         End If
                     Next
-                    ' Amended payments are hidden outside support mode. This happens after they
-                    ' have been counted as visible.
+                    ' Amended payments are hidden outside support mode. They were counted as
+                    ' visible above, so they are taken back out of the count here.
                     If p.PaymentType = "AMENDED" AndAlso Not Me.InSupportMode Then
                         e.Item.Visible = False
+                        Me._VisiblePaymentCount -= 1
                     End If
                 End If
 
