@@ -31,6 +31,8 @@ Partial Public Class PaymentOptions
             End If
         End If
 
+        If radioPaymentMethod.SelectedValue.ToLower = "CHECK".ToLower Then Exit Sub
+
         Dim MM = CIntFromObj(TextBoxMM.Text)
         If MM <= 0 OrElse MM > 12 Then
             lblError.Text = "Expiration Month Must be between 1 and 12 (inclusive)"
