@@ -113,6 +113,7 @@ Partial Public Class PaymentSelection
 			' Negative amounts are ignored and the previous value is kept.
 			If value >= 0 Then
 				_Amount = value
+				wcureditAmount.Value = value
 			End If
 		End Set
 	End Property
