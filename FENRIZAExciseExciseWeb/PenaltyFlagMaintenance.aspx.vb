@@ -147,7 +147,7 @@ Partial Class PenaltyFlagMaintenance
         'penalty flag removed
         Try
 
-            Dim connection As New SqlConnection(ExciseWebGlobal.GetDataLayer.GetConnection)
+            Using connection As New SqlConnection(ExciseWebGlobal.GetDataLayer.GetConnection)
             Dim command As New SqlCommand(query, connection)
             connection.Open()
             Dim amountDec As Decimal = 0
@@ -169,8 +169,9 @@ Partial Class PenaltyFlagMaintenance
                     penaltyHistory(penaltyHistory.Count - 1).YearMonth = reader("ReturnYear").ToString() & "/" & yearMonth
                 End While
             End Using
+            End Using
         Catch ex As Exception
-
+            If lblError IsNot Nothing Then lblError.Text = "Error - penalty history could not be loaded."
         End Try
         Return penaltyHistory
 
@@ -180,7 +181,7 @@ Partial Class PenaltyFlagMaintenance
 
         Dim amountDec As Decimal
         Try
-            Dim connection As New SqlConnection(ExciseWebGlobal.GetDataLayer.GetConnection)
+            Using connection As New SqlConnection(ExciseWebGlobal.GetDataLayer.GetConnection)
             Dim command As New SqlCommand(Query, connection)
             connection.Open()
             Using reader As SqlDataReader = command.ExecuteReader()
@@ -206,8 +207,9 @@ Partial Class PenaltyFlagMaintenance
                     penaltyHistory(penaltyHistory.Count - 1).YearMonth = reader("ReturnYear").ToString() & "/" & yearMonth
                 End While
             End Using
+            End Using
         Catch ex As Exception
-
+            If lblError IsNot Nothing Then lblError.Text = "Error - penalty history could not be loaded."
         End Try
 
     End Sub
