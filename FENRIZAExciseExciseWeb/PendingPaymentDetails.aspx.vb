@@ -102,7 +102,11 @@ Public Class PendingPaymentDetails
 		' A non-blank RedirectAllEmailTo sends the mail to that address instead, keeping the
 		' user's display name.
 		If DataLayer.Settings.RedirectAllEmailTo.Trim = "" Then
-			Tos.Add(New System.Net.Mail.MailAddress(User.EMailAddress, User.UserName))
+			Try
+				Tos.Add(New System.Net.Mail.MailAddress(User.EMailAddress, User.UserName))
+			Catch ex As Exception
+				Exit Sub
+			End Try
 		Else
 			Subject = "RedirectAllEmailTo (Test Mode) Setting is on is on for " & ExciseWebGlobal.WebSiteName & "(" & ExciseWebGlobal.SettingsGroup & ") on " & My.Computer.Name & ", this email was originally intended for: " & User.EMailAddress & vbCrLf & Subject
 			Tos.Add(New System.Net.Mail.MailAddress(DataLayer.Settings.RedirectAllEmailTo, User.UserName))
@@ -117,7 +121,7 @@ Public Class PendingPaymentDetails
 				eMail.EmailSmtpUsername = ExciseWebGlobal.SmtpServerUser
 				eMail.EmailSmtpPassword = ExciseWebGlobal.SmtpServerPassword
 			End If
-			eMail.EmailSubject = "Excise: Pending Payments"
+			eMail.EmailSubject = Subject.Replace(vbCrLf, " ")
 			eMail.EmailTo = Tos
 			eMail.EmailFrom = New System.Net.Mail.MailAddress(DataLayer.Settings.EmailFromAddress, DataLayer.Settings.EmailFromName)
 			eMail.EmailBodyIsHtml = False
