@@ -36,6 +36,10 @@ Public Class PendingPayments
 			End If
 
 			If Settings.AllowScheduledPayments = False Then
+				If Not IsEmployee() Then
+					Response.Redirect(ProperHomePage())
+					Exit Sub
+				End If
 				lblEmployeeMsg.Visible = True
 				lblEmployeeMsg.Text = " (Setting ‘AllowScheduledPayments’ is off.  This view is only visible because you are an employee.)"
 			End If
@@ -81,7 +85,7 @@ Public Class PendingPayments
 			End If
 		Else
 			Accnt.Load(_AccountID)
-			lblTitle.Text = IIf(_ShowFailed, "Failed ", "").ToString & "Scheduled Payments for Account " & Accnt.ID & " (" & Accnt.Name & ")"
+			lblTitle.Text = IIf(_ShowFailed, "Failed ", "").ToString & "Scheduled Payments for Account " & Accnt.ID & " (" & Server.HtmlEncode(Accnt.Name) & ")"
 			' Non-employees may only view accounts they own.
 			If Not IsEmployee() Then
 				If Accnt.UserID <> DataLayer.CurrentUserID Then
