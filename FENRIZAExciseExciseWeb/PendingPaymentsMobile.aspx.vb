@@ -25,6 +25,10 @@ Public Class PendingPaymentsMobile
                 End If
 
                 If Not Settings.AllowScheduledPayments Then
+                    If Not IsEmployee() Then
+                        Response.Redirect(ProperHomePage)
+                        Exit Sub
+                    End If
                     lblEmployeeMsg.Visible = True
                     lblEmployeeMsg.Text = " (Setting ‘AllowScheduledPayments’ is off.  This view is only visible because you are an employee.)"
                 End If
@@ -64,7 +68,7 @@ Public Class PendingPaymentsMobile
             Else
                 ' load by id
                 aAccount.Load(_AccountID)
-                lblTitle.Text = CStr(IIf(_ShowFailed, "Failed ", "")) & "Scheduled Payments for Account " & aAccount.ID & " (" & aAccount.Name & ")"
+                lblTitle.Text = CStr(IIf(_ShowFailed, "Failed ", "")) & "Scheduled Payments for Account " & aAccount.ID & " (" & Server.HtmlEncode(aAccount.Name) & ")"
                 If Not IsEmployee() Then
                     If Not aAccount.UserID = .CurrentUserID Then
                         Response.Redirect(ProperHomePage)
