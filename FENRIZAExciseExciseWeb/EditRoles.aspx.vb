@@ -304,21 +304,14 @@ Public Class EditRoles
     End Sub
 
     Private Sub CopyRights(ByVal fromRoleID As Integer, ByVal toRoleID As Integer)
-        Dim cmd As DbCommand = DataLayer.DataBase.GetCommand("SELECT RightID, rightpermission FROM tblRoleRight WITH(NOLOCK) Where RoleID = @RoleID")
-        cmd.Parameters.Add(DataLayer.DataBase.Param("RoleID", fromRoleID))
-        For Each row As DataRow In DataLayer.DataBase.ExecuteDataSet(cmd).Tables(0).Rows
-            cmd = DataLayer.DataBase.GetStoredProcCommand("tblRoleRight_Insert ")
-            cmd.Parameters.Add(DataLayer.DataBase.Param("RoleRightID", 0))
-            cmd.Parameters.Add(DataLayer.DataBase.Param("RoleID", toRoleID))
-            cmd.Parameters.Add(DataLayer.DataBase.Param("RightID", row("RightID")))
-            cmd.Parameters.Add(DataLayer.DataBase.Param("RightPermission", row("rightpermission")))
-            cmd.Parameters.Add(DataLayer.DataBase.Param("CreateByUserID", DataLayer.CurrentUserID))
-            cmd.Parameters.Add(DataLayer.DataBase.Param("CreateDate", DateTime.Now))
-            cmd.Parameters.Add(DataLayer.DataBase.Param("ModifyByUserID", DataLayer.CurrentUserID))
-            cmd.Parameters.Add(DataLayer.DataBase.Param("ModifyDate", DateTime.Now))
-            DataLayer.DataBase.ExecuteScalar(cmd)
-            ExciseWebGlobal.LastGlobalLoadTime = FENRIZATime.Now
-        Next
+        Dim cmd As DbCommand = DataLayer.DataBase.GetCommand("INSERT INTO tblRoleRight (RoleID, RightID, RightPermission, CreateByUserID, CreateDate, ModifyByUserID, ModifyDate) " &
+            "SELECT @ToRoleID, RightID, RightPermission, @UserID, @Now, @UserID, @Now FROM tblRoleRight WHERE RoleID = @FromRoleID")
+        cmd.Parameters.Add(DataLayer.DataBase.Param("ToRoleID", toRoleID))
+        cmd.Parameters.Add(DataLayer.DataBase.Param("UserID", DataLayer.CurrentUserID))
+        cmd.Parameters.Add(DataLayer.DataBase.Param("Now", DateTime.Now))
+        cmd.Parameters.Add(DataLayer.DataBase.Param("FromRoleID", fromRoleID))
+        DataLayer.DataBase.ExecuteNonQuery(cmd)
+        ExciseWebGlobal.LastGlobalLoadTime = FENRIZATime.Now
     End Sub
 
     '------------------------------------------------------------------------------------------------------
