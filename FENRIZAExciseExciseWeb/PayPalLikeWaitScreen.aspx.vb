@@ -10,25 +10,12 @@ Public Class PayPalLikeWaitScreen
 
         ' > Purpose: Process Start Page
         ' =========================================================================================================
-        If (ExciseWebGlobal.IsEmployee() = False) Then
+        idlblUserId.Text = Server.HtmlEncode(FENRIZALib.StringUtils.GetString(Request.QueryString("userid"), "").Trim().ToUpper())
+        idlblAccountId.Text = Server.HtmlEncode(FENRIZALib.StringUtils.GetString(Request.QueryString("accountid"), "").Trim().ToUpper())
 
-            idlblUserId.Text = Server.HtmlEncode(FENRIZALib.StringUtils.GetString(Request.QueryString("userid"), "").Trim().ToUpper())
-            idlblAccountId.Text = Server.HtmlEncode(FENRIZALib.StringUtils.GetString(Request.QueryString("accountid"), "").Trim().ToUpper())
-
-            idlblPaymentAmounts.Text = Server.HtmlEncode(FENRIZALib.StringUtils.GetString(Request.QueryString("amountPerReturn"), "").Trim().ToUpper())
-            idlblTotalAmount.Text = Server.HtmlEncode(FENRIZALib.StringUtils.GetString(Request.QueryString("totalAmount"), "").Trim().ToUpper())
-            idlblReturnIdsToBePaid.Text = Server.HtmlEncode(FENRIZALib.StringUtils.GetString(Request.QueryString("returnids"), "").Trim().ToUpper())
-        End If
-
-        If (ExciseWebGlobal.IsEmployee() = True) Then
-
-            idlblUserId.Text = Server.HtmlEncode(FENRIZALib.StringUtils.GetString(Request.QueryString("userid"), "").Trim().ToUpper())
-            idlblAccountId.Text = Server.HtmlEncode(FENRIZALib.StringUtils.GetString(Request.QueryString("accountid"), "").Trim().ToUpper())
-
-            idlblPaymentAmounts.Text = Server.HtmlEncode(FENRIZALib.StringUtils.GetString(Request.QueryString("amountPerReturn"), "").Trim().ToUpper())
-            idlblTotalAmount.Text = Server.HtmlEncode(FENRIZALib.StringUtils.GetString(Request.QueryString("totalAmount"), "").Trim().ToUpper())
-            idlblReturnIdsToBePaid.Text = Server.HtmlEncode(FENRIZALib.StringUtils.GetString(Request.QueryString("returnids"), "").Trim().ToUpper())
-        End If
+        idlblPaymentAmounts.Text = Server.HtmlEncode(FENRIZALib.StringUtils.GetString(Request.QueryString("amountPerReturn"), "").Trim().ToUpper())
+        idlblTotalAmount.Text = Server.HtmlEncode(FENRIZALib.StringUtils.GetString(Request.QueryString("totalAmount"), "").Trim().ToUpper())
+        idlblReturnIdsToBePaid.Text = Server.HtmlEncode(FENRIZALib.StringUtils.GetString(Request.QueryString("returnids"), "").Trim().ToUpper())
 
         ' =========================================================================================================
         '> Purpose : this is when customer get to this page for the first time
