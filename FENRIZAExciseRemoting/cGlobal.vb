@@ -197,14 +197,14 @@ Public Class cGlobal
     <Global.FENRIZA.SharedRemoting.Attributes.GlobalItem("tblCustomPreference", False)> _
     Public ReadOnly Property CustomPreferences() As cCustomPreferences
         Get
-            If _CustomPreference Is Nothing Then
-                _CustomPreference = New cCustomPreferences(_DB, Me)
-                _CustomPreference.Load()
+            If _CustomPreferences Is Nothing Then
+                _CustomPreferences = New cCustomPreferences(_DB, Me)
+                _CustomPreferences.Load()
             End If
-            Return _CustomPreference
+            Return _CustomPreferences
         End Get
     End Property
-    Private _CustomPreference As cCustomPreferences
+    Private _CustomPreferences As cCustomPreferences
 
     <Global.FENRIZA.SharedRemoting.Attributes.GlobalItem("tblSetting", False)> _
     Public Property Settings() As cSettings
@@ -248,14 +248,14 @@ Public Class cGlobal
     <Global.FENRIZA.SharedRemoting.Attributes.GlobalItem("tblBookingPlatforms", False)> _
     Public ReadOnly Property BookingPlatformsTypes() As cBookingPlatforms
         Get
-            If _BookingPlatforms Is Nothing Then
-                _BookingPlatforms = New cBookingPlatforms(_DB, Me)
-                _BookingPlatforms.Load()
+            If _BookingPlatformsTypes Is Nothing Then
+                _BookingPlatformsTypes = New cBookingPlatforms(_DB, Me)
+                _BookingPlatformsTypes.Load()
             End If
-            Return _BookingPlatforms
+            Return _BookingPlatformsTypes
         End Get
     End Property
-    Private _BookingPlatforms As cBookingPlatforms
+    Private _BookingPlatformsTypes As cBookingPlatforms
 
     Public Property BaseAppPath() As String
         Get
@@ -441,11 +441,10 @@ Public Class cGlobal
                 Try
                     Dim pField As System.Reflection.FieldInfo
                     ' Every GlobalItem property needs a private instance field named "_" plus the
-                    ' property name, case ignored, for example Districts and _Districts, or else a
-                    ' private instance field of the property's type. If no such field exists,
-                    ' GetGlobalField returns Nothing, SetValue throws, and the catch
+                    ' property name, case ignored, for example Districts and _Districts. If no
+                    ' such field exists, GetField returns Nothing, SetValue throws, and the catch
                     ' turns that into the ApplicationException below.
-                    pField = GetGlobalField(pProp)
+                    pField = Me.GetType.GetField(sFieldName, BindingFlags.IgnoreCase + BindingFlags.Instance + BindingFlags.NonPublic)
                     pField.SetValue(Me, Nothing)
                 Catch ex As Exception
                     Throw New System.ApplicationException("Member " & pProp.Name & " does not exist, make sure property name (" & _
@@ -455,15 +454,6 @@ Public Class cGlobal
             End If
         Next
     End Sub
-    Private Function GetGlobalField(ByVal pProp As PropertyDescriptor) As FieldInfo
-        Dim pField As FieldInfo = Me.GetType.GetField("_" & pProp.Name, BindingFlags.IgnoreCase + BindingFlags.Instance + BindingFlags.NonPublic)
-        If pField Is Nothing Then
-            For Each f As FieldInfo In Me.GetType.GetFields(BindingFlags.Instance + BindingFlags.NonPublic)
-                If f.FieldType Is pProp.PropertyType Then Return f
-            Next
-        End If
-        Return pField
-    End Function
     Public Function GetGlobalStats() As String
         Dim sbResult As New StringBuilder
         Dim hGlobals As Hashtable = GetGlobalProperties()
@@ -477,7 +467,7 @@ Public Class cGlobal
             Dim sFieldName As String = "_" & pProp.Name
             ' This uses the same "_" plus property name lookup as ClearGlobals. Here a missing
             ' field does not throw; the global is reported as Unloaded.
-            Dim pField As FieldInfo = GetGlobalField(pProp)
+            Dim pField As FieldInfo = Me.GetType.GetField(sFieldName, BindingFlags.IgnoreCase + BindingFlags.Instance + BindingFlags.NonPublic)
 
             Dim oValue As Object = Nothing
             If pField IsNot Nothing Then oValue = pField.GetValue(Me)
