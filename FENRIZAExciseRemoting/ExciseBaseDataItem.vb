@@ -299,15 +299,10 @@ Public Class cNoteCategory
 			' The notes are loaded and saved through their own collection, sharing this item's _DB
 			' and GlobalClass. They are filtered by the Code still stored for this category, read
 			' before the category row is written.
-			Dim sOldCode As String = Me.Code
-			Dim cOldColl As New cNoteCategories(_DB, GlobalClass)
-			cOldColl.LoadByNoteCategoryID(Me.NoteCategoryID)
-			Dim oOld As cNoteCategory = cOldColl.GetByNoteCategoryID(Me.NoteCategoryID)
-			If oOld IsNot Nothing Then
-				sOldCode = oOld.Code
-			End If
+			Dim oOld As New cNoteCategory(_DB, GlobalClass)
+			oOld.Load(Me.NoteCategoryID)
 			Dim cNoteColl As New cNotes(_DB, GlobalClass)
-			cNoteColl.LoadByNoteCategory(sOldCode)
+			cNoteColl.LoadByNoteCategory(If(oOld.NoteCategoryID > 0, oOld.Code, Me.Code))
 			For Each oItem As cNote In cNoteColl
 				oItem.NoteCategory = Me.Code	'Trigger account modified for all these that will be auto-updated...
 			Next
