@@ -24,6 +24,20 @@ Public Class PaymentJobTests
         Return r
     End Function
 
+    ' A check posted today on the current accounting day, as AdminPayment saves it before allocating.
+    Private Function NewCheckPayment(amount As Decimal) As cPayment
+        Dim p As cPayment = _dl.CF.NewcPayment()
+        p.PaymentAmount = amount
+        p.PaymentType = "CHECK"
+        p.PaymentSource = "M"
+        p.Status = "OK"
+        p.PostedDate = Now
+        p.AccountingDateID = _dl.CurrentAccountingDateID
+        p.CashierDate = _dl.CurrentAccountingDate.PrimaryDate
+        p.Save()
+        Return p
+    End Function
+
     ' As AdminPayment posts a check: each return gets what was entered for it, the return is paid off, and
     ' the amount past its balance stays on the return as overpaid.
     <Fact>
@@ -34,15 +48,7 @@ Public Class PaymentJobTests
         Dim due1 = first.Balance, due2 = second.Balance
         Assert.True(due1 > 0 AndAlso due2 > 0)
 
-        Dim p As cPayment = _dl.CF.NewcPayment()
-        p.PaymentAmount = due1 + due2 + 10D
-        p.PaymentType = "CHECK"
-        p.PaymentSource = "M"
-        p.Status = "OK"
-        p.PostedDate = Now
-        p.AccountingDateID = _dl.CurrentAccountingDateID
-        p.CashierDate = _dl.CurrentAccountingDate.PrimaryDate
-        p.Save()
+        Dim p As cPayment = NewCheckPayment(due1 + due2 + 10D)
         p.AddPaymentAllocation(due1, first, "", Nothing)
         p.AddPaymentAllocation(due2 + 10D, second, "", Nothing)
 
@@ -62,15 +68,7 @@ Public Class PaymentJobTests
         Dim acct = NewAccount(_dl, "paytest")
         Dim ret = NewReturn(acct, 3, 1500D)
         Dim due = ret.Balance
-        Dim p As cPayment = _dl.CF.NewcPayment()
-        p.PaymentAmount = due
-        p.PaymentType = "CHECK"
-        p.PaymentSource = "M"
-        p.Status = "OK"
-        p.PostedDate = Now
-        p.AccountingDateID = _dl.CurrentAccountingDateID
-        p.CashierDate = _dl.CurrentAccountingDate.PrimaryDate
-        p.Save()
+        Dim p As cPayment = NewCheckPayment(due)
         p.AddPaymentAllocation(due, ret, "", Nothing)
 
         Dim again As cPayment = _dl.CF.NewcPayment()
@@ -89,15 +87,7 @@ Public Class PaymentJobTests
     Public Sub AllocationsExcludingVoids_LeaveOutAVoidAfterAllWereRead()
         Dim acct = NewAccount(_dl, "paytest")
         Dim ret = NewReturn(acct, 5, 800D)
-        Dim p As cPayment = _dl.CF.NewcPayment()
-        p.PaymentAmount = ret.Balance
-        p.PaymentType = "CHECK"
-        p.PaymentSource = "M"
-        p.Status = "OK"
-        p.PostedDate = Now
-        p.AccountingDateID = _dl.CurrentAccountingDateID
-        p.CashierDate = _dl.CurrentAccountingDate.PrimaryDate
-        p.Save()
+        Dim p As cPayment = NewCheckPayment(ret.Balance)
         p.AddPaymentAllocation(ret.Balance, ret, "", Nothing)
         Dim again As cPayment = _dl.CF.NewcPayment()
         again.Load(p.ID)
