@@ -85,6 +85,11 @@ Public Class Profile
                 pnlErrorProfile.Visible = True
                 Session(cProfileErrors) = Nothing
             End If
+            If Session("profileSaveStatus") IsNot Nothing Then
+                lblInfoSave.InnerText = Session("profileSaveStatus").ToString()
+                lblInfoSave.Visible = True
+                Session("profileSaveStatus") = Nothing
+            End If
 
             _UserID = CIntFromObj(Request.QueryString.Item("userid"))
             DisableButtonOnClick(btnSave, "Please Wait...", "")
@@ -300,6 +305,9 @@ Public Class Profile
 
         If lValid Then
             SaveProfileData(lSB)
+            If lblInfoSave.Visible Then
+                Session("profileSaveStatus") = lblInfoSave.InnerText
+            End If
         End If
         If lSB.Length > 0 Then
             Session(cProfileErrors) = lSB.ToString()
@@ -382,6 +390,9 @@ Public Class Profile
         Dim lChanged As Boolean = ContactInfo1.UpdateUserClass(mUserInfo)
         ContactInfo1.ValidateUserClass("profile", mUserInfo, sbErrors)
         ' Lets see if the is valid information before going in.
+        If sbErrors.Length > 0 Then
+            Exit Sub
+        End If
         If mUserInfo.Save > 0 Or lChanged Then
             lblInfoSave.Visible = True
             lblInfoSave.InnerText = "Changes Saved."
@@ -443,10 +454,10 @@ Public Class Profile
         Dim strSQLCommand As String = lQuery.QueryText.Trim().ToLower
         strSQLCommand = strSQLCommand.Replace("@userid", _UserID.ToString())
 
-        Dim conGen As New SqlConnection(ExciseWebGlobal.GetDataLayer().GetConnection)
+        Using conGen As New SqlConnection(ExciseWebGlobal.GetDataLayer().GetConnection)
         conGen.Open()
 
-        Dim cmdGen As New SqlCommand(strSQLCommand, conGen)
+        Using cmdGen As New SqlCommand(strSQLCommand, conGen)
         Dim dtGen As New DataTable
 
         Using AdapterGen As New SqlDataAdapter(cmdGen)
@@ -472,6 +483,8 @@ Public Class Profile
         dg.RenderControl(htmlWrite)
         Response.Write(stringWrite.ToString())
         Response.End()
+        End Using
+        End Using
 
     End Sub
     Protected Sub lblEditRegister_Click(sender As Object, e As EventArgs) Handles lblEditRegister.Click
