@@ -384,6 +384,12 @@ Public Class Profile
             _UserID = mCurrentUser.UserID
         End If
 
+        Dim lMessage As String = String.Empty
+        If _UserID <> CurrentUser.UserID AndAlso DataLayer.CurrentUser.RoleID <> 1 AndAlso Not CanEditAnotherUser(_UserID, lMessage) Then
+            sbErrors.AppendLine("Your User Profile does not have permission to modify this user. " & lMessage)
+            Exit Sub
+        End If
+
         Dim lDL As ExciseDataLayer = Me.DataLayer
         mUserInfo = lDL.Globals.Users(_UserID)
 

@@ -175,10 +175,9 @@ Public Class ProfileMobile
          mUserInfo = dlExcise.Globals.Users.Item(_UserID)
 
          Me.ContactInfo1.SetUserClass(mUserInfo)
-
-         'set current userid so javascript can do a check for account numbers
-         Me.ContactInfo1.ChangePasswordUserID = _UserID
       End If
+      'set current userid so javascript can do a check for account numbers
+      Me.ContactInfo1.ChangePasswordUserID = _UserID
 
       If Not Me.IsEmployee Then
          Me.SimpleNoteEditor1.Visible = False
@@ -240,6 +239,7 @@ Public Class ProfileMobile
    End Sub
 
    Protected Sub cmdDeleteUser_Click(sender As Object, e As EventArgs) Handles btnDeleteUser.Click
+      mUserInfo = DataLayer.Globals.Users.Item(_UserID)
       mUserInfo.Delete(True)
       ExciseWebGlobal.ActiveAdminUserID = 0
    End Sub
@@ -252,6 +252,7 @@ Public Class ProfileMobile
       ExciseWebGlobal.ActiveAdminUser = Nothing
       ExciseWebGlobal.ActiveAdminUserID = 0
 
+      mUserInfo = DataLayer.Globals.Users.Item(_UserID)
       ExciseWebGlobal.ExciseLoginUser(mUserInfo.UserCode, mUserInfo.Password, False, DataLayer, True, False, "")
 
       Response.Redirect("~/AccountSummary.aspx")
@@ -268,6 +269,14 @@ Public Class ProfileMobile
       If _UserID = 0 Then 'show current logged in users
          mCurrentUser = ExciseWebGlobal.CurrentUser
          _UserID = mCurrentUser.UserID
+      End If
+
+      If _UserID <> ExciseWebGlobal.CurrentUser.UserID Then
+         Dim strErr As String = String.Empty
+         If Not ExciseWebGlobal.CanEditAnotherUser(_UserID, strErr) Then
+            Me.DisplayError(strErr)
+            Exit Sub
+         End If
       End If
 
       Dim dlExcise As FENRIZA.Excise.Remoting.ExciseDataLayer = DataLayer
