@@ -9,12 +9,14 @@ Public Class Controls_PropertyDetail
     Inherits ExciseWebControl
 
     ''' <summary>
-    ''' This runs on every request, postbacks included, so both lists are bound again each time.
+    ''' This runs on every request, postbacks included; both lists are bound on the first request only.
     ''' </summary>
     Private Sub Page_Load(sender As Object, e As System.EventArgs) Handles MyBase.Load
 
         'Put user code to initialize the page here
-        PopulateDropDowns()
+        If Not Page.IsPostBack Then
+            PopulateDropDowns()
+        End If
 
     End Sub
 
