@@ -387,17 +387,17 @@ Public Class ReceiptDisplay
             lblCollectionAllowance.Text = sbDueForNetDueReceiptFormattedReadyForDisplay.ToString().Replace(System.Environment.NewLine, "<br />")
             ' tReturnClass is the return of the last allocation row built, so only that return's
             ' fees appear here.
-            If tReturnClass.Fee1Amount > 0 Then
+            If tReturnClass IsNot Nothing AndAlso tReturnClass.Fee1Amount > 0 Then
                 trFee1.Visible = True
                 Fee1amount.Text = tReturnClass.Fee1Amount.ToString("C")
                 Fee1Description.Text = tReturnClass.Fee1Description
             End If
-            If tReturnClass.Fee2Amount > 0 Then
+            If tReturnClass IsNot Nothing AndAlso tReturnClass.Fee2Amount > 0 Then
                 trFee2.Visible = True
                 Fee2Amount.Text = tReturnClass.Fee2Amount.ToString("C")
                 Fee2Description.Text = tReturnClass.Fee2Description
             End If
-            If tReturnClass.Fee3Amount > 0 Then
+            If tReturnClass IsNot Nothing AndAlso tReturnClass.Fee3Amount > 0 Then
                 trFee3.Visible = True
                 Fee3Amount.Text = tReturnClass.Fee3Amount.ToString("C")
                 Fee3Description.Text = tReturnClass.Fee3Description
@@ -409,7 +409,7 @@ Public Class ReceiptDisplay
             Else
                 lblRefNum.Text = PaymentClass.ReferenceNumber
             End If
-            If tReturnClass.ReturnType = "MP" Then
+            If tReturnClass IsNot Nothing AndAlso tReturnClass.ReturnType = "MP" Then
                 lblRefNum.Text &= "<br/>"
                 lblRefNum.Text &= PaymentClass.EComment
             End If
@@ -539,7 +539,7 @@ Public Class ReceiptDisplay
             ' For non-CR returns the call runs for its effect on the payments list, Total Paid and
             ' Grand Total, and net due comes from the loop above. For CR returns, net due is the
             ' call's result.
-            If tReturnClass.ReturnType <> "CR" Then
+            If tReturnClass Is Nothing OrElse tReturnClass.ReturnType <> "CR" Then
                 GetSummaryOfPayments(dl, tReturnClass, AllPaymentsForCurrentReturn)
                 lblTotalDue.Text = summaryNetDueAmount.ToString("c")
             Else
@@ -635,6 +635,7 @@ Public Class ReceiptDisplay
                     ' This overwrites the parameter, so the type check below uses the last return
                     ' found here, not the caller's return.
                     tReturn = AccountClass.Returns.Item(PaymentAlloc.ReturnID)
+                    If tReturn Is Nothing Then Continue For
                     If tReturn.ReturnType <> "CR" Then
                         s += tReturn.TotalDue 'Net Due Amount
                     Else
@@ -652,6 +653,7 @@ Public Class ReceiptDisplay
             on p.paymentid = pa.PaymentID
             where pa.ReturnID  IN (__sReturnid__)".Replace("__sReturnid__", AllReturns)
             Dim AllPaymentsForReturn As cPayments = DataLayerHelper.GetPaymentsBySql(sql)
+            lblPaymentsOnReturn.Text = String.Empty
             Dim cntr As Int32 = 0
             Dim AmountPaidWithConvenience As Decimal = 0
             ' Under Option Compare Text this comparison ignores case, so "ok" also counts as OK.
@@ -661,8 +663,8 @@ Public Class ReceiptDisplay
                     cntr += 1
                     AmountPaidWithConvenience += tPayment.PaymentAmount + tPayment.ConvenienceFees
                     ' Each OK payment adds a numbered line such as "Payment (Check) 1 of 2. $50.00
-                    ' on" followed by its creation date in MM/dd/yyyy. The text is appended, so
-                    ' the label grows with each call.
+                    ' on" followed by its creation date in MM/dd/yyyy. The label is cleared
+                    ' above, so each call rebuilds it.
                     lblPaymentsOnReturn.Text += String.Format("Payment ({0}) {1} of {2}. {3} on {4}", tPayment.PaymentTypeDescription, cntr, nbrPaymentsOK, tPayment.PaymentAmount.ToString("c"), tPayment.CreateDate.Date.ToString("MM/dd/yyyy"))
                     lblPaymentsOnReturn.Text += "<br/>"
                 End If
@@ -670,7 +672,7 @@ Public Class ReceiptDisplay
             ' Total Paid and Grand Total become the sum of amounts plus convenience fees of the OK
             ' payments. For example, $100.00 + $2.50 and $50.00 + $0.00 give $152.50. Other return
             ' types hide the Grand Total row.
-            If tReturn.ReturnType = "CR" OrElse tReturn.ReturnType = "R" OrElse tReturn.ReturnType = "AU" Then
+            If tReturn IsNot Nothing AndAlso (tReturn.ReturnType = "CR" OrElse tReturn.ReturnType = "R" OrElse tReturn.ReturnType = "AU") Then
                 lblTotalPaid.Text = String.Format("{0}", AmountPaidWithConvenience.ToString("c"))
                 lblGrandTotal.Text = String.Format("{0}", AmountPaidWithConvenience.ToString("c"))
             Else
@@ -759,7 +761,7 @@ Public Class ReceiptDisplay
         Dim tUser As cUser = If(IsCashiering, dl.Globals.Users(dl.CurrentUserID), dl.Globals.Users(AccountClass.UserID))
         ' On postback the email fields keep what was typed, so btnSendEmail sends to the edited
         ' name and address.
-        If Not IsPostBack Then
+        If Not IsPostBack AndAlso tUser IsNot Nothing Then
             ' These characters are removed from the prefilled name.
             txtEmailUserName.Text = tUser.UserName.Replace("'", "").Replace("<", "").Replace(">", "").Replace("@", "").Replace(",", "").Replace(";", "")
             txtEmailAddress.Text = tUser.EMailAddress
@@ -769,7 +771,7 @@ Public Class ReceiptDisplay
         If DataLayer.Settings.BTOnlyNo_R_Returns AndAlso dl.Settings.CountyName.ToLower.Contains("vellelor") Then
             ' Keyed by return id, so a return reached by several allocations is listed once. This
             ' branch hides the account number row.
-            If Not dictItemTypes.ContainsKey(tReturn.ReturnID) Then
+            If tReturn IsNot Nothing AndAlso Not dictItemTypes.ContainsKey(tReturn.ReturnID) Then
                 dictItemTypes.Add(tReturn.ReturnID, AccountClass.Name & " - " & tReturn.TotalDue.ToString("c") & " Account#: " & tReturn.CashierAccountNumber)
                 Dim itemAccountNumberRow As HtmlTableRow = Me.FindControl("row_receipt_account_number")
                 itemAccountNumberRow.Visible = False
@@ -777,7 +779,7 @@ Public Class ReceiptDisplay
             lblItemType.Text = String.Join("<br>", dictItemTypes.Values)
         Else
             ' Reversal allocations add no item type or account number here.
-            If Not tPayAlloc.Status.Equals("REVERSAL", StringComparison.CurrentCultureIgnoreCase) Then
+            If tReturn IsNot Nothing AndAlso Not tPayAlloc.Status.Equals("REVERSAL", StringComparison.CurrentCultureIgnoreCase) Then
                 itemTypes.Add(AccountClass.Name & " - " & tReturn.TotalDue.ToString("c"))
                 accountNumbers.Add(tReturn.CashierAccountNumber)
 
@@ -790,8 +792,8 @@ Public Class ReceiptDisplay
         End If
 
         lblAccountNumber.Text = String.Join("<br>", accountNumbers)
-        lblPaidBy.Text = tReturn.CashierPaidBy
-        lblLocation.Text = tReturn.CashierLocation
+        If tReturn IsNot Nothing Then lblPaidBy.Text = tReturn.CashierPaidBy
+        If tReturn IsNot Nothing Then lblLocation.Text = tReturn.CashierLocation
 
         AccountNameHyperLink.Text = AccountClass.ID & If(String.IsNullOrWhiteSpace(AccountClass.AmandaAccountNumber), "", " - " & AccountClass.AmandaAccountNumber) & " (" & AccountClass.Name & ")"
         AccountNameHyperLink.NavigateUrl = Me.ResolveUrl("~/AccountSummary.aspx?accountid=" & AccountClass.ID)
@@ -903,7 +905,6 @@ Public Class ReceiptDisplay
         sbBody.AppendLine(formatLine("Reference:", 40, lblRefNum.Text))
         If Not IsCashiering Then
             sbBody.AppendLine(formatLine("Gross Tax Due:", 40, lblTotalTaxDue.Text))
-            sbBody.AppendLine(formatLine("Gross Tax Due:", 40, lblTotalTaxDue.Text))
             sbBody.AppendLine(formatLine("Penalties:", 40, lblPenalty.Text))
 
             sbBody.AppendLine(formatLine("Interest:", 40, lblInterest.Text))
@@ -925,7 +926,6 @@ Public Class ReceiptDisplay
         End If
 
         If Not IsCashiering Then
-            sbBody.AppendLine(formatLine("Net Due:", 40, lblTotalDue.Text))
             sbBody.AppendLine(String.Empty)
             sbBody.Append(Me.txtPaymentReturnDetails.Text)
         End If

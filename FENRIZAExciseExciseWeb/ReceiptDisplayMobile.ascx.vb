@@ -310,7 +310,7 @@ Public Class ReceiptDisplayMobile
 
         Dim taxrecipient As cUser = ED.Globals.Users(BKAcc.UserID)
         'Normalize the tax recipients' name.  This is used in the subject.
-        If IsPostBack = False Then
+        If IsPostBack = False AndAlso taxrecipient IsNot Nothing Then
             txtEmailUserName.Text = taxrecipient.UserName.Replace("'", "").Replace("<", "").Replace(">", "").Replace("@", "").Replace(",", "").Replace(";", "")
             txtEmailAddress.Text = taxrecipient.EMailAddress
         End If
