@@ -359,9 +359,9 @@ Public Class ReceiptDisplay
                             SummaryTaxInterestPenaltyDueOnReturn += tReturnClass.Interest()
                             Dim collectionAllowaneText As String = String.Format("{0} - Mail In Payment.", tReturnClass.CollectionAllowance.ToString("c"))
                             If Not tReturnClass.MailInPayment Then collectionAllowaneText = String.Format("{0} - Online Payment.", tReturnClass.CollectionAllowance.ToString("c"))
-                            ' A single leading line break, turned into "<br />" below, puts the
-                            ' first allowance text on its own line.
-                            If sbDueForNetDueReceiptFormattedReadyForDisplay.Length = 0 Then sbDueForNetDueReceiptFormattedReadyForDisplay.AppendLine(String.Empty)
+                            ' A line break before each allowance text, turned into "<br />" below,
+                            ' puts each one on its own line.
+                            sbDueForNetDueReceiptFormattedReadyForDisplay.AppendLine(String.Empty)
                             sbDueForNetDueReceiptFormattedReadyForDisplay.Append(collectionAllowaneText)
                             ' CR returns count the amount this allocation applied rather than the
                             ' return's total due.

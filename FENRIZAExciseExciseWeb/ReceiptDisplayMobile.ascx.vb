@@ -183,9 +183,7 @@ Public Class ReceiptDisplayMobile
                         If tReturn.MailInPayment = False Then
                             AllowanceText = String.Format("{0} - Online Payment.", tReturn.CollectionAllowance.ToString("c"))
                         End If
-                        If tCollectionAllowanceDetails.Length = 0 Then
-                            tCollectionAllowanceDetails.AppendLine(String.Empty)
-                        End If
+                        tCollectionAllowanceDetails.AppendLine(String.Empty)
                         tCollectionAllowanceDetails.Append(AllowanceText)
 
                         TotalCityDue += tReturn.TotalDue
@@ -413,18 +411,15 @@ Public Class ReceiptDisplayMobile
         format.AppendLine(formatLine("Account:", 40, lblAccountInfoInfo.Text))
         format.AppendLine(formatLine("Reference:", 40, lblRefNum.Text))
         format.AppendLine(formatLine("Gross Tax Due:", 40, lblTotalTaxDue.Text))
-        format.AppendLine(formatLine("Gross Tax Due:", 40, lblTotalTaxDue.Text))
         format.AppendLine(formatLine("Penalties:", 40, lblPenalty.Text))
         format.AppendLine(formatLine("Interest:", 40, lblInterest.Text))
         format.AppendLine(formatLine("E-Payment Convenience Fee:", 40, lblConvenienceFee.Text))
         format.AppendLine(formatLine("Collection Allowance:", 40, lblCollectionAllowance.Text))
         format.AppendLine(formatLine("Net Due:", 40, lblTotalDue.Text))
         format.AppendLine(formatLine("Total Paid:", 40, lblTotalPaid.Text))
-        format.AppendLine(formatLine("Net Due:", 40, lblTotalDue.Text))
         format.AppendLine(formatLine("E-Payment Transaction Information:", 40, lblEpayTransactionID.Text))
         format.AppendLine(formatLine("Grand Total:", 40, lblGrandTotal.Text))
         format.AppendLine(formatLine("Balance:", 40, lblBalance.Text))
-        format.AppendLine(formatLine("Net Due:", 40, lblTotalDue.Text))
         format.AppendLine(String.Empty)
         format.Append(HttpUtility.HtmlEncode(txtPaymentReturnDetails.Text))
 
