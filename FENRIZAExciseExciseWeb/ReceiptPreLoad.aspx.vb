@@ -110,6 +110,7 @@ Partial Public Class ReceiptPreLoad
 
         End Using
 
+        Return paymentIds
     End Function
     ''' <summary>
     ''' Column lists in the INSERT and SELECT must stay in the same order, because values are
