@@ -74,7 +74,7 @@ Partial Public Class Register
             Dim pcb As ExciseDataLayer = DataLayer
 
             Dim dbUser As cUser = DataLayerHelper.GetUserBySQL("Select  top(1) * from tbluser (nolock) order by 1 desc ")
-            If dbUser.UserCode = ContactInfo1.UserCode Then
+            If dbUser.UserCode = ContactInfo1.UserCode AndAlso Not IsAnon() Then
                 mUserInfo = dbUser
             Else
                 mUserInfo = pcb.Globals.Users.CreateNew
@@ -91,6 +91,12 @@ Partial Public Class Register
             mUserInfo.UserCode = ContactInfo1.UserCode
             mUserInfo.Active = CurrentUser.IsAnon OrElse ContactInfo1.UserActive()
             ContactInfo1.UpdateUserClass(mUserInfo)
+
+            ContactInfo1.ValidateUserClass("register", mUserInfo, strErrors)
+            If strErrors.Length > 0 Then
+                Session("regErrors") = strErrors.ToString
+                Return
+            End If
 
             mUserInfo.Save()
 
@@ -123,14 +129,6 @@ Partial Public Class Register
                 bAddAutoAccount = True
             End If
 
-
-            ContactInfo1.ValidateUserClass("register", mUserInfo, strErrors)
-            If strErrors.Length > 0 Then
-                bAddAutoAccount = False
-
-                Session("regErrors") = strErrors.ToString
-                Return
-            End If
 
             If bAddAutoAccount Then
                 Dim oNewAccounts As cAccounts = pcb.CF.NewcAccounts
