@@ -140,7 +140,7 @@ Public Class RenewLicense
             ' fee4 and fee5 are for return only (not renewal) 
             ' so add "**" in the beginning of Description to easily identify in the renewals
             ' IMPORTANT: Returns in RDCReturn file are both with and without "**" (because they need this info for calculations)
-        ElseIf ExciseWebGlobal.IsEmployee AndAlso Not ls.ExtraFee AndAlso Not lblRptDesc.Text.Contains("**") AndAlso lblRptDesc.Text.Contains("**") Then
+        ElseIf ExciseWebGlobal.IsEmployee AndAlso Not ls.ExtraFee AndAlso lblRptDesc.Text.Contains("**") Then
             ' Disable is Report 1 and ** because this is RDCReturn license row that it's self generated
             txtPenalty.Enabled = False
             txtPenalty.ReadOnly = True
@@ -492,11 +492,15 @@ Public Class RenewLicense
 
         Session("SubmitInProgress") = True
 
-        If Not DateTime.Now.Date > ExciseWebGlobal.GetDataLayer().Settings.DatePaymentsMayBegin.Date Then
+        If Not DateTime.Now.Date >= ExciseWebGlobal.GetDataLayer().Settings.DatePaymentsMayBegin.Date Then
             msg &= String.Format("The system is set for review and is not accepting payments at this until {0}", ExciseWebGlobal.GetDataLayer().Settings.DatePaymentsMayBegin.Date)
+            Session("SubmitInProgress") = Nothing
+            lblErrorText.Text = msg
+            pnlErrorText.Visible = True
+            lblErrorText.Visible = True
         End If
 
-        If DateTime.Now.Date > ExciseWebGlobal.GetDataLayer().Settings.DatePaymentsMayBegin.Date Then
+        If DateTime.Now.Date >= ExciseWebGlobal.GetDataLayer().Settings.DatePaymentsMayBegin.Date Then
 
             Try
                 Try
