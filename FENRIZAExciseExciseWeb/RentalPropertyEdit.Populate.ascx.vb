@@ -47,8 +47,8 @@ Partial Public Class RentalPropertyEdit
             ' On the 1001st row the notice is put at the front and the loop stops, so at most
             ' 1000 accounts are listed.
             If iCnt > 1000 Then
+                s.Insert(0, Environment.NewLine)
                 s.Insert(0, "Only first 1000 duplicate usages shown")
-                s.Append(Environment.NewLine)
                 Exit For
             End If
             ' The separator goes only between entries.
@@ -523,7 +523,7 @@ Partial Public Class RentalPropertyEdit
                 Dim sControl = "ctl00$ContentPlaceHolder1$RentalPropertyEdit1$ContactOwner$" & tblFieldDefault.FieldName
                 Dim control As Control = Page.FindControl(sControl)
                 If control Is Nothing Then
-                    sControl = "ctl00$ContentPlaceHolder1$RentalPropertyEdit1$$" & tblFieldDefault.FieldName
+                    sControl = "ctl00$ContentPlaceHolder1$RentalPropertyEdit1$" & tblFieldDefault.FieldName
                     control = Page.FindControl(sControl)
                 End If
                 If control IsNot Nothing Then

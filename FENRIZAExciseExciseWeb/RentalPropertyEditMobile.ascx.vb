@@ -338,8 +338,8 @@ Partial Class RentalPropertyEditMobile
             For Each rp As Remoting.cRentalProperty In list
                 recordCount += 1
                 If recordCount > 1000 Then
+                    sb.Insert(0, Environment.NewLine)
                     sb.Insert(0, "Only first 1000 duplicate usages shown")
-                    sb.Append(Environment.NewLine)
                     Exit For
                 End If
 
