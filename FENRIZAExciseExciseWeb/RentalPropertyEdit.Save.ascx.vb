@@ -130,7 +130,7 @@ Partial Public Class RentalPropertyEdit
                         If Me.ddlPhysicalBusinessLocator.Visible AndAlso Me.ddlPhysicalBusinessLocator.Enabled Then
                             If Me.ddlPhysicalBusinessLocator.SelectedItem.Text = "" Or Me.ddlPhysicalBusinessLocator.SelectedItem.Text.ToLower.Contains("select") Then
                                 Dim sFldName As String = "Physical Business Location Is required."
-                                If DataLayerHelper.FindFieldDefaultByMessageConfig(sFldName, "ddlTaxAuthorityType", True, True) Then
+                                If DataLayerHelper.FindFieldDefaultByMessageConfig(sFldName, "ddlPhysicalBusinessLocator", True, True) Then
                                     ' A blank line separates this message from any earlier ones.
                                     If sbErrors.Length > 0 Then
                                         sbErrors.AppendLine(String.Empty)
