@@ -322,7 +322,7 @@ Partial Public Class RentalPropertyEdit
         lblPropertyCreateDate.Text = RentalPropertyPopulate.CreateDate.ToShortDateString
 
         If (IsEmployee()) Then
-            htrCorrespondence.Visible = True
+            htrCorrespondence.Visible = dl.Settings.EnableCorrespondence
             '******* Business Notes ****************************************************************
             SimpleNoteEditor1.NoteLinkID = RentalPropertyPopulate.ID
             SimpleNoteEditor1.Visible = True

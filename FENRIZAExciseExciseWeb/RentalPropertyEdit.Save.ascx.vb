@@ -156,7 +156,9 @@ Partial Public Class RentalPropertyEdit
             hdnIsNumberUnitsChange.Value = "yes"
         End If
         rp.ParcelID = txtParcelID.Text.Trim()
-        rp.TID = txtTID.Text.Trim()
+        If txtTID.Enabled Then
+            rp.TID = txtTID.Text.Trim()
+        End If
 
         'set the status with the control value
         If Me.ddlStatus.Enabled AndAlso Me.ddlStatus.Visible AndAlso Me.IsEmployee Then
@@ -170,7 +172,9 @@ Partial Public Class RentalPropertyEdit
         rp.TaxAuthorityCode = ddlTaxAuthorityType.SelectedValue
         rp.PhysicalBusinessLocatorCode = ddlPhysicalBusinessLocator.SelectedValue
         rp.ZoneCode = ddlZone.SelectedValue
-        rp.SalesTaxNumber = Me.txtSalesTaxNumber.Text
+        If txtSalesTaxNumber.Enabled Then
+            rp.SalesTaxNumber = Me.txtSalesTaxNumber.Text
+        End If
         rp.BusinessCode = txtBusinessCode.Text
         rp.PropertyReference = txtPropertyReference.Text
         rp.OwnerBusinessType = dllOwnerBusinessType.SelectedValue

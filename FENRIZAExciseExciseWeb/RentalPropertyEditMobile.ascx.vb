@@ -464,7 +464,7 @@ Partial Class RentalPropertyEditMobile
             Me.lblPropertyCreateDate.Text = rp.CreateDate.ToShortDateString()
 
             If IsEmployee() Then
-                htrCorrespondence.Visible = True
+                htrCorrespondence.Visible = dl.Settings.EnableCorrespondence
                 SimpleNoteEditor1.NoteLinkID = rp.ID
                 SimpleNoteEditor1.Visible = True
                 SimpleNoteEditor1.InitNote()
@@ -519,7 +519,9 @@ Partial Class RentalPropertyEditMobile
         rp.CorrespondenceFlag = Me.CorrespondenceSettings
         rp.NumberUnits = CIntFromObj(txtNumberUnits.Text)
         rp.ParcelID = txtParcelID.Text.Trim()
-        rp.TID = txtTID.Text.Trim()
+        If txtTID.Enabled Then
+            rp.TID = txtTID.Text.Trim()
+        End If
 
         If (ddlStatus.Enabled AndAlso ddlStatus.Visible AndAlso IsEmployee()) Then
             rp.Status = ddlStatus.SelectedValue
@@ -530,7 +532,9 @@ Partial Class RentalPropertyEditMobile
             rp.RentalPropertyDistrict = ddlDistrict.SelectedValue
         End If
 
-        rp.SalesTaxNumber = txtSalesTaxNumber.Text
+        If txtSalesTaxNumber.Enabled Then
+            rp.SalesTaxNumber = txtSalesTaxNumber.Text
+        End If
         rp.BusinessCode = txtBusinessCode.Text
         rp.PropertyReference = txtPropertyReference.Text
         rp.OwnerBusinessType = dllOwnerBusinessType.SelectedValue
