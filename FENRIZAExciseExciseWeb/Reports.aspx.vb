@@ -63,7 +63,7 @@ Public Class Reports
             End If
             ' Records the query this request's parameter fields belong to, for the check on
             ' the next postback.
-            hfQueryID.Value = SearchParameters1.QueryID
+            hfQueryID.Value = ddlQuery.SelectedValue
 
 
             Session("LinkBack") = Request.Url.AbsolutePath
@@ -164,8 +164,10 @@ Public Class Reports
         lblQuery.Visible = ddlQuery.Visible
         QueryRow.Visible = lblQuery.Visible
 
-        If dv.Table.Rows.Count = 0 Then
+        If dv.Count = 0 Then
             lblQuery.Text = "No Reports found in database!"
+            lblQuery.Visible = True
+            QueryRow.Visible = True
         End If
 
     End Sub
