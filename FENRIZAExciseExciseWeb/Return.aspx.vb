@@ -897,9 +897,10 @@ Public Class _Return
                 PaymentID = _ActiveReturn.Payments.Items(0).PaymentID
                 'save code
                 Response.Redirect("Receipt.aspx?id=" & PaymentID.ToString, False)
+            Else
+                'redirect to admin payment screen
+                Response.Redirect("AdminPayment.aspx?userid=" & _ActiveReturn.UserID, False)
             End If
-            'redirect to admin payment screen
-            Response.Redirect("AdminPayment.aspx?userid=" & _ActiveReturn.UserID, False)
         End If
     End Sub
 
