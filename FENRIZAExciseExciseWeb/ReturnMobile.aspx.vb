@@ -129,9 +129,9 @@ Partial Class _ReturnMobile
 
         End If
 
-        ' PreRender runs after LoadComplete, so this line overrides both the visibility set there
-        ' and the employee branch above. Only the taxpayer lock below can still change it.
-        btnAddCoupon.Visible = Settings.ShowAdminReturnSaveButton
+        ' PreRender runs after LoadComplete. When the setting is off, only amended returns keep
+        ' the save button shown by the rules above. The taxpayer lock below can still hide it.
+        btnAddCoupon.Visible = btnAddCoupon.Visible AndAlso (Settings.ShowAdminReturnSaveButton OrElse (_ActiveReturn IsNot Nothing AndAlso _ActiveReturn.AmendMode))
 
         If Not IsEmployee() Then
             If Not _ActiveReturn Is Nothing AndAlso _ActiveReturn.ReturnLockedFromTaxPayer Then
@@ -406,17 +406,17 @@ Partial Class _ReturnMobile
                             Exit Sub
                         Else
                             ' Not(IsEmployee() ...) is true for every non-employee, so only
-                            ' employees pass these three checks. AU also needs CreateAUReturn, and
+                            ' employees pass these three checks. AU also needs CreateAUReturns, and
                             ' R, R2 and M also need CreateReturns.
-                            If Not (IsEmployee() AndAlso (_ReturnEntry1.ReturnType <> "AU" OrElse ExciseWebGlobal.CurrentUser.Rights.CanAccess("CreateAUReturn"))) OrElse (ReturnEntry1.ReturnType = "R" AndAlso Not ExciseWebGlobal.CurrentUser.Rights.CanAccess("CreateReturns")) Then
+                            If Not (IsEmployee() AndAlso (_ReturnEntry1.ReturnType <> "AU" OrElse ExciseWebGlobal.CurrentUser.Rights.CanAccess("CreateAUReturns"))) OrElse (ReturnEntry1.ReturnType = "R" AndAlso Not ExciseWebGlobal.CurrentUser.Rights.CanAccess("CreateReturns")) Then
                                 Response.Redirect("ask.aspx?err=" & System.Web.HttpUtility.UrlEncode("You do not have rights to create " & _ReturnEntry1.ReturnType & "  Returns."))
                                 Exit Sub
                             End If
-                            If Not (IsEmployee() AndAlso (_ReturnEntry1.ReturnType <> "AU" OrElse ExciseWebGlobal.CurrentUser.Rights.CanAccess("CreateAUReturn"))) OrElse (ReturnEntry1.ReturnType = "R2" AndAlso Not ExciseWebGlobal.CurrentUser.Rights.CanAccess("CreateReturns")) Then
+                            If Not (IsEmployee() AndAlso (_ReturnEntry1.ReturnType <> "AU" OrElse ExciseWebGlobal.CurrentUser.Rights.CanAccess("CreateAUReturns"))) OrElse (ReturnEntry1.ReturnType = "R2" AndAlso Not ExciseWebGlobal.CurrentUser.Rights.CanAccess("CreateReturns")) Then
                                 Response.Redirect("ask.aspx?err=" & System.Web.HttpUtility.UrlEncode("You do not have rights to create " & _ReturnEntry1.ReturnType & "  Returns."))
                                 Exit Sub
                             End If
-                            If Not (IsEmployee() AndAlso (_ReturnEntry1.ReturnType <> "AU" OrElse ExciseWebGlobal.CurrentUser.Rights.CanAccess("CreateAUReturn"))) OrElse (ReturnEntry1.ReturnType = "M" AndAlso Not ExciseWebGlobal.CurrentUser.Rights.CanAccess("CreateReturns")) Then
+                            If Not (IsEmployee() AndAlso (_ReturnEntry1.ReturnType <> "AU" OrElse ExciseWebGlobal.CurrentUser.Rights.CanAccess("CreateAUReturns"))) OrElse (ReturnEntry1.ReturnType = "M" AndAlso Not ExciseWebGlobal.CurrentUser.Rights.CanAccess("CreateReturns")) Then
                                 Response.Redirect("ask.aspx?err=" & System.Web.HttpUtility.UrlEncode("You do not have rights to create " & _ReturnEntry1.ReturnType & "  Returns."))
                                 Exit Sub
                             End If
