@@ -126,9 +126,8 @@ Partial Public Class ReturnEntry
           ' Example: tax 300, penalty 30, interest 10, fee 4 of 25 and fee 5 of 0 gives 365.
           Me._Return.TotalDue = Me._Return.TotalTaxDue + Me._Return.Penalty + Me._Return.Interest + Me._Return.Fee4Amount + Me._Return.Fee5Amount
           Me._Return.Balance = Me._Return.TotalDue - Me._Return.TotalPaid
-          ' Because of ElseIf, a P return always becomes B on this save, even when still fully
-          ' paid; only a later save can return it to P.
-          If Me._Return.Status = "P" Then
+          ' A P return becomes B on this save only when it is no longer fully paid.
+          If Me._Return.Status = "P" AndAlso Me._Return.TotalDue <> Me._Return.TotalPaid Then
             Me._Return.Status = "B"
           ElseIf Me._Return.Status = "B" AndAlso Me._Return.TotalDue = Me._Return.TotalPaid Then
             Me._Return.Status = "P"
@@ -311,14 +310,15 @@ Partial Public Class ReturnEntry
   End Sub
 
   Protected Sub rdpPostMarkDate_SelectedDateChanged(sender As Object, e As Calendar.SelectedDateChangedEventArgs) Handles rdpPostMarkDate.SelectedDateChanged
+    If Me._Return Is Nothing Then Exit Sub
     ' This runs for any user: a future date on an AU return clears the override.
-    If Me._Return.ReturnType = "AU" AndAlso e.NewDate.Value.Date > Date.Now.Date Then
+    If Me._Return.ReturnType = "AU" AndAlso e.NewDate.HasValue AndAlso e.NewDate.Value.Date > Date.Now.Date Then
       Me._Return.AsOfDateOverride = Date.MinValue
       Me._Return.Save()
       Exit Sub
     End If
     If Me.IsEmployee Then
-      If e.NewDate.Value.Date <> e.OldDate.Value.Date Then
+      If e.NewDate.HasValue AndAlso e.NewDate.Value.Date <> e.OldDate.Value.Date Then
         ' Picking today clears the override so the return falls back to the current date.
         If e.NewDate.Value.Date = Now.Date Then
           Me._Return.AsOfDateOverride = Date.MinValue
