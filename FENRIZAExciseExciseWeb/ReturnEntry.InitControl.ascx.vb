@@ -133,7 +133,7 @@ Partial Class ReturnEntry
         txtPaymentModeIPTorTPI.Text = (Settings.PaymentApplyOrder).Substring(0, 3)
 
         'After Selecting Account and Visible Return Type Month and Year and switch to Amend Mode
-        If _Return.AmendMode Then
+        If Not _Return Is Nothing AndAlso _Return.AmendMode Then
             lblTaxRate.Text = _Return.PeriodRate.TaxRatePercentageCustom(_Return.AccountID, _Return.ReturnYear, _Return.ReturnMonth).ToString("0.##")
             lblAmendMode.Text = "Amending This Return"
             lblAmendMode.ToolTip = "Setting EnableAsOfChangesAmend will allow date changes."
@@ -233,7 +233,7 @@ Partial Class ReturnEntry
 
                 btnPostmarkReset.ToolTip = sbPostmarkTooltip.ToString()
             Else
-                rdpPostMarkDate.ForeColor = Color.Black
+                lblPostmarkDate.ForeColor = Color.Black
                 rdpPostMarkDate.Enabled = False
                 btnPostmarkReset.Visible = False
             End If
@@ -353,8 +353,8 @@ Partial Class ReturnEntry
             chkReturnLockedFromTaxpayer.Visible = False
             chkReturnLockedFromTaxpayer.Enabled = False
         End If
-        chkReturnLockedFromTaxpayer.Checked = _Return.ReturnLockedFromTaxPayer
-        chkReturnLockedFromTaxpayerEdit.Checked = _Return.ReturnLockedFromTaxEdit
+        If Not _Return Is Nothing Then chkReturnLockedFromTaxpayer.Checked = _Return.ReturnLockedFromTaxPayer
+        If Not _Return Is Nothing Then chkReturnLockedFromTaxpayerEdit.Checked = _Return.ReturnLockedFromTaxEdit
 
         If dataLayerInstance.Settings.BTOnlyNo_R_Returns Then
             ' This is hidden with CSS rather than Visible, so the checkbox still renders and posts
@@ -369,7 +369,7 @@ Partial Class ReturnEntry
 
         chkOtherPartyAlsoFilingGrossReceipts.Checked = False
         ' Any positive value counts as checked.
-        If _Return.OtherPartyAlsoFilingGrossReceipts > 0 Then
+        If Not _Return Is Nothing AndAlso _Return.OtherPartyAlsoFilingGrossReceipts > 0 Then
             chkOtherPartyAlsoFilingGrossReceipts.Checked = True
         End If
     End Sub

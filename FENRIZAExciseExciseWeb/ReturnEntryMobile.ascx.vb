@@ -666,7 +666,7 @@ Partial Class ReturnEntryMobile
                     lblPostmarkDate.Text = "Postmark Date (is not today's Date):"
                     rdpPostMarkDate.Enabled = True
                 Else
-                    rdpPostMarkDate.ForeColor = Color.Black
+                    lblPostmarkDate.ForeColor = Color.Black
                     rdpPostMarkDate.Enabled = False
                 End If
 
