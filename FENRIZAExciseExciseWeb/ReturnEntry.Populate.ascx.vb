@@ -505,7 +505,7 @@ Partial Public Class ReturnEntry
                 txtPlusPenaltyAudit.ValueDecimal = _Return.CouponPenalty
                 txtTotalAmountDueAudit.ValueDecimal = _Return.CouponTotalDue
             Else
-                txtPlusPenalty.ValueDecimal = _Return.CouponPenalty
+                txtPlusPenalty.ValueDecimal = _Return.Penalty
                 Dim CalcTotal As Decimal = _Return.CouponTotalTaxDue - _Return.CouponCollectionAllowance
                 'in that case the penalty should be calculated the normal way
                 If _Return.CalcEqualsActual = False Then
@@ -641,6 +641,8 @@ Partial Public Class ReturnEntry
             PropertyAccount.ReturnYear = defaultDate.Year
             PropertyAccount.ReturnMonth = defaultDate.Month
         End If
+
+        If _Return Is Nothing Then Return 0
 
         If _Return.PendingPaymentCount > 0 Then
             divHasScheduledPayments.Visible = True

@@ -1524,7 +1524,7 @@ Partial Class ReturnEntryMobile
             End If
 
             ' Audit penalty and total. If the penalty is not waived, or the status is "P", the
-            ' stored coupon values are shown. Otherwise the coupon penalty is put in the penalty
+            ' stored coupon values are shown. Otherwise the stored penalty is put in the penalty
             ' box and the audit penalty is recomputed, unless CalcEqualsActual is set. The formula
             ' is (coupon tax − coupon allowance) × the 213_21_b_a factor, rounded away from zero
             ' to cents, with MinimumPenalty as the floor. Example: (1,000 − 20) × 0.1 = 98.00.
@@ -1534,7 +1534,7 @@ Partial Class ReturnEntryMobile
                 txtTotalAmountDueAudit.ValueDecimal = _Return.CouponTotalDue
 
             Else
-                txtPlusPenalty.ValueDecimal = _Return.CouponPenalty
+                txtPlusPenalty.ValueDecimal = _Return.Penalty
                 Dim tempCalc As Decimal = _Return.CouponTotalTaxDue - _Return.CouponCollectionAllowance
 
                 If Not _Return.CalcEqualsActual Then
