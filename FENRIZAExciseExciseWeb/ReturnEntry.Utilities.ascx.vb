@@ -110,7 +110,7 @@ insert into #temp
                 Dim returnExt As Remoting.cReturnExt = DataLayerHelper.GetReturnExt(Me._Return.ReturnID)
                 returnExt.ReturnID = Me._Return.ReturnID
                 returnExt.BookingPlatformCode = ddlBookingPlatform.SelectedValue
-                If returnExt.BookingPlatformCode.NullSafeTrimToUpper = "OTH" Then
+                If returnExt.BookingPlatformCode.NullSafeTrimToUpper <> "OTH" Then
                     returnExt.BookingPlatformOtherInfo = String.Empty
                 Else
                     ' Text is cut to 1000 characters, and the prompt text is removed so it is
