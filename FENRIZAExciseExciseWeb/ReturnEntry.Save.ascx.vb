@@ -59,7 +59,7 @@ Partial Public Class ReturnEntry
             Dim vMessage = SubReturnControl1.VerifyReturnData
             If vMessage <> String.Empty Then
                 Session("chkWarningMessageText") = DataLayer.Settings.GrossGreaterThanExemptWarningMessage
-                litInfoMessage.Text = "Warnings:"
+                If litInfoMessage.Text = String.Empty Then litInfoMessage.Text = "Warnings:"
             End If
         End If
 
