@@ -806,6 +806,8 @@ Partial Public Class ReturnEntry
 
             Catch ex As Exception
                 ExciseWebGlobal.LogException(ex, "btnUploadSubAccountsUploadTempFile_Click() ", TraceEventType.Warning)
+                litInfoMessage.Text = "Error:  The sub-account file could not be read. Please check the file format and delimiter, then upload it again."
+                Return
             End Try
         End If
         ' The redirect turns the upload POST into a GET, so refreshing the page does not resubmit
