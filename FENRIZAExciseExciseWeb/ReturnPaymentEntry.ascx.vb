@@ -231,16 +231,17 @@ Public Class ReturnPaymentEntry
         ' valid JavaScript number literal.
         hlAutoFill.NavigateUrl = "javascript:fillAppliedWithBalance('" & Me.wceAmount.ClientID & "'," & Me._Return.BalanceAsOfDate.ToString & ");"
 
-        ' The loop leaves AsOfDate at the earliest date among this return's valid allocations
+        ' The loop leaves AsOfDate at the latest date among this return's valid allocations
         ' dated on or before today, or at today if there are none. For example, with today the
-        ' 10th and allocations on the 8th and the 5th, it ends at the 5th.
+        ' 10th and allocations on the 8th and the 5th, it ends at the 8th.
         Dim pa As cPaymentAllocations = Me._Return.Payments.PaymentAllocations
-        Dim AsOfDate As Date = FENRIZATime.Now.Date
+        Dim AsOfDate As Date = Date.MinValue
         For Each a As cPaymentAllocation In pa
-            If a.AsOfDate.Date <= AsOfDate AndAlso a.IsValid AndAlso a.ReturnID = Me._Return.ID Then
+            If a.AsOfDate.Date > AsOfDate AndAlso a.AsOfDate.Date <= FENRIZATime.Now.Date AndAlso a.IsValid AndAlso a.ReturnID = Me._Return.ID Then
                 AsOfDate = a.AsOfDate.Date
             End If
         Next
+        If AsOfDate = Date.MinValue Then AsOfDate = FENRIZATime.Now.Date
 
         ' Entry is locked first and then unlocked again for employees, so only non-employees stay
         ' locked.
