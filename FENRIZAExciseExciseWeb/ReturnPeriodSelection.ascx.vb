@@ -27,7 +27,8 @@ Partial Public Class ReturnPeriodSelection
                 PopulateDropDown()
             End If
 
-        Catch
+        Catch ex As Exception
+            ExciseWebGlobal.LogException(ex, "Error Loading return types", TraceEventType.Error)
         End Try
 
 
