@@ -211,7 +211,10 @@ Partial Public Class ReturnPicker
         Get
 
             ' A new DateTimeFormatInfo is invariant, so month names are in English. When no
-            ' date is selected, ReturnMonth is 0 and GetMonthName throws.
+            ' date is selected, ReturnMonth is 0 and an empty string is returned.
+            If ReturnMonth = 0 Then
+                Return ""
+            End If
             Dim dtfi As Globalization.DateTimeFormatInfo = New Globalization.DateTimeFormatInfo()
             Return dtfi.GetMonthName(ReturnMonth) & " " & ReturnYear.ToString
         End Get

@@ -162,11 +162,11 @@ Public Class ReturnPickerMobile
     End Sub
 
     ''' <summary>
-    ''' GetMonthName accepts only 1 to 13, so this needs a selected date; month 3 gives "March"
-    ''' followed by the year.
+    ''' Month 3 gives "March" followed by the year; with no selected date (month 0) it is empty.
     ''' </summary>
     Public ReadOnly Property MonthYearString As String
         Get
+            If Me.ReturnMonth = 0 Then Return ""
             Dim _s As String
             Dim dtfi As New DateTimeFormatInfo
             _s = dtfi.GetMonthName(Me.ReturnMonth) & " " & Me.ReturnYear.ToString
