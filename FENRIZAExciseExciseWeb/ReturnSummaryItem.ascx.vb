@@ -72,7 +72,7 @@ Public Class ReturnSummaryItem
 
         ' Past due here is judged against AsOfDate, while the due-date label further down uses
         ' today's date. The else branch clears the tooltip so the breakdown starts fresh.
-        If _Return.DueDate.Date < _Return.AsOfDate AndAlso _Return.IsActive Then
+        If _Return.DueDate.Date < _Return.AsOfDate.Date AndAlso _Return.IsActive Then
             lblBalance.Font.Bold = True
             lblBalance.ToolTip = "This Return is Past Due!" & vbCrLf
             lblBalance.ForeColor = Drawing.Color.DarkRed
@@ -93,7 +93,7 @@ Public Class ReturnSummaryItem
         hlReturnPeriod.Text = _Return.PeriodInEnglish(False)
 
         ' Quarterly accounts replace the period text with the quarter wording.
-        If Act.PaymentFrequency.ToLower.Trim = "q" Then
+        If Not Act Is Nothing AndAlso Act.PaymentFrequency.ToLower.Trim = "q" Then
             hlReturnPeriod.Text = _Return.QuartyInEnglish(_Return.ReturnYear, _Return.ReturnMonth, _Return.ReturnType)
             hlReturnPeriod.ToolTip &= " Quarterly Return"
         End If

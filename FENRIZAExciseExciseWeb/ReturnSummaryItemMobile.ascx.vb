@@ -79,7 +79,7 @@ Partial Public Class ReturnSummaryItemMobile
         End If
         ' Past due here is measured against AsOfDate; the due date column below measures it
         ' against today.
-        If _Return.DueDate.Date < _Return.AsOfDate AndAlso _Return.IsActive Then
+        If _Return.DueDate.Date < _Return.AsOfDate.Date AndAlso _Return.IsActive Then
             lblBalance.Font.Bold = True
             ' The tooltip is assigned rather than appended, so the breakdown that follows starts
             ' fresh.
