@@ -33,7 +33,7 @@ Public Class ReturnSummaryItem
             _Return.RecalcBalance(False, False, False)
         End If
         lblTotalDue.Text = _Return.TotalDue.ToString("$0.00")
-        lblTotalDue.ToolTip &= "Tax Due: " & _Return.TaxAfterCollectionAllowance.ToString("$0.00") & vbCrLf & "Penalty Due: " & _Return.Penalty.ToString("$0.00") & vbCrLf & "Interest Due: " & _Return.Interest.ToString("$0.00")
+        lblTotalDue.ToolTip = "Tax Due: " & _Return.TaxAfterCollectionAllowance.ToString("$0.00") & vbCrLf & "Penalty Due: " & _Return.Penalty.ToString("$0.00") & vbCrLf & "Interest Due: " & _Return.Interest.ToString("$0.00")
 
         If _Return.HasFee1 Then
             lblTotalDue.ToolTip &= vbCrLf & _Return.Fee1Description & " Due: " & _Return.Fee1Amount.ToString("$0.00")
@@ -50,7 +50,7 @@ Public Class ReturnSummaryItem
         Else
             lblTotalPaid.Text = _Return.TotalPaid.ToString("$0.00")
         End If
-        lblTotalPaid.ToolTip &= "Tax Paid: " & _Return.PrincipalPaid.ToString("$0.00") & vbCrLf & "Penalty Paid: " & _Return.PenaltyPaid.ToString("$0.00") & vbCrLf & "Interest Paid: " & _Return.InterestPaid.ToString("$0.00")
+        lblTotalPaid.ToolTip = "Tax Paid: " & _Return.PrincipalPaid.ToString("$0.00") & vbCrLf & "Penalty Paid: " & _Return.PenaltyPaid.ToString("$0.00") & vbCrLf & "Interest Paid: " & _Return.InterestPaid.ToString("$0.00")
 
         If _Return.HasFee1() Then
             lblTotalPaid.ToolTip &= vbCrLf & _Return.Fee1Description & " Paid: " & _Return.Fee1Paid.ToString("$0.00")

@@ -41,8 +41,8 @@ Partial Public Class ReturnSummaryItemMobile
 
         'Do the total due column
         lblTotalDue.Text = _Return.TotalDue.ToString("$0.00")
-        ' The breakdown is appended to any tooltip already set in the markup.
-        lblTotalDue.ToolTip &= "Tax Due: " & _Return.TaxAfterCollectionAllowance.ToString("$0.00") & vbCrLf &
+        ' The breakdown is assigned, so it replaces any tooltip kept from an earlier load.
+        lblTotalDue.ToolTip = "Tax Due: " & _Return.TaxAfterCollectionAllowance.ToString("$0.00") & vbCrLf &
                              "Penalty Due: " & _Return.Penalty.ToString("$0.00") & vbCrLf &
                              "Interest Due: " & _Return.Interest.ToString("$0.00")
         If _Return.HasFee1 Then
@@ -60,7 +60,7 @@ Partial Public Class ReturnSummaryItemMobile
             lblTotalPaid.Text = _Return.TotalPaid.ToString("$0.00")
         End If
 
-        lblTotalPaid.ToolTip &= "Tax Paid: " & _Return.PrincipalPaid.ToString("$0.00") & vbCrLf &
+        lblTotalPaid.ToolTip = "Tax Paid: " & _Return.PrincipalPaid.ToString("$0.00") & vbCrLf &
                                 "Penalty Paid: " & _Return.PenaltyPaid.ToString("$0.00") & vbCrLf &
                                 "Interest Paid: " & _Return.InterestPaid.ToString("$0.00")
         If _Return.HasFee1 Then
