@@ -47,7 +47,7 @@ Public Class ReturnVALBEVOEdit
             lblAccountName.Text = acc.Name
             ' Only the first row returned is examined, because Exit For stops after it. Its status
             ' and TotalApplied alone decide whether the delete button is enabled.
-            Dim allocations As cPaymentAllocations = DataLayerHelper.GetPaymentAllocationsBySQL(String.Format("select top(1) * from tblpaymentallocation (nolock) where returnid={0}", iReturnId))
+            Dim allocations As cPaymentAllocations = DataLayerHelper.GetPaymentAllocationsBySQL(String.Format("select top(1) * from tblpaymentallocation (nolock) where returnid={0} order by paymentallocationid", iReturnId))
             For Each allocation As cPaymentAllocation In allocations
                 If allocation.Status.ToLower.Trim = "ok" Then
                     decPaymentApplied = allocation.TotalApplied
@@ -240,6 +240,7 @@ Public Class ReturnVALBEVOEdit
         idPAFee2Description.Text = pa.Fee2Description
         idPAFee2Owed.Text = pa.Fee2Owed.ToString()
         idPAFee2Balance.Text = pa.Fee2Balance.ToString()
+        idPaPriorCredit.Text = pa.PriorCredit.ToString()
     End Sub
 
     ''' <summary>
@@ -397,8 +398,8 @@ Public Class ReturnVALBEVOEdit
         Dim newId As Integer = newPA.PaymentAllocationID
 
         'now clone the new paymentaloction to our desired allocation, then reset the paymentallocationId so that when saved it saves into the new allocation.
-        pa.CopyTo(pa)
-        pa.PaymentAllocationID = newId
+        pa.CopyTo(newPA)
+        newPA.PaymentAllocationID = newId
         newPA.Save()
 
     End Sub

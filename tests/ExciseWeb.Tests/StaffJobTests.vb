@@ -107,6 +107,38 @@ Public Class StaffJobTests
         Assert.Equal(pbExpected, bResult)
     End Sub
 
+    ' The Duplicate Allocation button of ReturnVALBEVOEdit.aspx, for the allocation picked in its list: the new
+    ' allocation carries the picked one's return, payment and amounts.
+    <Fact>
+    Public Sub DuplicateAllocation_NewAllocationGetsThePickedValues()
+        Dim sTag = Guid.NewGuid.ToString("N").Substring(0, 10)
+        Dim iSource As Integer
+        OnSite(
+            Sub(dl)
+                ExciseWebGlobal.CurrentUser().UserType = "Employee"
+                iSource = Insert("INSERT INTO tblPaymentAllocation (ReturnID, PaymentID, TotalApplied, PaymentApplied, PriorCredit, Status, Comment) VALUES (-7, -8, 25, 25, 3, 'OK', @p0)", sTag)
+                Dim page As New ReturnVALBEVOEdit()
+                Dim list As New Web.UI.WebControls.DropDownList()
+                list.Items.Add(iSource.ToString())
+                Dim flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+                GetType(ReturnVALBEVOEdit).GetProperty("idPASelectPaymentAllocationId", flags).SetValue(page, list)
+                GetType(ReturnVALBEVOEdit).GetMethod("idDuplicateAllocation_Click", flags).Invoke(page, {Nothing, EventArgs.Empty})
+            End Sub)
+        Using cn As New SqlConnection(DatabaseFixture.ConnectionString)
+            cn.Open()
+            Using cmd As New SqlCommand("SELECT ReturnID, PaymentID, TotalApplied, PriorCredit FROM tblPaymentAllocation WHERE Comment = @p0 AND PaymentAllocationID <> @p1", cn)
+                cmd.Parameters.AddWithValue("@p0", sTag)
+                cmd.Parameters.AddWithValue("@p1", iSource)
+                Using rd = cmd.ExecuteReader()
+                    Assert.True(rd.Read())
+                    Assert.Equal({-7D, -8D, 25D, 3D}, {CDec(rd(0)), CDec(rd(1)), CDec(rd(2)), CDec(rd(3))})
+                End Using
+                cmd.CommandText = "DELETE FROM tblPaymentAllocation WHERE Comment = @p0"
+                cmd.ExecuteNonQuery()
+            End Using
+        End Using
+    End Sub
+
 End Class
 
 ' A request to a page of the site's folder, with a session, as the host would give it (Server.MapPath, Redirect).
