@@ -102,7 +102,7 @@ Partial Public Class MultiNote
                     userNote.Load(noteID)
 
                     ' Delete the item
-                    If userNote.ID > 0 Then
+                    If userNote.ID > 0 AndAlso ExciseWebGlobal.CurrentUser.Rights.CanAccess("NotesDelete") AndAlso ExciseWebGlobal.CurrentUser.Rights.CanAccess("NotesEdit") Then
                         userNote.Delete(True)
                     End If
 

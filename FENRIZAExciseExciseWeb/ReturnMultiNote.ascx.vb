@@ -91,7 +91,7 @@ Public Class ReturnMultiNote
 
                 lcNote.Load(Conversion.CIntFromObj(e.Item.OwnerTableView.DataKeyValues(e.Item.ItemIndex).Item("NoteID")))
 
-                If lcNote.ID > 0 Then
+                If lcNote.ID > 0 AndAlso CurrentUser.Rights.CanAccess("NotesDelete") AndAlso CurrentUser.Rights.CanAccess("NotesEdit") AndAlso Not Me.InSupportMode Then
                     lcNote.Delete(True)
                 End If
                 e.Item.Edit = False
