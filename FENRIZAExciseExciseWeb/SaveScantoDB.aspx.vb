@@ -91,13 +91,13 @@ Public Class SaveScantoDB : Inherits ExcisePage
 
                         MoreLogging.LocalLog("BEGIN - " & _ScanType, Nothing, TraceEventType.Information)
 
-                        Dim images(Request.Files.Count)() As Byte
+                        Dim images(Request.Files.Count - 1)() As Byte
                         MoreLogging.LocalLog(String.Format("pages = [{0}] ", Request.Files.Count), Nothing, TraceEventType.Information)
                         For nI As Integer = 0 To Request.Files.Count - 1
                             MoreLogging.LocalLog("Before  Request.Files(nI) ", Nothing, TraceEventType.Information)
                             Dim tfile As HttpPostedFile = Request.Files(nI)
                             MoreLogging.LocalLog("After  Request.Files(nI) ", Nothing, TraceEventType.Information)
-                            Dim tData(tfile.ContentLength) As Byte
+                            Dim tData(tfile.ContentLength - 1) As Byte
 
                             images(nI) = tData
                             MoreLogging.LocalLog(String.Format("tfile.ContentLength = [{0}] ", tfile.ContentLength), Nothing, TraceEventType.Information)
@@ -118,11 +118,11 @@ Public Class SaveScantoDB : Inherits ExcisePage
                         End If
 
                     Case "payment", "tblpayment"
-                        Dim images(Request.Files.Count)() As Byte
+                        Dim images(Request.Files.Count - 1)() As Byte
 
                         For nI As Integer = 0 To Request.Files.Count - 1
                             Dim tfile As HttpPostedFile = Request.Files(nI)
-                            Dim tData(tfile.ContentLength) As Byte
+                            Dim tData(tfile.ContentLength - 1) As Byte
 
                             images(nI) = tData
                             tfile.InputStream.Read(images(nI), 0, tfile.ContentLength)
@@ -146,13 +146,13 @@ Public Class SaveScantoDB : Inherits ExcisePage
                     Case "account", "tblaccount"
                         MoreLogging.LocalLog("BEGIN - " & _ScanType, Nothing, TraceEventType.Information)
 
-                        Dim images(Request.Files.Count)() As Byte
+                        Dim images(Request.Files.Count - 1)() As Byte
                         MoreLogging.LocalLog(String.Format("pages = [{0}] ", Request.Files.Count), Nothing, TraceEventType.Information)
                         For nI As Integer = 0 To Request.Files.Count - 1
                             MoreLogging.LocalLog("Before  Request.Files(nI) ", Nothing, TraceEventType.Information)
                             Dim tfile As HttpPostedFile = Request.Files(nI)
                             MoreLogging.LocalLog("After  Request.Files(nI) ", Nothing, TraceEventType.Information)
-                            Dim tData(tfile.ContentLength) As Byte
+                            Dim tData(tfile.ContentLength - 1) As Byte
                             MoreLogging.LocalLog(String.Format("tfile.ContentLength = [{0}] ", tfile.ContentLength), Nothing, TraceEventType.Information)
 
                             images(nI) = tData
@@ -175,11 +175,11 @@ Public Class SaveScantoDB : Inherits ExcisePage
                     Case "user", "tbluser"
                         _SaveID = CInt(Request.QueryString(2))
 
-                        Dim images(Request.Files.Count)() As Byte
+                        Dim images(Request.Files.Count - 1)() As Byte
 
                         For nI As Integer = 0 To Request.Files.Count - 1
                             Dim tfile As HttpPostedFile = Request.Files(nI)
-                            Dim tData(tfile.ContentLength) As Byte
+                            Dim tData(tfile.ContentLength - 1) As Byte
 
                             images(nI) = tData
                             tfile.InputStream.Read(images(nI), 0, tfile.ContentLength)
