@@ -250,7 +250,7 @@ Partial Public Class SearchAccounts
                 sTemp = "" 'default value
             End If
 
-            If ddlCommunity.SelectedValue <> sTemp Then
+            If ddlManagingType.SelectedValue <> sTemp Then
                 WebUtils.SetDDLValue(ddlManagingType, sTemp)
             End If
         Catch
@@ -263,7 +263,7 @@ Partial Public Class SearchAccounts
                 dataStr = "" 'default value
             End If
 
-            If ddlCommunity.SelectedValue <> dataStr Then
+            If ddlNoteCategory.SelectedValue <> dataStr Then
                 WebUtils.SetDDLValue(ddlNoteCategory, dataStr)
             End If
         Catch
@@ -623,9 +623,9 @@ Partial Public Class SearchAccounts
             sbSQL.Append(whereString)
             sbSQL.Append(") AS DT")
             sbSQL.Append(" WHERE RowNumber BETWEEN ")
-            sbSQL.Append(CStr(intPageIndex * iPageSize))
+            sbSQL.Append(CStr((intPageIndex * iPageSize) + 1))
             sbSQL.Append(" AND ")
-            sbSQL.Append(CStr((intPageIndex * iPageSize) + (iPageSize - 1)))
+            sbSQL.Append(CStr((intPageIndex * iPageSize) + iPageSize))
         Else
             sbSQL.Append("SELECT ")
             sbSQL.Append(sFields)
@@ -641,9 +641,9 @@ Partial Public Class SearchAccounts
         cmd.CommandText = sCommand
 
         Try
-            Dim timeout As Integer = 300000
+            Dim timeout As Integer = 300
             If cmd.CommandTimeout < timeout Then
-                cmd.CommandTimeout += timeout
+                cmd.CommandTimeout = timeout
             End If
 
             dgdDataSet = db.ExecuteDataSet(cmd)
@@ -727,11 +727,26 @@ Partial Public Class SearchAccounts
         Return "AND"
     End Function
 
+    Private Function LastTopLevelIndexOf(ByVal sText As String, ByVal sKeyword As String) As Integer
+        Dim iDepth As Integer = 0
+        Dim iFound As Integer = -1
+        For i As Integer = 0 To sText.Length - 1
+            If sText(i) = "("c Then
+                iDepth += 1
+            ElseIf sText(i) = ")"c Then
+                iDepth -= 1
+            ElseIf iDepth = 0 AndAlso String.CompareOrdinal(sText, i, sKeyword, 0, sKeyword.Length) = 0 Then
+                iFound = i
+            End If
+        Next
+        Return iFound
+    End Function
+
     Public Function GetParsedSortExpression() As String
         Dim sParsedSortExpression As String = ""
         sParsedSortExpression = GridViewSortExpression
         sParsedSortExpression = sParsedSortExpression.Replace("UserName", "(SELECT UserName FROM tblUser WHERE UserID=tblAccount.UserID)")
-        sParsedSortExpression = sParsedSortExpression.Replace("AlertCount", "(SELECT COUNT(*) FROM tblNote WHERE noteLinkTable = 'tblAccount' AND NoteLinkField = 'tblAccount.AccountID' AND FlagParent <> 0 AND NoteLinkID = tblAccount.AccountID)")
+        sParsedSortExpression = sParsedSortExpression.Replace("AlertCount", "(SELECT COUNT(*) FROM tblNote WHERE noteLinkTable = 'tblAccount' AND NoteLinkField = 'AccountID' AND FlagParent <> 0 AND NoteLinkID = tblAccount.AccountID)")
 
         Return sParsedSortExpression
     End Function
@@ -792,14 +807,14 @@ Partial Public Class SearchAccounts
         End If
 
         Dim sQuery As String = oQuery.QueryText.Trim.ToLower()
-        If sQuery.Contains("where") Then
-            sQuery = sQuery.Substring(0, sQuery.LastIndexOf("where"))
+        If sQuery.Contains("where") AndAlso LastTopLevelIndexOf(sQuery, "where") >= 0 Then
+            sQuery = sQuery.Substring(0, LastTopLevelIndexOf(sQuery, "where"))
         End If
-        If sQuery.Contains("order by") Then
-            sQuery = sQuery.Substring(0, sQuery.LastIndexOf("order by"))
+        If LastTopLevelIndexOf(sQuery, "order by") >= 0 Then
+            sQuery = sQuery.Substring(0, LastTopLevelIndexOf(sQuery, "order by"))
         End If
-        If sQuery.Contains("group by") Then
-            sQuery = sQuery.Substring(0, sQuery.LastIndexOf("group by"))
+        If LastTopLevelIndexOf(sQuery, "group by") >= 0 Then
+            sQuery = sQuery.Substring(0, LastTopLevelIndexOf(sQuery, "group by"))
         End If
 
         If sQuery = String.Empty Then
@@ -855,19 +870,20 @@ Partial Public Class SearchAccounts
 
         sQuery &= " order by tblAccount.AccountID, tblAccount.Name, tblAccount.Status "
 
-        Dim sqlConnection As New SqlConnection(ExciseWebGlobal.GetDataLayer.GetConnection())
-        sqlConnection.Open()
-        Dim sqlCommand As New SqlCommand(sQuery, sqlConnection)
-        sqlCommand.Parameters.AddWithValue("@ExportStatus", ddlStatusSelectedValue)
-        sqlCommand.Parameters.AddWithValue("@ExportAccountName", txtAccountNameText)
-        sqlCommand.Parameters.AddWithValue("@ExportUserName", txtUserNameText)
-        sqlCommand.Parameters.AddWithValue("@ExportDescription", txtDescriptionText)
-        sqlCommand.Parameters.AddWithValue("@ExportPhone", txtPhoneNumberText)
         Dim dt As New DataTable
-        Using da As New SqlDataAdapter(sqlCommand)
-            da.Fill(dt)
+        Using sqlConnection As New SqlConnection(ExciseWebGlobal.GetDataLayer.GetConnection())
+            sqlConnection.Open()
+            Dim sqlCommand As New SqlCommand(sQuery, sqlConnection)
+            sqlCommand.Parameters.AddWithValue("@ExportStatus", ddlStatusSelectedValue)
+            sqlCommand.Parameters.AddWithValue("@ExportAccountName", txtAccountNameText)
+            sqlCommand.Parameters.AddWithValue("@ExportUserName", txtUserNameText)
+            sqlCommand.Parameters.AddWithValue("@ExportDescription", txtDescriptionText)
+            sqlCommand.Parameters.AddWithValue("@ExportPhone", txtPhoneNumberText)
+            Using da As New SqlDataAdapter(sqlCommand)
+                da.Fill(dt)
+            End Using
+            sqlConnection.Close()
         End Using
-        sqlConnection.Close()
 
         Response.Clear()
         Response.AddHeader("content-disposition", "attachment; filename=AccountExport_BasedOntblQuery_AccountExport.xls")
