@@ -294,7 +294,7 @@ Public Class SearchProperties
         ' Only properties whose account belongs to a row in tblUser are returned. The account
         ' status condition goes inside the tblAccount subquery through the __ACCOUNT_STATUS__
         ' token, which becomes an empty string when "All" is chosen.
-        Dim sPartialWhere As String = "WHERE AccountID IN (SELECT AccountID FROM tblAccount WHERE UserID IN (SELECT UserID FROM tblUser) __ACCOUNT_STATUS__ ) AND "
+        Dim sPartialWhere As String = "WHERE AccountID IN (SELECT AccountID FROM tblAccount WHERE UserID IN (SELECT UserID FROM tblUser) __ACCOUNT_STATUS__ ) AND ( "
         Dim sAccountStatus As String = String.Empty
 
         If ddlStatusAccount.SelectedIndex > 0 And (ddlStatusAccount.SelectedValue.Length > 0) Then
@@ -425,10 +425,15 @@ Public Class SearchProperties
         End If
 
         ' Every criterion is appended with a trailing connector and a space, and the base clause
-        ' itself ends with "AND ". The final connector is cut here. With no criteria, only the
-        ' account clause remains.
+        ' itself ends with "AND ( ". The final connector is cut here and the group is closed. With
+        ' no criteria, only the account clause remains.
         If sPartialWhere.EndsWith("OR ") Then sPartialWhere = Left(sPartialWhere, sPartialWhere.Length - 3)
-        If sPartialWhere.EndsWith("AND ") Then sPartialWhere = Left(sPartialWhere, sPartialWhere.Length - 4)
+        If sPartialWhere.EndsWith("AND ( ") Then
+            sPartialWhere = Left(sPartialWhere, sPartialWhere.Length - 6)
+        Else
+            If sPartialWhere.EndsWith("AND ") Then sPartialWhere = Left(sPartialWhere, sPartialWhere.Length - 4)
+            sPartialWhere &= ") "
+        End If
         If sPartialWhere.EndsWith("WHERE ") Then sPartialWhere = Left(sPartialWhere, sPartialWhere.Length - 6)
 
         Dim sql As New StringBuilder
@@ -621,8 +626,8 @@ Public Class SearchProperties
                                                         StringUtils.GetString(oRowView("RentalPropertyState"), "") & " " &
                                                         StringUtils.GetString(oRowView("RentalPropertyZip"), "") & sUnitNumber
 
-        e.Row.Cells(_colIndexPropertyAddress).Text = StringUtils.GetString(oRowView("RentalPropertyAddress1"), "") & " " &
-                                                        StringUtils.GetString(oRowView("RentalPropertyAddress2"), "") & sUnitNumber
+        e.Row.Cells(_colIndexPropertyAddress).Text = HttpUtility.HtmlEncode(StringUtils.GetString(oRowView("RentalPropertyAddress1"), "") & " " &
+                                                        StringUtils.GetString(oRowView("RentalPropertyAddress2"), "") & sUnitNumber)
 
         If Not ExciseWebGlobal.CurrentUser.Rights.CanAccess("EditAccountDetail") Then
             'if can not edit home property info, change Edit to Detail.
