@@ -64,7 +64,7 @@ Public Class SelectOption
     End Property
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
-        If DirectCast(Session("SelectOptionDT"), DataTable).Rows.Count > 0 Then
+        If Session("SelectOptionDT") IsNot Nothing AndAlso DirectCast(Session("SelectOptionDT"), DataTable).Rows.Count > 0 Then
             Options = Session("SelectOptionDT")
         End If
 
@@ -103,7 +103,7 @@ Public Class SelectOption
         End If
         'Attempt to handle summary data
         Dim javascript As String = ""
-        If Options.Columns.Contains("javascriptcode") Then
+        If Options IsNot Nothing AndAlso Options.Columns.Contains("javascriptcode") Then
             For Each s As DataRow In Options.Rows
                 If String.Compare(s("code").ToString(), ddlOptions.SelectedValue.ToString(), True) = 0 Then
                     javascript = s("javascriptcode").ToString()
