@@ -175,13 +175,14 @@ Public Class ShowCorrespondence
                         'do email
                         Try
                             Dim emssg As String = String.Empty
-                            thisCor.SendCorrespondanceInDb(thisCor.SendEmails, _
+                            If Not thisCor.SendCorrespondanceInDb(thisCor.SendEmails, _
                                                     ExciseWebGlobal.SmtpServerAddress, _
                                                     ExciseWebGlobal.SmtpServerPort, _
                                                     ExciseWebGlobal.SmtpServerUser, _
-                                                        ExciseWebGlobal.SmtpServerPassword, emssg, False, String.Empty, subj, greeting)
+                                                        ExciseWebGlobal.SmtpServerPassword, emssg, False, String.Empty, subj, greeting) Then bAddAllAttachmentsToEmail = False
                         Catch ex As Exception
-
+                            ExciseWebGlobal.LogMessage("ShowCorrespondencePDF() email - ", ex, TraceEventType.Error, False)
+                            bAddAllAttachmentsToEmail = False
                         End Try
 
                     End If
@@ -216,15 +217,14 @@ Public Class ShowCorrespondence
                         End If
 
                         thisCor.PrintCount += 1
-                        thisCor.Save()
-                        If ((thisCor.SendMethods.ToLower.Contains("email")) And (sendCorrespondence)) Then
+                        If ((thisCor.SendMethods.ToLower.Contains("email")) And (sendCorrespondence) And bAddAllAttachmentsToEmail) Then
                             If thisCor.EmailStatus <> "FINALIZED" Then
                                 thisCor.EmailStatus = "SENT"
                             End If
-                            thisCor.EmailStatus = "SENT"
 
 
                         End If
+                        thisCor.Save()
                     End If
                 End If
             End If
@@ -249,6 +249,7 @@ Public Class ShowCorrespondence
             End If
 
             imageDoc.Append(doc)
+            doc.Dispose()
         Next
 
         Dim outputReadText As String = DateTime.Now.ToString("MMddyyyy HH_mm")
@@ -267,10 +268,10 @@ Public Class ShowCorrespondence
         Response.AddHeader("Content-Disposition", "attachment; filename=" & file)
         Response.OutputStream.Write(byteArray, 0, byteArray.Length)
         Response.Flush()
-        Response.End()
         xImageHTML.Dispose()
 
         imageDoc.Dispose()
+        Response.End()
     End Sub
     Private Shared Sub MakeAttachmentFromPDFOrRTF(ByVal attachmentListAtEndOfDocument As List(Of Byte()), ByVal tCor As FENRIZA.Excise.Remoting.cCorrespondence)
         Dim attachMentBytes As Byte() = Nothing
@@ -303,6 +304,8 @@ Public Class ShowCorrespondence
 
         If tCor.LetterTemplate.HeaderImageUrl.Trim() <> "" Then
             bHasHeader = True
+        Else
+            bHasHeader = False
         End If
         If tCor.ID > 0 Then
             theDoc.Page = theDoc.AddPage()
@@ -312,11 +315,18 @@ Public Class ShowCorrespondence
             Dim headerFilePath As String = String.Empty
 
             ' HeaderImageUrl is used as a search pattern in the top level of cr/, and the first
-            ' match wins. With no match the path stays empty.
-            Dim templateImages As String() = IO.Directory.GetFiles(Server.MapPath("cr/"),
-                 tCor.LetterTemplate.HeaderImageUrl)
+            ' match wins. With no match the theme folder and then images/ are tried, and if
+            ' neither has the file the header is dropped.
+            Dim templateImages As String() = If(bHasHeader, IO.Directory.GetFiles(Server.MapPath("cr/"),
+                 tCor.LetterTemplate.HeaderImageUrl), New String() {})
             If templateImages.Length > 0 Then
                 headerFilePath = templateImages(0)
+            ElseIf IO.File.Exists(Server.MapPath("cr/" & Page.Theme & "/" & tCor.LetterTemplate.HeaderImageUrl)) Then
+                headerFilePath = Server.MapPath("cr/" & Page.Theme & "/" & tCor.LetterTemplate.HeaderImageUrl)
+            ElseIf IO.File.Exists(Server.MapPath("images/" & tCor.LetterTemplate.HeaderImageUrl)) Then
+                headerFilePath = Server.MapPath("images/" & tCor.LetterTemplate.HeaderImageUrl)
+            Else
+                bHasHeader = False
             End If
 
             Dim pageCount As Integer = 1

@@ -1,7 +1,9 @@
 Imports FENRIZA.Excise.ExciseWeb
+Imports FENRIZA.Excise.Remoting
 Imports Xunit
 
 ' Rules the letter editor and the document viewer rest on.
+<Collection("Database")>
 Public Class CorrespondenceImageRulesTests
 
     ' ShowPDF streams a document by the extension of its description when that has five
@@ -27,6 +29,36 @@ Public Class CorrespondenceImageRulesTests
         Dim moved As String = c.MoveStyleTag(longHtml)
         Assert.DoesNotContain("<html><style>", moved)
         Assert.Contains("<style>p{}</style> <!-- Excise has moved the style tag. -->", moved)
+    End Sub
+
+    ' ShowCorrespondence makes one PDF of the session's letters: one with the header image (cr/letterheader.png)
+    ' followed by one whose template has none.
+    <Fact>
+    Public Sub ShowCorrespondencePdf_HeaderLetterThenOneWithout_MakesThePdf()
+        Dim dl As New ExciseDataLayer(True, DatabaseFixture.ConnectionString) With {.SettingsGroup = "Default"}
+        Dim ctx = SiteRequest.NewContext("ShowCorrespondence.aspx", dl)
+        Dim made As New List(Of FENRIZA.SharedRemoting.FENRIZABaseClassItem)
+        Try
+            For Each sHeader As String In {"letterheader.png", ""}
+                Dim t As New cLetterTemplate(dl.DataBase, dl.Globals) With {.TemplateKey = "TPL_" & Guid.NewGuid.ToString("N").Substring(0, 8), .TemplateHTML = "<p>Letter</p>", .Subject = "Test subject", .HeaderImageUrl = sHeader, .SendMethods = "PRINT", .AutoSendDelay = -1}
+                t.Save()
+                made.Add(t)
+                made.Add(t.GenerateDefaultLetter(1, Date.Today, dl.GetStandardCorrespondenceFieldCollection(2)))
+            Next
+            ctx.Session("cor") = made(1).ID & "," & made(3).ID
+            Dim page As New ShowCorrespondence()
+            ' The page is given the request as the site's ProcessRequest gives it.
+            GetType(System.Web.UI.Page).GetMethod("SetContext", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(page, {ctx})
+            page.ShowCorrespondencePDF(False, "")
+        Catch ex As Threading.ThreadAbortException
+            Threading.Thread.ResetAbort()
+        Finally
+            System.Web.HttpContext.Current = Nothing
+            For Each item In made
+                item.Delete(True)
+            Next
+        End Try
+        Assert.Equal("application/pdf", ctx.Response.ContentType)
     End Sub
 
 End Class
