@@ -66,7 +66,7 @@ Partial Public Class ShowImage
                         Response.Redirect("~/images/thumbnailna.png")
                         Return
                     End If
-                    Exit For
+                    Return
 
                 Next
             Next
