@@ -103,6 +103,11 @@ Public Class ShowLabels
             End If
         Next
 
+        If blnFirst Then
+            sOut = "Error:  No Correspondence was found to create a label for."
+            Return sOut
+        End If
+
         oSb.Append(")")
 
         Try
