@@ -122,7 +122,6 @@ Public Class ShowPDF
                                 Response.ContentType = "application/vnd.openxmlformats-officedocument.wordprocessingml.document"
                                 Response.AddHeader("Content-Type", Response.ContentType)
                                 Response.AddHeader("Content-Disposition", "inline; filename=" & cDoc.SourceTable & "_" & cDoc.SourceID & cDoc.DocumentDescription)
-                                System.IO.File.WriteAllBytes("C:\temp\test.docx", cImage.GetImageBytes)
                                 cImage.GetImageMemoryStream.WriteTo(Response.OutputStream)
                             Case "xls"
                                 Response.ContentType = "application/vnd.ms-excel"
@@ -165,7 +164,7 @@ Public Class ShowPDF
                                 Response.AddHeader("Content-Disposition", "inline; filename=" & cDoc.SourceTable & "_" & cDoc.SourceID & cDoc.DocumentDescription)
                                 cImage.GetImageMemoryStream.WriteTo(Response.OutputStream)
                             Case "mp3", "mp4"
-                                Response.ContentType = "audio/mpeg"
+                                Response.ContentType = If(strFileExtension = "mp4", "video/mp4", "audio/mpeg")
                                 Response.AddHeader("Content-Type", Response.ContentType)
                                 Response.AddHeader("Content-Disposition", "attachment; filename=" & cDoc.SourceTable & "_" & cDoc.SourceID & cDoc.DocumentDescription)
                                 cImage.GetImageMemoryStream.WriteTo(Response.OutputStream)
@@ -185,7 +184,7 @@ Public Class ShowPDF
                                     Dim strFilePath As String = String.Concat(strDirectoryString, strFileName)
                                     System.IO.File.WriteAllBytes(strFilePath, cImage.GetImageBytes)
                                     SendOutlookFileViaEmail(strFilePath)
-                                    Response.Redirect(Request.UrlReferrer.AbsolutePath)
+                                    Response.Redirect(If(Request.UrlReferrer IsNot Nothing, Request.UrlReferrer.AbsolutePath, ProperHomePage))
                                 End If
                                 If bDoEmailAttachment = False Then
                                     Response.ContentType = cDoc.MimeType
@@ -196,7 +195,9 @@ Public Class ShowPDF
                                 End If
                         End Select
                         iCount += 1
+                        Exit For
                     Next cImage
+                    If iCount > 0 Then Exit For
                 Next cDoc
             End If
         End If
@@ -296,7 +297,6 @@ Public Class ShowPDF
                                     Response.ContentType = "application/vnd.openxmlformats-officedocument.wordprocessingml.document"
                                     Response.AddHeader("Content-Type", Response.ContentType)
                                     Response.AddHeader("Content-Disposition", "inline; filename=" & cDoc.SourceTable & "_" & cDoc.SourceID & cDoc.DocumentDescription)
-                                    System.IO.File.WriteAllBytes("C:\temp\test.docx", cImage.GetImageBytes)
                                     cImage.GetImageMemoryStream.WriteTo(Response.OutputStream)
                                 Case "xls"
                                     Response.ContentType = "application/vnd.ms-excel"
@@ -339,7 +339,7 @@ Public Class ShowPDF
                                     Response.AddHeader("Content-Disposition", "inline; filename=" & cDoc.SourceTable & "_" & cDoc.SourceID & cDoc.DocumentDescription)
                                     cImage.GetImageMemoryStream.WriteTo(Response.OutputStream)
                                 Case "mp3", "mp4"
-                                    Response.ContentType = "audio/mpeg"
+                                    Response.ContentType = If(strFileExtension = "mp4", "video/mp4", "audio/mpeg")
                                     Response.AddHeader("Content-Type", Response.ContentType)
                                     Response.AddHeader("Content-Disposition", "attachment; filename=" & cDoc.SourceTable & "_" & cDoc.SourceID & cDoc.DocumentDescription)
                                     cImage.GetImageMemoryStream.WriteTo(Response.OutputStream)
@@ -359,7 +359,7 @@ Public Class ShowPDF
                                         Dim strFilePath As String = String.Concat(strDirectoryString, strFileName)
                                         System.IO.File.WriteAllBytes(strFilePath, cImage.GetImageBytes)
                                         SendOutlookFileViaEmail(strFilePath)
-                                        Response.Redirect(Request.UrlReferrer.AbsolutePath)
+                                        Response.Redirect(If(Request.UrlReferrer IsNot Nothing, Request.UrlReferrer.AbsolutePath, ProperHomePage))
                                     End If
                                     If bDoEmailAttachment = False Then
                                         Response.ContentType = cDoc.MimeType
