@@ -86,17 +86,21 @@ Partial Class SnapshotReturnSummary
 
     lblTotalAmountDue.Text = String.Format("{0:c}", lSnapshotReturn.TotalDue)
 
-    ' Fee rows are only ever made visible here, never hidden, so calling InitControl again for a
-    ' return without a fee leaves a row shown earlier in place.
+    ' Fee rows are shown for a return with a fee and hidden otherwise, so calling InitControl
+    ' again for a return without a fee hides a row shown earlier.
     If lSnapshotReturn.HasFee1() Then
       trFee1.Visible = True
       lblFee1.Text = String.Format("{0:c}", lSnapshotReturn.Fee1Amount)
       lblFee1Description.Text = lSnapshotReturn.Fee1Description
+    Else
+      trFee1.Visible = False
     End If
     If lSnapshotReturn.HasFee2() Then
       trFee2.Visible = True
       lblFee2.Text = String.Format("{0:c}", lSnapshotReturn.Fee2Amount)
       lblFee2Description.Text = lSnapshotReturn.Fee2Description
+    Else
+      trFee2.Visible = False
     End If
 
 
