@@ -131,7 +131,7 @@ Public Class SubAccountListing
 				hlAccount.Text = managedAccount.Name
 				If Me.IsEmployee = False OrElse True Then
 					hlAccount.NavigateUrl = "~/EditAccount.aspx?id=" & CStr(managedAccount.AccountID)
-					If managedAccount.Nickname <> "" AndAlso managedAccount.Nickname <> managedAccount.OwnerAccount.Name Then
+					If managedAccount.Nickname <> "" AndAlso managedAccount.OwnerAccount IsNot Nothing AndAlso managedAccount.Nickname <> managedAccount.OwnerAccount.Name Then
 						_HasNickname = True
 						hlAccount.ToolTip = "Real Account Name: " & managedAccount.OwnerAccount.Name
 						hlAccount.Text &= " *"
@@ -297,7 +297,7 @@ Public Class SubAccountListing
 					ReorderAccounts()
 
 					Try
-						Dim strXml As String = $"<ManagedAccountID>{managedAccount.AccountID}</ManagedAccountID><AccountID>{Me._ManagerAccount.AccountID}</AccountID><ManagedByAccountId>{managedAccount.AccountID}</ManagedByAccountId><CreateByUserID>{managedAccount.CreateByUserID}</CreateByUserID><CreateDate>{Date.Now.ToString}</CreateDate>"
+						Dim strXml As String = $"<ManagedAccountID>{managedAccount.AccountID}</ManagedAccountID><AccountID>{Me._ManagerAccount.AccountID}</AccountID><ManagedByAccountId>{Me._ManagerAccount.AccountID}</ManagedByAccountId><CreateByUserID>{managedAccount.CreateByUserID}</CreateByUserID><CreateDate>{Date.Now.ToString}</CreateDate>"
 						With New cAudit(ExciseWebGlobal.GetDataLayer.DataBase)
 							.NewXML = strXml
 							.SourceTableName = "tblAccount"
@@ -307,6 +307,7 @@ Public Class SubAccountListing
 						End With
 					Catch ex As Exception
 					End Try
+					managedAccount.Dispose()
 				End If
 			End If
 		End If
@@ -348,8 +349,8 @@ Public Class SubAccountListing
 	''' </summary>
 	Protected Sub lnkExportSubAccountListing_Click(sender As Object, e As System.EventArgs) Handles lnkExportSubAccountListing.Click
 		Try
-			If _radGridSubAccountListingReference IsNot Nothing Then
-				_radGridSubAccountListingReference.MasterTableView.ExportToExcel()
+			If radGridSubAccountListing IsNot Nothing Then
+				radGridSubAccountListing.MasterTableView.ExportToExcel()
 			End If
 		Catch ex As Exception
 
