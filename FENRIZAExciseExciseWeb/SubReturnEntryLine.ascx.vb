@@ -28,7 +28,7 @@ Public Class SubReturnEntryLine
         Get
             ' Assigning to AllowEdit inside its own getter sets the getter's return value. It does
             ' not write to ViewState.
-            If ViewState("AllowEdit") Is Nothing Then AllowEdit = True
+            If ViewState("AllowEdit") Is Nothing Then Return True
             AllowEdit = CBoolFromObj(ViewState("AllowEdit"))
         End Get
         Set(ByVal Value As Boolean)
