@@ -148,7 +148,7 @@ Public Class SubUserInfo
 
                 vStoredOK = True
             Catch ex As Exception
-
+                ExciseWebGlobal.LogException(ex, "Saving the new sub-user failed", TraceEventType.Error)
             End Try
         End If
 
@@ -181,7 +181,7 @@ Public Class SubUserInfo
             lblSubUserError.InnerHtml = "You must enter a login name.<br />"
             lblSubUserError.Visible = True
             vValid = False
-        ElseIf psUserCode.IndexOf(" ") > 0 Then
+        ElseIf psUserCode.IndexOf(" ") >= 0 Then
             lblSubUserError.InnerHtml = "Login Name cannot contain spaces.<br />"
             lblSubUserError.Visible = True
             vValid = False
