@@ -54,6 +54,8 @@ Partial Public Class UploadAttachment
         Dim _uploadedFiles As UploadedFileCollection = RadUpload1.UploadedFiles
         Dim dl As ExciseDataLayer = DataLayer
         Dim docs As cDocuments = dl.CF.NewcDocuments
+        pnlErrorText.Visible = False
+        lblErrorText.Text = String.Empty
         If _uploadedFiles.Count > 0 Then
             Me.BindResults()
             Me.rptMultipleUploadResults.Visible = True
@@ -77,9 +79,8 @@ Partial Public Class UploadAttachment
             End If
 
             If bolSuccess = False Then
-                Session("UploadAttachmentError") = String.Format("Error uploading {0}", strFileName)
                 pnlErrorText.Visible = True
-                lblErrorText.Text = Session("UploadAttachmentError").ToString()
+                lblErrorText.Text = String.Format("Error uploading {0}", strFileName)
             End If
         Next
     End Sub
