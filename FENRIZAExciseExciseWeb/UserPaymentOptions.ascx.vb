@@ -155,7 +155,13 @@ Partial Class UserPaymentOptions
                     If _Selectedaccount.ID <= 0 Then
                         _Selectedaccount = Nothing
                     Else
-                        If _Selectedaccount.UserID <> ExciseWebGlobal.CurrentUser.UserID Then
+                        Dim bAccountOwned As Boolean
+                        If Not IsEmployee() AndAlso ExciseWebGlobal.CurrentUser.IsSubUser Then
+                            bAccountOwned = (_Selectedaccount.UserID = ExciseWebGlobal.CurrentUser.ParentId)
+                        Else
+                            bAccountOwned = (_Selectedaccount.UserID = ExciseWebGlobal.CurrentUser.UserID)
+                        End If
+                        If Not bAccountOwned Then
                             Throw New System.Security.SecurityException("Attempted to use Bank Account Info of another User.  Information Logged.  " & ExciseWebGlobal.CurrentUser.UserLogin & " (" & ExciseWebGlobal.CurrentUser.UserID & ") tried to use account beloginging to UID: " & _Selectedaccount.UserID)
                         End If
                     End If
@@ -312,7 +318,7 @@ Partial Class UserPaymentOptions
         If String.IsNullOrWhiteSpace(CardNameOn.Text) Then errors.Add("Name is required.")
 
         If IsPinPad Is Nothing OrElse Not IsPinPad.Invoke() Then
-            If CardNumber.Text.Length < 16 AndAlso Not CardNumber.Text.StartsWith("4111111") Then errors.Add("CreditCard number has too few digits.")
+            If CardNumber.Text.Length < 15 AndAlso Not CardNumber.Text.StartsWith("4111111") Then errors.Add("CreditCard number has too few digits.")
             If CardCVV.Text.Length < 3 Then errors.Add("CCV number has too few digits.")
             If CardExpMonth.SelectedIndex = -1 Then errors.Add("Exp. Month is required.")
             If CardExpYear.SelectedIndex = -1 Then errors.Add("Exp. Year is required.")
@@ -798,8 +804,13 @@ Partial Class UserPaymentOptions
             sPaymentType = "ECHECK"
             Dim sRoutingNumber As String = CheckRoutingNumber
             Dim sAccountNumber As String = CheckAccountNumber
-            Dim sAccountType As String = ""
+            Dim sAccountType As String = CheckOrSavings
             Dim sBankName As String = ""
+            If radAddNewAccount.Checked Then
+                sBankName = txtBankName.Text.Trim
+            ElseIf CurrentSelectedAccount IsNot Nothing Then
+                sBankName = If(CurrentSelectedAccount.BankName, "").Trim
+            End If
             Dim sAccountName As String = CheckAccountHolderName
             Dim sEcheckType As String = "WEB"
 
@@ -863,8 +874,9 @@ Partial Class UserPaymentOptions
                 oWriter = New System.IO.StreamWriter(oRequest.GetRequestStream)
                 oWriter.Write(sPostData)
             Catch ex As Exception
+                Throw
             Finally
-                oWriter.Close()
+                If oWriter IsNot Nothing Then oWriter.Close()
             End Try
             Dim oResponse As System.Net.HttpWebResponse = CType(oRequest.GetResponse, System.Net.HttpWebResponse)
             Dim oData As System.IO.Stream = oResponse.GetResponseStream

@@ -49,7 +49,7 @@ Partial Public Class UserPaymentOptionsMobile
                     _Selectedaccount.Load(piAccountInfoId)
                     If _Selectedaccount.ID <= 0 Then
                         _Selectedaccount = Nothing
-                    ElseIf _Selectedaccount.UserID <> ExciseWebGlobal.CurrentUser.UserID Then
+                    ElseIf _Selectedaccount.UserID <> If(Not IsEmployee() AndAlso ExciseWebGlobal.CurrentUser.IsSubUser, ExciseWebGlobal.CurrentUser.ParentId, ExciseWebGlobal.CurrentUser.UserID) Then
                         Throw New System.Security.SecurityException("Attempted to use Bank Account Info of another User.  Information Logged.  " &
                                                     ExciseWebGlobal.CurrentUser.UserLogin & " (" & ExciseWebGlobal.CurrentUser.UserID & ") tried to use account beloginging to UID: " & _Selectedaccount.UserID)
                     End If
@@ -230,7 +230,7 @@ Partial Public Class UserPaymentOptionsMobile
         If Me.CardNameOn.Text.Length = 0 Then
             strError = strError & "CreditCard name is required."
         End If
-        If Me.CardNumber.Text.Length < 16 Then
+        If Me.CardNumber.Text.Length < 15 Then
             strError = strError & "CreditCard number has too few digits."
         End If
         If Me.CardCVV.Text.Length < 3 Then
@@ -979,8 +979,13 @@ Partial Public Class UserPaymentOptionsMobile
             strTypeOfPayment = "ECHECK"
             Dim strABARouting As String = CheckRoutingNumber
             Dim strAccountNumber As String = CheckAccountNumber
-            Dim strACCOUNTTYPE As String = ""
+            Dim strACCOUNTTYPE As String = CheckOrSavings
             Dim strBANKNAME As String = ""
+            If radAddNewAccount.Checked Then
+                strBANKNAME = txtBankName.Text.Trim
+            ElseIf CurrentSelectedAccount IsNot Nothing Then
+                strBANKNAME = If(CurrentSelectedAccount.BankName, "").Trim
+            End If
             Dim strBANKACCOUNTNAME As String = CheckAccountHolderName
             Dim strEcheckType As String = "WEB"
 
@@ -1051,8 +1056,9 @@ Partial Public Class UserPaymentOptionsMobile
                 sqlWriter = New IO.StreamWriter(objHttp.GetRequestStream())
                 sqlWriter.Write(strWhatToSubmit)
             Catch ex As Exception
+                Throw
             Finally
-                sqlWriter.Close()
+                If sqlWriter IsNot Nothing Then sqlWriter.Close()
             End Try
 
             ''' Retrieve the response from the direct post
