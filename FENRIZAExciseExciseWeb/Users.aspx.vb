@@ -20,7 +20,7 @@ Public Class Users
     Private _EmployeeLookup As Boolean = False
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        If (Not ExciseWebGlobal.CurrentUser.Rights.CanAccess("SearchTaxpayers") And Not ExciseWebGlobal.CurrentUser.Rights.CanAccess("SearchStaff")) Then
+        If (_ViewType = "admin" And Not ExciseWebGlobal.CurrentUser.Rights.CanAccess("SearchStaff")) Or (_ViewType <> "admin" And Not ExciseWebGlobal.CurrentUser.Rights.CanAccess("SearchTaxpayers")) Then
             Response.Redirect(ExciseWebGlobal.ProperHomePage)
         End If
         DisableButtonOnClick(btnSearch, "Searching...", "")
@@ -254,7 +254,7 @@ Public Class Users
         If (_ViewType.Length > 0) Then
             hasWhere &= "(UserType = @UserType)"
             cmd.Parameters.Add(db.Param("@UserType", _ViewType.ToString))
-            _EmployeeLookup = True
+            _EmployeeLookup = (_ViewType = "admin")
         End If
 
         Dim strSQL As New System.Text.StringBuilder
@@ -293,9 +293,9 @@ Public Class Users
             strSQL.Append(hasWhere)
             strSQL.Append(") AS DT")
             strSQL.Append(" WHERE RowNumber BETWEEN ")
-            strSQL.Append(CStr(intPageIndex * intPageSize))
+            strSQL.Append(CStr((intPageIndex * intPageSize) + 1))
             strSQL.Append(" AND ")
-            strSQL.Append(CStr((intPageIndex * intPageSize) + (intPageSize - 1)))
+            strSQL.Append(CStr((intPageIndex * intPageSize) + intPageSize))
         Else
             strSQL.Append("SELECT ")
             strSQL.Append(strSelect)
@@ -312,8 +312,8 @@ Public Class Users
             dgdDataSet = db.ExecuteDataSet(cmd)
         Catch ex As Exception
             ExciseWebGlobal.LogException(ex, "", TraceEventType.Error)
-            dgdUsers.EmptyDataText = ex.ToString
-            Me.lblError.Text = ex.ToString
+            dgdUsers.EmptyDataText = "An error occurred while searching."
+            Me.lblError.Text = "An error occurred while searching."
             Me.lblError.Visible = True
             Exit Sub
         End Try
@@ -403,7 +403,7 @@ Public Class Users
             Else
                 e.Row.Cells(8).Enabled = ExciseWebGlobal.CurrentUser.Rights.CanAccess("EditTaxPayerProfile")
             End If
-            e.Row.Cells(8).Enabled = ExciseWebGlobal.CurrentUser.Rights.CanAccess("EditAccountDetail")
+            e.Row.Cells(8).Enabled = e.Row.Cells(8).Enabled AndAlso ExciseWebGlobal.CurrentUser.Rights.CanAccess("EditAccountDetail")
         End If
     End Sub
 
