@@ -30,6 +30,7 @@ Public Module Utilities
 
    Public Function CleanUpEmailAddress(ByVal InputValue As String) As String
       InputValue = InputValue.Replace("'", String.Empty).Replace("`", String.Empty).Replace("<", "").Replace(">", "").Replace("@lt;", "").Replace("@gt;", "").Replace("&lt;", "").Replace("&gt;", "")
+      InputValue = InputValue.Trim()
       If (InputValue.Contains(" ")) Then
          InputValue = InputValue.Substring(InputValue.LastIndexOf(" ")).Trim()
       End If

@@ -8,6 +8,7 @@ Public Class WebRulesTests
     <InlineData("John Doe <john@example.com>", "john@example.com")>
     <InlineData("'jane@example.com'", "jane@example.com")>
     <InlineData("a@b.com", "a@b.com")>
+    <InlineData("a@b.com ", "a@b.com")>
     Public Sub CleanUpEmailAddress_KeepsOnlyTheAddress(input As String, expected As String)
         Assert.Equal(expected, Utilities.CleanUpEmailAddress(input))
     End Sub
