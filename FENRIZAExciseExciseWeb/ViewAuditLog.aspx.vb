@@ -167,10 +167,10 @@ Public Class ViewAuditLog
 
                         oXR.Read()
 
-                        ' The loop assumes each field is stored as <Name>text</Name>. Each pass
-                        ' reads the start element for the field name, then the text node for the
-                        ' new value, then the end element. For example,
-                        ' "<audit><A>1</A><B>2</B></audit>" gives two rows, A=1 and B=2.
+                        ' Each pass reads the start element for the field name, then the text
+                        ' node for the new value, then the end element; an emptied field
+                        ' (<B></B> or <B/>) has no text node. For example,
+                        ' "<audit><A>1</A><B></B></audit>" gives two rows, A=1 and B empty.
                         While Not oXR.EOF
                             Dim dr As DataRow = dtAudit.NewRow
                             Dim dr2 As DataRow = dr
@@ -192,7 +192,11 @@ Public Class ViewAuditLog
                             End If
                             dr2("BeforeValue") = s
                             dr2("Action") = row("Action").ToString()
-                            oXR.Read()
+                            Dim bEmptyField As Boolean = oXR.IsEmptyElement
+                            If Not bEmptyField Then
+                                oXR.Read()
+                                bEmptyField = (oXR.NodeType = XmlNodeType.EndElement)
+                            End If
                             dr2("ChangedTo") = oXR.Value
                             dr2("ChangedBy") = Conversion.StringFromObject(row("UserCode"))
                             dr2("LoginHistoryID") = CIntFromObj(row("LoginHistoryID"))
@@ -206,7 +210,7 @@ Public Class ViewAuditLog
                             End If
                             dr2("ChangedDate") = row("CreateDate").ToString
                             dr2("NewXml") = NewXML
-                            oXR.Read()
+                            If Not bEmptyField Then oXR.Read()
 
                             dtAudit.Rows.Add(dr)
                             If bNewChange Then
@@ -273,11 +277,15 @@ Public Class ViewAuditLog
                             End If
                             dr2("BeforeValue") = s
                             dr2("Action") = row("Action").ToString()
-                            oXR.Read()
+                            Dim bEmptyField As Boolean = oXR.IsEmptyElement
+                            If Not bEmptyField Then
+                                oXR.Read()
+                                bEmptyField = (oXR.NodeType = XmlNodeType.EndElement)
+                            End If
                             dr2("ChangedTo") = oXR.Value
                             dr2("ChangedDate") = row("CreateDate")
                             dr2("NewXml") = NewXML
-                            oXR.Read()
+                            If Not bEmptyField Then oXR.Read()
 
                             dtAudit.Rows.Add(dr)
 
@@ -345,7 +353,7 @@ Public Class ViewAuditLog
                 End If
             Else
                 ' see if a previous page is pushed into the referrer
-                sPrevPage = Request.Headers.Get("referrer")
+                sPrevPage = Request.Headers.Get("Referer")
                 If sPrevPage.Length > 0 AndAlso IsLocalUrl(sPrevPage) Then
                     Response.Redirect(sPrevPage)
                 Else
@@ -419,7 +427,8 @@ Public Class ViewAuditLog
         Dim txt As TextBox
         txt = DirectCast(e.Item.FindControl("txtOriginalValue"), TextBox)
         If txt IsNot Nothing AndAlso e.Item.DataItem IsNot Nothing Then
-            txt.Rows = CType(Math.Min(1, Math.Max(10, txt.Text.Length \ 10)), Integer)
+            ' The text box is bound only after ItemCreated, so the length is read from the data item.
+            txt.Rows = CType(Math.Max(1, Math.Min(10, GetString(CType(e.Item.DataItem, DataRowView)("BeforeValue"), "").Length \ 10)), Integer)
             If txt.Rows <= 1 Then
                 txt.TextMode = TextBoxMode.SingleLine
             End If
@@ -427,7 +436,7 @@ Public Class ViewAuditLog
         End If
         txt = DirectCast(e.Item.FindControl("txtNewValue"), TextBox)
         If txt IsNot Nothing AndAlso e.Item.DataItem IsNot Nothing Then
-            txt.Rows = CType(Math.Min(1, Math.Max(10, txt.Text.Length \ 10)), Integer)
+            txt.Rows = CType(Math.Max(1, Math.Min(10, GetString(CType(e.Item.DataItem, DataRowView)("ChangedTo"), "").Length \ 10)), Integer)
             If txt.Rows <= 1 Then
                 txt.TextMode = TextBoxMode.SingleLine
             End If

@@ -139,6 +139,25 @@ Public Class StaffJobTests
         End Using
     End Sub
 
+    ' The audit grid of a record (admin/ViewAuditLog.aspx?table=tblUser&rowid=): a field a save emptied
+    ' shows empty, and the fields after it keep their own values.
+    <Fact>
+    Public Sub ViewAuditLog_EmptiedField_LaterFieldsKeepTheirValues()
+        Dim rows As String() = Nothing
+        OnSite(
+            Sub(dl)
+                Dim u = NewUser(3)
+                u.Address2 = "Suite 1"
+                u.Save()
+                u.Address2 = ""
+                u.Fax = "5550199"
+                u.Save()
+                rows = New ViewAuditLog().GetAuditDataOriginal("tblUser", u.UserID).Rows.Cast(Of DataRow).Select(Function(r) r("Field").ToString & "=" & r("ChangedTo").ToString).ToArray()
+            End Sub)
+        Assert.Contains("Address2=", rows)
+        Assert.Contains("Fax=5550199", rows)
+    End Sub
+
 End Class
 
 ' A request to a page of the site's folder, with a session, as the host would give it (Server.MapPath, Redirect).
