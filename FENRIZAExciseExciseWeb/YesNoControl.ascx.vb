@@ -17,16 +17,14 @@ Public Class YesNoControl
         End Set
     End Property
     ''' <summary>
-    ''' Held in a plain field, not view state. On a postback it is Nothing unless set again before
-    ''' the click handler runs.
+    ''' Kept in view state so that it is still available when the click handler runs on a postback.
     ''' </summary>
-    Private _Operation As String
     Public Property Operation As String
         Get
-            Return _Operation
+            Return CStr(ViewState("Operation"))
         End Get
         Set(value As String)
-            _Operation = value
+            ViewState("Operation") = value
         End Set
     End Property
 
@@ -37,10 +35,10 @@ Public Class YesNoControl
     Public Event ButtonPressed(ByVal pRetCode As MsgBoxResult, ByVal psOperation As String)
 
     Protected Sub btnYes_Click(sender As Object, e As EventArgs) Handles btnYes.Click
-        RaiseEvent ButtonPressed(MsgBoxResult.Yes, _Operation)
+        RaiseEvent ButtonPressed(MsgBoxResult.Yes, Operation)
     End Sub
 
     Protected Sub btnNo_Click(sender As Object, e As EventArgs) Handles btnNo.Click
-        RaiseEvent ButtonPressed(MsgBoxResult.No, _Operation)
+        RaiseEvent ButtonPressed(MsgBoxResult.No, Operation)
     End Sub
 End Class
