@@ -158,7 +158,7 @@ Partial Class CreditView
                     lit.Text = "N/A"
                 Else
                     Dim sURL As String = Page.ResolveUrl("~/Receipt.aspx?id=" & lReceiptID)
-                    Dim sTag As String = "<a href=" & sURL & ">" & lReceiptID.ToString
+                    Dim sTag As String = "<a href=" & sURL & ">" & lReceiptID.ToString & "</a>"
                     sTag &= " - " & drv("ReturnLink").ToString
                     lit.Text = sTag
                 End If
@@ -239,6 +239,12 @@ Partial Class CreditView
 
         If Not _Account Is Nothing AndAlso _Account.ID > 0 Then
 
+            If Not rneAmount.Value.HasValue Then
+                trTransferError.Visible = True
+                lblTransferError.Text = "You must enter a value for the amount"
+                Exit Sub
+            End If
+
             If rneAmount.Value > _Account.AvailableCredit Then
                 trTransferError.Visible = True
                 lblTransferError.Text = "Cannot transfer more than " & _Account.AvailableCredit.ToString("c")
@@ -289,6 +295,7 @@ Partial Class CreditView
             Dim decTransferAmount As Decimal = _Account.TransferCreditTo(CDecFromObj(rneAmount.Value), destinationAccount, txtTransferReason.Text.Trim)
 
             lblDetails.Text = decTransferAmount.ToString("$0.00") & " was transferred from " & _Account.AccountIDWithInactiveMarker() & " - " & _Account.Name & " to " & destinationAccount.AccountIDWithInactiveMarker & " - " & destinationAccount.Name
+            destinationAccount.Dispose()
             lblDetails.Visible = True
 
             grvItems.Rebind()
