@@ -92,6 +92,9 @@ Public Class doubleLoginCheck
                     Me.lblError.InnerHtml = "Approving user must be different than Current logged in user."
                     Me.lblError.Visible = True
                 End If
+            Else
+                Me.lblError.InnerHtml = err & "Login Failed!"
+                Me.lblError.Visible = True
             End If
         Else
             Me.lblError.InnerHtml = "User Name or Password are missing."
