@@ -151,9 +151,9 @@ Partial Public Class RentalPropertyEdit
         If Not IsEmployee() Then bRequiredFieldsApplyToAdmin = AllowMgmtOrOwnerPropertyEdits(IsEmployee())
 
         If Not bRequiredFieldsApplyToAdmin Then
-            If Not IsEmployee() Then btnFindProperty.Attributes.Add("display", "none")
+            If Not IsEmployee() Then btnFindProperty.Style.Add("display", "none")
 
-            trIdAccountsManaged.Attributes.Add("display", "none")
+            trIdAccountsManaged.Style.Add("display", "none")
 
             Dim c As Control = Nothing
 
@@ -323,8 +323,9 @@ Partial Public Class RentalPropertyEdit
 
             oRentalProperty.AccountID = _Account.ID
             oRentalProperty.AdditionalNotes = AdditionalNotesRadEditor.Content
-            If IsNumeric(txtVRBOListingNum.Text) Then
-                oRentalProperty.VRBOListingNumber = Convert.ToInt32(txtVRBOListingNum.Text)
+            Dim vrboListingNum As Integer
+            If Integer.TryParse(txtVRBOListingNum.Text, vrboListingNum) Then
+                oRentalProperty.VRBOListingNumber = vrboListingNum
             End If
             ' Save must come first. The new ID is needed by SetContactControls, which looks
             ' the property up in _Account.RentalProperties.
@@ -380,9 +381,9 @@ Partial Public Class RentalPropertyEdit
                 ddlStatus.Enabled = ddlStatus.Enabled AndAlso _Account.CanUserEdit
             End If
 
-            ' This runs last, so a True result here enables the status list whatever the
-            ' checks above decided.
-            If AllowMgmtOrOwnerPropertyEdits(IsEmployee()) Then
+            ' For non-employees this runs last, so a True result here enables the status list
+            ' whatever the checks above decided.
+            If (Not IsEmployee()) AndAlso AllowMgmtOrOwnerPropertyEdits(IsEmployee()) Then
                 ddlStatus.Enabled = True
             End If
 

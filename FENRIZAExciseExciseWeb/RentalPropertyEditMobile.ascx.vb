@@ -165,8 +165,9 @@ Partial Class RentalPropertyEditMobile
             rp.NumberUnits = CIntFromObj(txtNumberUnits.Text)
             rp.AccountID = _Account.ID
             rp.AdditionalNotes = AdditionalNotesRadEditor.Content
-            If IsNumeric(Me.txtVRBOListingNum.Text) Then
-                rp.VRBOListingNumber = Convert.ToInt32(Me.txtVRBOListingNum.Text)
+            Dim vrboListingNum As Integer
+            If Integer.TryParse(Me.txtVRBOListingNum.Text, vrboListingNum) Then
+                rp.VRBOListingNumber = vrboListingNum
             End If
             rp.Save()
             RentalPropertyID = rp.ID
