@@ -472,9 +472,9 @@ Public Class SearchReceipts
       fsb.Append(sWhere)
       fsb.Append(") AS DT")
       fsb.Append(" WHERE RowNumber BETWEEN ")
-      fsb.Append(CStr(intPageIndex * iPageSize))
+      fsb.Append(CStr((intPageIndex * iPageSize) + 1))
       fsb.Append(" AND ")
-      fsb.Append(CStr((intPageIndex * iPageSize) + (iPageSize - 1)))
+      fsb.Append(CStr((intPageIndex * iPageSize) + iPageSize))
     Else
       fsb.Append("SELECT ")
       fsb.Append(sColumns)
@@ -482,6 +482,7 @@ Public Class SearchReceipts
 
       fsb.Append(strTableName & " (nolock) ")
       fsb.Append(" INNER JOIN tblReturn (nolock) ON tblReturn.ReturnID = tblPaymentAllocation.ReturnID INNER JOIN tblAccount (nolock) ON tblReturn.AccountID = tblAccount.AccountID INNER JOIN tblUser (nolock) ON tblAccount.UserID = tblUser.UserID")
+      fsb.Append(" inner join tblPayment p (nolock) on tblPaymentAllocation.PaymentID = p.PaymentID")
 
       fsb.Append(" ")
 
