@@ -212,7 +212,7 @@ Partial Public Class FENRIZASupport
 			litResults.Text = "Email Sent to " & psToEmail & " -- check that inbox for an email from " & ExciseWebGlobal.GetDataLayer().Settings.EmailFromAddress & " (" & ExciseWebGlobal.GetDataLayer().Settings.EmailFromName & ")"
 
 		Catch ex As Exception
-			litResults.Text = "Failure Trying to Send email to " & psToEmail & " Using SMTP (From web.config): " & ExciseWebGlobal.SmtpServerAddress & " Port " & ExciseWebGlobal.SmtpServerPort & "<BR><BR>" & vbNewLine & HttpUtility.HtmlEncode(ex.ToString)
+			litResults.Text = "Failure Trying to Send email to " & psToEmail & " Using SMTP (From web.config): " & ExciseWebGlobal.SmtpServerAddress & " Port " & ExciseWebGlobal.SmtpServerPort & vbCrLf & vbCrLf & ex.ToString
 		End Try
 
 	End Sub
