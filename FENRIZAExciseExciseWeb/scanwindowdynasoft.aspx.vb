@@ -31,8 +31,8 @@ Public Class ScanWindowDynasoft
     Protected WithEvents TextBoxErrors As Global.System.Web.UI.WebControls.TextBox
 
     ''' <summary>
-    ''' Shared, so one value serves every request and user of the application, and each load copies
-    ''' it into the checkbox.
+    ''' Shared, so one value serves every request and user of the application, and each first
+    ''' (non-postback) load copies it into the checkbox.
     ''' </summary>
     Public Shared _AutoUploadToServerPreference As Boolean = False
     Private _ScanType As String = ""
@@ -125,8 +125,8 @@ Public Class ScanWindowDynasoft
             Page.Title = pageTitle
             TextBoxdescription.Text = description
 
-            ' The checkbox always starts from the shared preference, not from what was posted.
-            idAutoUploadToServer.Checked = _AutoUploadToServerPreference
+            ' The checkbox starts from the shared preference on first load; postbacks keep what was posted.
+            If Not IsPostBack Then idAutoUploadToServer.Checked = _AutoUploadToServerPreference
         Catch ex As Exception
 
         End Try
