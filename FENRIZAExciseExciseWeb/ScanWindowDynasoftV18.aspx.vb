@@ -100,6 +100,7 @@ Partial Class ScanWindowDynasoftV18
             Dim dataLayer As ExciseDataLayer = ExciseWebGlobal.GetDataLayer
 
             _ScanType = StringUtils.GetString(Request.QueryString("type"), "")
+            _ScanID = FENRIZALib.Conversion.CIntFromObj(Request.QueryString("id"))
             _RefreshLink = StringUtils.GetString(Request.QueryString("refresh"), "")
             _RefreshTarget = StringUtils.GetString(Request.QueryString("target"), "")
 

@@ -41,6 +41,7 @@ Public Class ScanWindowDynasoftV17
             Gray.Checked = False
             RGB.Checked = False
             ShowUI.Checked = False
+        End If
             Try
                 ' Both values share one Try, so if reading the type fails the id stays 0.
                 _ScanType = StringUtils.GetString(Request.QueryString("type"), "")
@@ -73,7 +74,6 @@ Public Class ScanWindowDynasoftV17
 
             txtDescription2.InnerText = _documentDescription
 
-        End If
         'kill the problem with the black and white being unchecked on postback.
         If IsPostBack Then
             ' Black and white is set again on every postback, so a gray or color choice is not
@@ -97,9 +97,9 @@ Public Class ScanWindowDynasoftV17
             sParam.Add("UserID", Layer.CurrentUser.UserID)
             sParam.Add("SourceIP", Request.UserHostAddress)
 
-            ' Page_Load sets id and description only on first load. On a postback they are 0 and
-            ' empty here, while the type is re-read from the query string.
-            URL = sParam.ToString & "&type=" & HttpUtility.UrlEncode(_ScanType) & "&id=" & _ScanID.ToString & "&Description=" & _documentDescription
+            ' Page_Load sets id and description on every load, while the type is re-read from the
+            ' query string here.
+            URL = sParam.ToString & "&type=" & HttpUtility.UrlEncode(_ScanType) & "&id=" & _ScanID.ToString & "&Description=" & HttpUtility.UrlEncode(_documentDescription)
             Return URL
         End Get
 
