@@ -142,6 +142,8 @@ Public Class SimpleNoteEditor
         ' Shows only the save time, e.g. "Saved 3:45 PM", not the date.
         lblTimeStamp.Text = "Saved " & objDataLayer.CurrentDate().ToShortTimeString()
         lblTimeStamp.Visible = True
+        lblTimeStamp2.Text = lblTimeStamp.Text
+        lblTimeStamp2.Visible = True
 
     End Sub
 
@@ -162,6 +164,7 @@ Public Class SimpleNoteEditor
             lblTimeStamp2.Text = objNote.ModifyDate.ToString()
             lblTimeStamp2.Visible = True
         End If
+        objNotes.Dispose()
         If NoteEnabled = False Then
             txtAdminNotes.Enabled = False
         End If
@@ -188,6 +191,7 @@ Public Class SimpleNoteEditor
             ' Redirect with False does not end the response, so Exit Sub stops the property lookup
             ' below.
             Response.Redirect("~/admin/viewauditlog.aspx?table=tblNote&rowid=" & objNote.ID.ToString() & "&prevpage=" & HttpUtility.UrlEncode(Request.RawUrl), False)
+            objNotes.Dispose()
             Exit Sub
         End If
         objNotes.Dispose()
@@ -199,6 +203,7 @@ Public Class SimpleNoteEditor
         If objRentalProps.Count() > 0 Then
             Dim objRentalProp As Remoting.cRentalProperty = objRentalProps.Items(0)
             Response.Redirect("~/admin/viewauditlog.aspx?table=tblRentalProperty&rowid=" & objRentalProp.ID.ToString() & "&prevpage=" & HttpUtility.UrlEncode(Request.RawUrl), False)
+            objRentalProps.Dispose()
             Exit Sub
         End If
         objRentalProps.Dispose()
