@@ -14,9 +14,9 @@ Public Module WebUtils
         For Each FieldName As String In pRequest.Form
             Dim TempFieldName As String = FieldName
             If pbPDFTrim Then TempFieldName = PdfFieldShortName(TempFieldName)
-            ' pRequest(FieldName) also searches the query string before the form, so a
-            ' query-string value with the same name takes precedence.
-            rtn.Add(TempFieldName, FENRIZALib.StringUtils.GetString(pRequest(FieldName), DBNullVals.ReturnEmptyString))
+            ' pRequest.Form(FieldName) reads only the posted form, so a query-string value
+            ' with the same name is ignored.
+            rtn.Add(TempFieldName, FENRIZALib.StringUtils.GetString(pRequest.Form(FieldName), DBNullVals.ReturnEmptyString))
         Next
         Return rtn
     End Function
@@ -56,9 +56,9 @@ Public Module WebUtils
     End Sub
 
     Public Function EscapeJavascript(ByVal psIntText As String) As String
-        ' VB strings have no backslash escapes, so "\r\n" and "\t" match literal backslash
-        ' text. Real CR and LF characters are turned into \r and \n only at the end.
-        Return psIntText.Replace("\r\n", "\\r\\n").Replace("\t", "\\t").Replace("<!--", "").Replace("//-->", "").Replace("'-->", "").Replace("-->", "").Replace("""", "\""").Replace("'", "\'").Replace(">", "\>").Replace(vbCr, "\r").Replace(vbLf, "\n")
+        ' Every backslash is doubled first, so literal backslash text such as "\r\n" and "\t"
+        ' stays as typed. Real CR and LF characters are turned into \r and \n only at the end.
+        Return psIntText.Replace("\", "\\").Replace("<!--", "").Replace("//-->", "").Replace("'-->", "").Replace("-->", "").Replace("""", "\""").Replace("'", "\'").Replace(">", "\>").Replace(vbCr, "\r").Replace(vbLf, "\n")
     End Function
 
     Public Function NewLineToLineBreak(ByVal psInText As String, Optional ByVal bNothingIfBlank As Boolean = False) As String
@@ -67,7 +67,7 @@ Public Module WebUtils
         tempstring = ""
         ' With bNothingIfBlank set, Nothing or "" returns "". Only CRLF pairs are converted,
         ' and lone LF characters stay as they are.
-        If psInText <> "" Or bNothingIfBlank = False Then
+        If psInText IsNot Nothing AndAlso (psInText <> "" Or bNothingIfBlank = False) Then
             ' The trim removes the trailing line break, so "a" & vbCrLf gives "a<br />".
             tempstring = psInText.Replace(vbCrLf, "<br />" & vbCrLf).Trim
         End If
