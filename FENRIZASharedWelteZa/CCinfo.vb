@@ -55,7 +55,7 @@ Public Class CCinfo
             Case "AMEX"
                 If psCCNumber.Length <> 15 Then
                     psErr = "American Express Number Length Incorrect"
-                ElseIf Not psCCNumber.StartsWith("34") AndAlso Not psCCNumber.StartsWith("37") AndAlso Not psCCNumber.StartsWith("38") Then
+                ElseIf Not psCCNumber.StartsWith("34") AndAlso Not psCCNumber.StartsWith("37") Then
                     psErr = "Invalid American Express Card #"
                 End If
 
