@@ -349,7 +349,7 @@ Public Class FLCCOpenPay
     Dim lsURL As String = "(unknown)"
 
     Try
-      Dim obj_Browser As New WebClient
+      Using obj_Browser As New WebClient
       Dim ls_View_Source As String
       lsURL = BuildURL()
       _RC = -1
@@ -359,8 +359,9 @@ Public Class FLCCOpenPay
 
       ls_View_Source = obj_Browser.DownloadString(BuildURL)
       ParseResponse(ls_View_Source)
+      End Using
     Catch ex As Exception
-      Throw New ApplicationException("Error On OpenPay Transaction: " & ex.Message & vbCrLf & "url: " & lsURL, ex)
+      Throw New ApplicationException("Error On OpenPay Transaction: " & ex.Message & vbCrLf & "url: " & _BaseURL, ex)
     End Try
     Return _RC
   End Function
@@ -412,7 +413,7 @@ Public Class FLCCOpenPay
         Case "errormsg"
           _ReturnMessage = psValue.Trim
         Case "conv_fee"
-          Me._convfee = CDec(psValue.Trim)
+          _RetConvFee = CDec(psValue.Trim)
         Case Else
           My.Application.Log.WriteEntry("Unknown Response Key/Value from OpenPay: " & psKey & " = " & psValue)
           liReturn = 1
