@@ -161,8 +161,10 @@ Public Class ManateeRTL
     End If
 
     If Not ValidateRoutingNumber(psRoutingNumber) Then
-      _sDetailError = psRoutingNumber & " was not found to be a valid routing number. (RTL)"
-      _sFriendlyError = "Invalid Routing Number, please check your check routing number."
+      If _ErrorException Is Nothing Then
+        _sDetailError = psRoutingNumber & " was not found to be a valid routing number. (RTL)"
+        _sFriendlyError = "Invalid Routing Number, please check your check routing number."
+      End If
       _sLogOnlyError = " Params( AppID:" & AppID & " AccountName: " & psAccountName & " IssueNumber: " & _IssueNumber & " Routing:" & psRoutingNumber & " ACCT(HIDDEN) Checknumber:" & psCheckNumber & " Amount: " & pdAmount.ToString & " Comment: " & psPaymentComment
       Return False
     End If
