@@ -939,12 +939,12 @@ Partial Class ReturnEntryMobile
                 lblFee1.Visible = False
                 lblFee2.Visible = False
                 ddlFee1.Visible = True
-                ddlFee1.Visible = True
+                ddlFee2.Visible = True
             Else
                 trFee1.Visible = _Return.HasFee1()
                 trFee2.Visible = _Return.HasFee2()
                 ddlFee1.Visible = False
-                ddlFee1.Visible = False
+                ddlFee2.Visible = False
                 lblFee1.Visible = True
                 lblFee2.Visible = True
             End If
@@ -2073,7 +2073,7 @@ Partial Class ReturnEntryMobile
     ''' </summary>
     Protected Sub rdpPostMarkDate_SelectedDateChanged(sender As Object, e As SelectedDateChangedEventArgs) Handles rdpPostMarkDate.SelectedDateChanged
         If IsEmployee() Then
-            If e.NewDate.Value.Date <> e.OldDate.Value.Date Then
+            If e.NewDate.HasValue AndAlso e.NewDate.Value.Date <> e.OldDate.Value.Date Then
                 'Changing the postmark date changes the AsOfDate, so the AsOfDateOverride has to be set as well.
                 If e.NewDate.Value.Date = Now.Date() Then
                     _Return.AsOfDateOverride = CType(Nothing, Date)
