@@ -20,7 +20,7 @@
 <div><asp:CheckBox ID="chkSuspect" runat="server" Text="Suspect" /></div>
 <div><asp:DropDownList ID="ddlNoteCategory" runat="server" /></div>
 <div><asp:DropDownList ID="ddlManagingType" runat="server" /></div>
-<div><asp:DropDownList ID="ddlSearchType" runat="server" /></div>
+<div><asp:DropDownList ID="ddlSearchType" runat="server"><asp:ListItem>AND</asp:ListItem><asp:ListItem>OR</asp:ListItem></asp:DropDownList></div>
 <div><asp:Button ID="btnSearch" runat="server" Text="Search" /></div>
 <div><telerik:RadAjaxPanel ID="RadAjaxPanel1" runat="server" /></div>
 <div><uc:PagingNavigation ID="PagingNavigation1" runat="server" /></div>

@@ -22,7 +22,7 @@
 <div><asp:TextBox ID="txtOwnerEmail" runat="server" /></div>
 <div><asp:TextBox ID="txtTID" runat="server" /></div>
 <div><asp:TextBox ID="txtSalesTaxNumber" runat="server" /></div>
-<div><asp:DropDownList ID="ddlSearchType" runat="server" /></div>
+<div><asp:DropDownList ID="ddlSearchType" runat="server"><asp:ListItem>AND</asp:ListItem><asp:ListItem>OR</asp:ListItem></asp:DropDownList></div>
 <div><asp:Button ID="btnSearch" runat="server" Text="Search" /></div>
 <div><telerik:RadAjaxPanel ID="RadAjaxPanel1" runat="server" /></div>
 <div><uc:PagingResultsInfo ID="PagingResultsInfo1" runat="server" /></div>
