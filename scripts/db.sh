@@ -71,12 +71,15 @@ GRANT ALL PRIVILEGES ON Excise.* TO 'excise'@'localhost';
 EOF
 }
 
+build_standin() {
+  if [ ! -f "$STANDIN_DLL" ] || [ -n "$(find "$STANDIN_DIR" -name '*.cs' -newer "$STANDIN_DLL" -print -quit)" ]; then
+    dotnet build "$STANDIN_DIR/SqlServer.csproj" -c Release -nologo -v q >"$DATA/standin-build.log" 2>&1 \
+      || { cat "$DATA/standin-build.log" >&2; exit 1; }
+  fi
+}
+
 start_standin() {
   if ! alive "$DATA/standin.pid"; then
-    if [ ! -f "$STANDIN_DLL" ] || [ -n "$(find "$STANDIN_DIR" -name '*.cs' -newer "$STANDIN_DLL" -print -quit)" ]; then
-      dotnet build "$STANDIN_DIR/SqlServer.csproj" -c Release -nologo -v q >"$DATA/standin-build.log" 2>&1 \
-        || { cat "$DATA/standin-build.log" >&2; exit 1; }
-    fi
     nohup dotnet "$STANDIN_DLL" --port "$TDSPORT" >>"$DATA/standin.log" 2>&1 9>&- &
     echo $! >"$DATA/standin.pid"
   fi
@@ -118,8 +121,10 @@ case "${1:-}" in
   start)
     lock
     start_mysql
-    start_standin
+    build_standin
+    # The schema is loaded before the stand-in listens: tests take an answering port as a ready database.
     load_schema
+    start_standin
     echo "Database up: SQL Server stand-in on 127.0.0.1:$TDSPORT, MariaDB on 127.0.0.1:$MYPORT"
     ;;
   stop)
