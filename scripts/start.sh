@@ -115,7 +115,7 @@ start_standin PaymentServers "$PAY_PORT" --dir "$DATA/payments"
 # Mono's managed (polling) file watcher: with inotify Mono takes one instance per watched markup file and runs out
 # at the kernel's per-user limit of 128 ("Too many open files").
 # It runs in .data/tmp, where paths the code writes relative to the working folder (C:\temp\... on Windows) land.
-(cd "$DATA/tmp" && TMPDIR="$DATA/tmp" MONO_IOMAP=all MONO_MANAGED_WATCHER=enabled exec nohup fastcgi-mono-server4 \
+(cd "$DATA/tmp" && TMPDIR="$DATA/tmp" MONO_IOMAP=all MONO_URI_DOTNETRELATIVEORABSOLUTE=true MONO_MANAGED_WATCHER=enabled exec nohup fastcgi-mono-server4 \
   --applications="/:$SITE" --socket="tcp:127.0.0.1:$FASTCGI_PORT" --logfile="$DATA/fastcgi.log" --loglevels=Standard \
   >>"$DATA/fastcgi-console.log" 2>&1) &
 echo $! >"$DATA/fastcgi.pid"
