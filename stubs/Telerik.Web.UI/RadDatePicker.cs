@@ -68,7 +68,8 @@ namespace Telerik.Web.UI
             if (DateTime.TryParseExact(posted.Trim(), "yyyy-MM-dd", CultureInfo.InvariantCulture, DateTimeStyles.None, out parsed)
                 || DateTime.TryParse(posted.Trim(), out parsed))
                 date = parsed.Date;
-            if (date == SelectedDate) return false;
+            // The box shows only the day, so a selected date that carries a time of day comes back unchanged on its day.
+            if (date == SelectedDate?.Date) return false;
             _oldDate = SelectedDate;
             SelectedDate = date;
             return true;
