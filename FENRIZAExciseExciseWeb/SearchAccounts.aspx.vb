@@ -727,7 +727,8 @@ Partial Public Class SearchAccounts
         Return "AND"
     End Function
 
-    Private Function LastTopLevelIndexOf(ByVal sText As String, ByVal sKeyword As String) As Integer
+    ' The text up to the last sKeyword outside parentheses, so a subquery's own clauses stay; the whole text when there is none.
+    Private Function CutAtLastTopLevel(ByVal sText As String, ByVal sKeyword As String) As String
         Dim iDepth As Integer = 0
         Dim iFound As Integer = -1
         For i As Integer = 0 To sText.Length - 1
@@ -739,7 +740,7 @@ Partial Public Class SearchAccounts
                 iFound = i
             End If
         Next
-        Return iFound
+        Return If(iFound >= 0, sText.Substring(0, iFound), sText)
     End Function
 
     Public Function GetParsedSortExpression() As String
@@ -807,15 +808,9 @@ Partial Public Class SearchAccounts
         End If
 
         Dim sQuery As String = oQuery.QueryText.Trim.ToLower()
-        If sQuery.Contains("where") AndAlso LastTopLevelIndexOf(sQuery, "where") >= 0 Then
-            sQuery = sQuery.Substring(0, LastTopLevelIndexOf(sQuery, "where"))
-        End If
-        If LastTopLevelIndexOf(sQuery, "order by") >= 0 Then
-            sQuery = sQuery.Substring(0, LastTopLevelIndexOf(sQuery, "order by"))
-        End If
-        If LastTopLevelIndexOf(sQuery, "group by") >= 0 Then
-            sQuery = sQuery.Substring(0, LastTopLevelIndexOf(sQuery, "group by"))
-        End If
+        sQuery = CutAtLastTopLevel(sQuery, "where")
+        sQuery = CutAtLastTopLevel(sQuery, "order by")
+        sQuery = CutAtLastTopLevel(sQuery, "group by")
 
         If sQuery = String.Empty Then
             lblError.Text = "Invalid query text for County Specific Query AccountExport / Export in tblQuery."

@@ -155,13 +155,7 @@ Partial Class UserPaymentOptions
                     If _Selectedaccount.ID <= 0 Then
                         _Selectedaccount = Nothing
                     Else
-                        Dim bAccountOwned As Boolean
-                        If Not IsEmployee() AndAlso ExciseWebGlobal.CurrentUser.IsSubUser Then
-                            bAccountOwned = (_Selectedaccount.UserID = ExciseWebGlobal.CurrentUser.ParentId)
-                        Else
-                            bAccountOwned = (_Selectedaccount.UserID = ExciseWebGlobal.CurrentUser.UserID)
-                        End If
-                        If Not bAccountOwned Then
+                        If _Selectedaccount.UserID <> If(Not IsEmployee() AndAlso ExciseWebGlobal.CurrentUser.IsSubUser, ExciseWebGlobal.CurrentUser.ParentId, ExciseWebGlobal.CurrentUser.UserID) Then
                             Throw New System.Security.SecurityException("Attempted to use Bank Account Info of another User.  Information Logged.  " & ExciseWebGlobal.CurrentUser.UserLogin & " (" & ExciseWebGlobal.CurrentUser.UserID & ") tried to use account beloginging to UID: " & _Selectedaccount.UserID)
                         End If
                     End If
