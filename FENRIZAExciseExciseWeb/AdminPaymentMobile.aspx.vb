@@ -686,7 +686,6 @@ Partial Public Class AdminPaymentMobile
                     If iEntry.ReturnClass.Balance = 0.0 Then iAllocationsWithPayBalances += 1
                 Else
                     'Added balance condition to fix payment issue for zero balance returns where amount did not equal Balance 1/25/2011
-                    'FENRIZA-1618:Issue 18
                     If iEntry.Amount < 0 Then
                         'just pass this condition
                     ElseIf (iEntry.Amount > 0 OrElse iEntry.Amount = 0 AndAlso iEntry.ReturnClass.Balance = Nothing AndAlso PaymentSelection1.PaymentType.ToUpper = "ZEROBALANCE") Then
@@ -789,7 +788,6 @@ Partial Public Class AdminPaymentMobile
                                 End If
                             End If
                             'Added the last iEntry amount =0 and balance =0 condition to apply Payment to zero balance returns
-                            'Issue No: FENRIZA-1618 Issue#18
                             If iEntry.Amount > 0 Then
                                 ' To make sure negative allocations don't block the allocation that immediately follows the negative allocation
                                 If iEntry.Amount > 0 OrElse (iEntry.Amount = 0 AndAlso iEntry.ReturnClass.Balance = 0) Then tPayment.AddPaymentAllocation(iEntry.Amount, iEntry.ReturnClass, "", Nothing)

@@ -259,7 +259,7 @@ Public Class ReceiptDisplayMobile
 
             If SessionPaymentId <> _PaymentID And ED.Settings.AutoEmailReceiptInteractivePayments Then
                 'Only send email if page has been loaded within 2 minutes of the creation of the payment
-                'Per Bug 574 - We need to make sure the payment was created within 2 minutes.
+                'We need to make sure the payment was created within 2 minutes.
                 If tPayment.CreateDate.AddMinutes(2) > DateTime.Now Then
                     'record that we sent the email by placing the paymentID as a session variable  This variable should only be reset the when a new payment is created
                     Session("EmailSentForPaymentId") = _PaymentID

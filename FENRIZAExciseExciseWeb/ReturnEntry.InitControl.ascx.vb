@@ -207,7 +207,7 @@ Partial Class ReturnEntry
                 rdpPostMarkDate.SelectedDate = FENRIZATime.Now.Date
             End If
 
-            'Issue 8133: Default the Postmark date to correct date if a customer needs to change the date.
+            'Default the Postmark date to correct date if a customer needs to change the date.
             Dim dtmDateAsOfValue As Date = Date.Now.Date
 
             Dim bNotUnpaid As Boolean? = If(rdpPostMarkDate.SelectedDate Is Nothing, Nothing, rdpPostMarkDate.SelectedDate.GetValueOrDefault() <> dtmDateAsOfValue)

@@ -61,7 +61,6 @@ Partial Public Class ReturnEntry
                         rdpPostMarkDate.SelectedDate = _Return.AsOfDate
                     End If
 
-                    'AsOfDateOverride issue 387
                     If IsAmendMode AndAlso _Return.AsOfDateOverride.Date = #12:00:00 AM# Then
                         _Return.AsOfDateOverride = _Return.AsOfDate.Date
                     End If
@@ -599,7 +598,6 @@ Partial Public Class ReturnEntry
             PropertyAccount.ReturnMonth = _Return.ReturnMonth
             PropertyAccount.ReturnYear = _Return.ReturnYear
 
-            'Bug 337
             Dim rdpDateOfPayment As Date = GetCurrentActiveSessionDate(_Return)
             If Request.QueryString("asof") IsNot Nothing Then
                 rdpDateOfPayment = _Return.AsOfDate
