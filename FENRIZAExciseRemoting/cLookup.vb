@@ -249,7 +249,7 @@ Public Class cLookup
     ''' </summary>
     Public Overrides Property ID() As Integer
         Get
-            Return CInt(_LookupID)
+            Return _LookupID
         End Get
         Set(ByVal value As Integer)
             _LookupID = value
@@ -259,7 +259,7 @@ Public Class cLookup
     <DBColumn(False, DbType.Int32, PrimaryKey:=True, Description:="Primary Key for Lookup Table", MaxLength:=4, DefaultValue:="", NativeType:="int", ColumnName:="LookupID")>
     Public Property LookupID() As Integer
         Get
-            Return CInt(_LookupID)
+            Return _LookupID
         End Get
         Set(ByVal value As Integer)
             ' Setting the current value again reports nothing.
@@ -330,7 +330,7 @@ Public Class cLookup
     <DBColumn(True, DbType.Int32, PrimaryKey:=False, Description:="Display order 999 = Alphabetical by Description, then numbers", MaxLength:=4, DefaultValue:="((99999))", NativeType:="int", ColumnName:="DisplayOrder")>
     Public Property DisplayOrder() As Integer
         Get
-            Return CInt(_DisplayOrder)
+            Return _DisplayOrder
         End Get
         Set(ByVal value As Integer)
             If (_DisplayOrder <> value) Then
@@ -343,7 +343,7 @@ Public Class cLookup
     <DBColumn(True, DbType.Int32, PrimaryKey:=False, Description:="User ID that created this record", MaxLength:=4, DefaultValue:="((0))", NativeType:="int", ColumnName:="CreateByUserID")>
     Public Property CreateByUserID() As Integer
         Get
-            Return CInt(_CreateByUserID)
+            Return _CreateByUserID
         End Get
         Set(ByVal value As Integer)
             If (_CreateByUserID <> value) Then
@@ -369,7 +369,7 @@ Public Class cLookup
     <DBColumn(True, DbType.Int32, PrimaryKey:=False, Description:="User ID that last modified this record", MaxLength:=4, DefaultValue:="((0))", NativeType:="int", ColumnName:="ModifyByUserID")>
     Public Property ModifyByUserID() As Integer
         Get
-            Return CInt(_ModifyByUserID)
+            Return _ModifyByUserID
         End Get
         Set(ByVal value As Integer)
             If (_ModifyByUserID <> value) Then
