@@ -462,7 +462,7 @@ Public Class PaymentProviders
 
             cPaySimpleLog.PSAskInfo(PayingUser.UserCode, decAmount)
             Return Split("True|The *test* transaction was successful|" &
-                          "ECHECK".ToString & "|" &
+                          "ECHECK" & "|" &
                           Microsoft.VisualBasic.Right(CheckAccountNumber, 4) & "|" &
                           "test1234", "|")
         Else
@@ -777,7 +777,7 @@ Public Class PaymentProviders
                 tempReturn =
                     Split(
                         "True|Transaction Passed.  |" &
-                        "ECHECK".ToString & "|" &
+                        "ECHECK" & "|" &
                         Microsoft.VisualBasic.Right(CheckAccountNumber, 4) &
                       String.Format("|{0}", _ConfirmationNumber) &
                       String.Format("|{0}", fee), "|")
@@ -785,7 +785,7 @@ Public Class PaymentProviders
                 tempReturn =
                     Split(
                         "True|Transaction Passed.  |" &
-                        "CREDIT".ToString & "|" &
+                        "CREDIT" & "|" &
                         Microsoft.VisualBasic.Right(CardNumber, 4) &
                        String.Format("|{0}", _ConfirmationNumber) &
                       String.Format("|{0}", fee), "|")
@@ -1394,7 +1394,7 @@ Public Class PaymentProviders
                 Dim rnd As New Random
                 Return Split(bolCommunicationFailure.ToString & "|" &
                               ResponseText & "|" &
-                              "ECHECK".ToString & "|" &
+                              "ECHECK" & "|" &
                               Microsoft.VisualBasic.Right(Me.CheckAccountNumber, 4) & "|" &
                               rnd.Next(1, 999999).ToString("000000") & "|", "|")
             End If
@@ -1420,7 +1420,7 @@ Public Class PaymentProviders
 
         If bolTestRequest Then
             Return Split("True|The *test* transaction was successful|" &
-                          "ECHECK".ToString & "|" &
+                          "ECHECK" & "|" &
                           Microsoft.VisualBasic.Right(CheckAccountNumber, 4) & "|" &
                           "test1234", "|")
         Else
@@ -1474,7 +1474,7 @@ Public Class PaymentProviders
                         End If
                         Return Split(bolCommunicationFailure.ToString & "|" &
                                       ResponseText & "|" &
-                                      "ECHECK".ToString & "|" &
+                                      "ECHECK" & "|" &
                                       Microsoft.VisualBasic.Right(Me.CheckAccountNumber, 4) & "|" &
                                       sPayment.IssueNumber.ToString, "|")
                     Catch ex As Exception
@@ -1527,14 +1527,14 @@ Public Class PaymentProviders
         If bolForceTestFailure Then
             cPaySimpleLog.PSAskInfo(PayingUser.UserCode, decAmount)
             Return Split("False|The *test* transaction failed|" &
-                          "ECHECK".ToString & "|" &
+                          "ECHECK" & "|" &
                           Microsoft.VisualBasic.Right(CheckAccountNumber, 4) & "|" &
                           "test1234", "|")
         Else
             If bolTestRequest Then
                 cPaySimpleLog.PSAskInfo(PayingUser.UserCode, decAmount)
                 Return Split("True|The *test* transaction was successful|" &
-                              "ECHECK".ToString & "|" &
+                              "ECHECK" & "|" &
                               Microsoft.VisualBasic.Right(CheckAccountNumber, 4) & "|" &
                               "test1234", "|")
             Else
@@ -1654,7 +1654,7 @@ Public Class PaymentProviders
                             If IsNothing(ePay.RefNum) Then ePay.RefNum =
                                 String.Empty
                             Dim Returnstrings() As String =
-                                    Split(bolCommunicationFailure.ToString & "|" & ResponseText & "|" & "ECHECK".ToString & "|" &
+                                    Split(bolCommunicationFailure.ToString & "|" & ResponseText & "|" & "ECHECK" & "|" &
                                           Microsoft.VisualBasic.Right(CheckAccountNumber, 4) & "|" & ePay.RefNum.ToString, "|")
                             cPaySimpleLog.PSReponse(ePay, Returnstrings, False)
                             Return Returnstrings
@@ -2124,7 +2124,7 @@ Public Class PaymentProviders
             cPaySimpleLog.PSAskInfo(PayingUser.UserCode, decAmount)
             returnStrings =
                 Split("True|The *test* transaction was successful|" &
-                              "ECHECK".ToString & "|" &
+                              "ECHECK" & "|" &
                               Microsoft.VisualBasic.Right(CheckAccountNumber, 4) & "|" &
                               "test1234", "|")
         End If
@@ -2137,7 +2137,7 @@ Public Class PaymentProviders
                 returnStrings =
                 Split(bolReturnValue.ToString & "|" &
                      strErrMsg & "|" &
-                    "ECHECK".ToString & "|" &
+                    "ECHECK" & "|" &
                     Microsoft.VisualBasic.Right(CheckAccountNumber, 4) & "|" &
                     strConfirmationNumber, "|")
             End If
@@ -2166,7 +2166,7 @@ Public Class PaymentProviders
                     returnStrings =
                         Split(False.ToString & "|" &
                               strErrMsg & "|" &
-                              "ECHECK".ToString & "|" &
+                              "ECHECK" & "|" &
                               Microsoft.VisualBasic.Right(CheckAccountNumber, 4) & "|" &
                               strConfirmationNumber, "|")
                 End If
@@ -2262,7 +2262,7 @@ Public Class PaymentProviders
                             returnStrings =
                                 Split(bolCommunicationFailure.ToString & "|" &
                                       strErrMsg & "|" &
-                                      "ECHECK".ToString & "|" &
+                                      "ECHECK" & "|" &
                                       Microsoft.VisualBasic.Right(CheckAccountNumber, 4) & "|" &
                                       strConfirmationNumber, "|")
                             cPaySimpleLog.PSReponse(ePay, returnStrings, False)
@@ -2292,7 +2292,7 @@ Public Class PaymentProviders
                             returnStrings =
                                 Split(bolCommunicationFailure.ToString & "|" &
                                       strErrMsg & "|" &
-                                      "ECHECK".ToString & "|" &
+                                      "ECHECK" & "|" &
                                       Microsoft.VisualBasic.Right(CheckAccountNumber, 4) & "|" &
                                       strConfirmationNumber, "|")
                             cPaySimpleLog.PSReponse(ePay, returnStrings, False)
@@ -2310,7 +2310,7 @@ Public Class PaymentProviders
                         returnStrings =
                             Split(bolCommunicationFailure.ToString & "|" &
                                   strErrMsg & "|" &
-                                  "ECHECK".ToString & "|" &
+                                  "ECHECK" & "|" &
                                   Microsoft.VisualBasic.Right(CheckAccountNumber, 4) & "|" &
                                   strConfirmationNumber, "|")
 
@@ -2327,7 +2327,7 @@ Public Class PaymentProviders
                         returnStrings =
                             Split(bolCommunicationFailure.ToString & "|" &
                                   strErrMsg & "|" &
-                                  "ECHECK".ToString & "|" &
+                                  "ECHECK" & "|" &
                                   Microsoft.VisualBasic.Right(CheckAccountNumber, 4) & "|" &
                                   strConfirmationNumber, "|")
                     End Try
@@ -2346,7 +2346,7 @@ Public Class PaymentProviders
             returnStrings =
                 Split(bolCommunicationFailure.ToString & "|" &
                       strErrMsg & "|" &
-                      "ECHECK".ToString & "|" &
+                      "ECHECK" & "|" &
                       Microsoft.VisualBasic.Right(CheckAccountNumber, 4) & "|" &
                       strConfirmationNumber, "|")
             cPaySimpleLog.PSReponse(ePay, returnStrings, True)
@@ -2721,7 +2721,7 @@ Public Class PaymentProviders
         'Note: AuthorizationInvoice is displayed as appropriate invoice number (firstname lastname) on bankstatement
         Return Split(True.ToString & "|" _
                     & "Transaction Passed.  " & "|" _
-                    & "ECHECK".ToString & "|" _
+                    & "ECHECK" & "|" _
                     & Microsoft.VisualBasic.Right(Me.CheckAccountNumber, 4) _
                     & String.Format("|{0}", uniquePaymentId), "|")
 
@@ -2752,14 +2752,14 @@ Public Class PaymentProviders
         If bolForceTestFailure Then
             cPaySimpleLog.PSAskInfo(PayingUser.UserCode, decAmount)
             Return Split("False|The *test* transaction failed|" & _
-                         "ECHECK".ToString & "|" & _
+                         "ECHECK" & "|" & _
                          Microsoft.VisualBasic.Right(CheckAccountNumber, 4) & "|" & _
                          "test1234", "|")
         Else
             If bolTestRequest Then
                 cPaySimpleLog.PSAskInfo(PayingUser.UserCode, decAmount)
                 Return Split("True|The *test* transaction was successful|" & _
-                              "ECHECK".ToString & "|" & _
+                              "ECHECK" & "|" & _
                               Microsoft.VisualBasic.Right(CheckAccountNumber, 4) & "|" & _
                               "test1234", "|")
             Else
@@ -2857,7 +2857,7 @@ Public Class PaymentProviders
                             If IsNothing(ePay.RefNum) Then ePay.RefNum =
                                 String.Empty
                             Dim Returnstrings() As String =
-                                    Split(bolCommunicationFailure.ToString & "|" & ResponseText & "|" & "ECHECK".ToString & "|" &
+                                    Split(bolCommunicationFailure.ToString & "|" & ResponseText & "|" & "ECHECK" & "|" &
                                           Microsoft.VisualBasic.Right(CheckAccountNumber, 4) & "|" & ePay.RefNum.ToString, "|")
                             cPaySimpleLog.PSReponse(ePay, Returnstrings, False)
                             Return Returnstrings
@@ -3139,7 +3139,7 @@ Public Class PaymentProviders
             cPaySimpleLog.PSAskInfo(PayingUser.UserCode, decAmount)
             _returnStrings =
                 Split("True|The *test* transaction was successful|" &
-                      "ECHECK".ToString & "|" & strReferencednumber & "|" & "test1234", "|")
+                      "ECHECK" & "|" & strReferencednumber & "|" & "test1234", "|")
 
         End If
 
@@ -3170,7 +3170,7 @@ Public Class PaymentProviders
                         ""
                     Dim strReturn As String =
                         "False|__errorMsg__|" & _
-                        "ECHECK".ToString & "|" & _
+                        "ECHECK" & "|" & _
                         strReferencednumber & "|" & _
                         "__referenceNumber__"
                     strReturn =
@@ -3319,7 +3319,7 @@ Public Class PaymentProviders
                         sbErrors.Append(String.Format("auth_code={0}, message={1}", auth_code, message))
                         Dim strReturn As String =
                                         "False|__errorMsg__|" & _
-                                        "ECHECK".ToString & "|" & _
+                                        "ECHECK" & "|" & _
                                         strReferencednumber & "|" & _
                                         "__referenceNumber__"
                         strReturn =
@@ -3336,7 +3336,7 @@ Public Class PaymentProviders
                         sbErrors.Append(String.Format("EGov_transactionid={0}, message={1}", auth_code, message))
                         Dim strReturn As String =
                                         String.Format("True|{0}|", message) & _
-                                        "ECHECK".ToString & "|" & _
+                                        "ECHECK" & "|" & _
                                         strReferencednumber & "|" & _
                                         "__referenceNumber__"
                         strReturn =
@@ -3375,7 +3375,7 @@ Public Class PaymentProviders
                 _returnStrings =
                     Split(bolReturnValue.ToString & "|" & _
                           EGovErrorMessage & "|" & _
-                          "ECHECK".ToString & "|" & _
+                          "ECHECK" & "|" & _
                           strReferencednumber & "|" & _
                           strUniquePaymentId, "|")
 
@@ -3392,7 +3392,7 @@ Public Class PaymentProviders
                 _returnStrings =
                     Split(bolReturnValue.ToString & "|" & _
                           strErrMsg & "|" & _
-                          "ECHECK".ToString & "|" & _
+                          "ECHECK" & "|" & _
                           strReferencednumber & "|" & _
                           strUniquePaymentId, "|")
 
@@ -3411,7 +3411,7 @@ Public Class PaymentProviders
             _returnStrings =
                 Split(bolReturnValue.ToString & "|" & _
                       strErrMsg & "|" & _
-                      "ECHECK".ToString & "|" & _
+                      "ECHECK" & "|" & _
                       strReferencednumber & "|" & _
                       strUniquePaymentId, "|")
             cPaySimpleLog.PSReponse(ePay, _returnStrings, True)
@@ -3419,7 +3419,7 @@ Public Class PaymentProviders
 
         If IsNothing(_returnStrings) Then
             Dim _sError As String =
-                "False|No array returnStrings()|" & "ECHECK".ToString & "|" & strReferencednumber & "|"
+                "False|No array returnStrings()|" & "ECHECK" & "|" & strReferencednumber & "|"
             _returnStrings =
                 Split(_sError, "|")
             cPaySimpleLog.PSException(_sError)
@@ -3885,7 +3885,7 @@ Public Class PaymentProviders
                 returnStrings =
                     Split(bCommFailure.ToString & "|" & _
                           sErrMsg & "|" & _
-                          "ECHECK".ToString & "|" & _
+                          "ECHECK" & "|" & _
                           Microsoft.VisualBasic.Right(CheckAccountNumber, 4) & "|" & _
                           sConfirmationNumber, "|")
                 Return returnStrings
@@ -3893,7 +3893,7 @@ Public Class PaymentProviders
             If sbErrors.Length = 0 Then
                 returnStrings =
                     Split("True|Transaction Passed.  |" & _
-                                   "ECHECK".ToString & "|" & _
+                                   "ECHECK" & "|" & _
                                    Microsoft.VisualBasic.Right(CheckAccountNumber, 4) _
                                    & String.Format("|{0}", sConfirmationNumber), "|")
             End If
@@ -4259,7 +4259,7 @@ Public Class PaymentProviders
             returnStrings =
                 ReturnResponseArray(True,
                                            "The *test* transaction was successful",
-                                                       "ECHECK".ToString,
+                                                       "ECHECK",
                                            CheckAccountNumber,
                                            "test1234")
             Return returnStrings
