@@ -2020,13 +2020,9 @@ Public Class PaymentProviders
                         "Your transaction was not approved.  Please see the reason(s) below.<br />" & x_response_reason_text & x_avs_code
             End Select
         End If
-        Dim returnStrings2() As String
         ' The last-four field stays empty unless the number passed its length check. The
         ' transaction id is the reference.
-        returnStrings2 =
-            Split(bolCommunicationFailure.ToString & "|" & ResponseText & "|" & strReturnType & "|" & Microsoft.VisualBasic.Right(strCCNum, 4) & "|" & strhcl, "|")
-
-        Return returnStrings2
+        Return Split(bolCommunicationFailure.ToString & "|" & ResponseText & "|" & strReturnType & "|" & Microsoft.VisualBasic.Right(strCCNum, 4) & "|" & strhcl, "|")
     End Function
     Public Function GetECheckMethod() As MethodInfo
         Return GetECheckMethod(Settings.ECheckPaymentProvider)
