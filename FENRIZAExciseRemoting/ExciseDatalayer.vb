@@ -803,8 +803,7 @@ Public Class ExciseDataLayer
 
     Public Function RunCommand(psCommand As String, psArgs As String) As String
         Dim cp As CommandParser = New CommandParser(Me)
-        Dim pret = cp.Run(psCommand, psArgs)
-        Return pret
+        Return cp.Run(psCommand, psArgs)
     End Function
 
     Public Function RightsCanViewBankInfo(nUserID As Integer) As Boolean
