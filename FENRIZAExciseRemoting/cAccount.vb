@@ -371,11 +371,9 @@ Public Class cAccount
     ''' Case-insensitive match of Description against three fixed names, using the current culture.
     ''' </summary>
     Public Function IsCashieringAccount() As Boolean
-        Dim bReturnValue As Boolean = String.Equals(Me.Description, "Vellelor Revenue", StringComparison.CurrentCultureIgnoreCase) OrElse _
+        Return String.Equals(Me.Description, "Vellelor Revenue", StringComparison.CurrentCultureIgnoreCase) OrElse _
                                         String.Equals(Me.Description, "Vellelor Elections", StringComparison.CurrentCultureIgnoreCase) OrElse _
                                         String.Equals(Me.Description, "Vellelor Property", StringComparison.CurrentCultureIgnoreCase)
-
-        Return bReturnValue
 
     End Function
 
