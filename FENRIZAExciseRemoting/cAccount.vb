@@ -1112,7 +1112,7 @@ Public Class cAccount
                     ' are stored with status "I". Me(month, year) is the default DueOnMonth
                     ' property. CreateNewReturn has already saved the return once, so this save
                     ' writes the status and mail-in flag.
-                    r.Status = If(Me(iNewMonth, iNewYear), "A", "I").ToString()
+                    r.Status = If(Me(iNewMonth, iNewYear), "A", "I")
                     r.Save()
                     iCount += 1
                 End If
@@ -1126,7 +1126,7 @@ Public Class cAccount
                     ' or the return was already submitted. Its tax rate is re-read from the period
                     ' rates.
                     If Not r Is Nothing AndAlso (r.IsUnpaidActive Or Not r.IsNeeded) Then
-                        r.Status = If(Me(iNewMonth, iNewYear) AndAlso (Me.IsActive OrElse r.SubmittedDate <> Date.MinValue), "A", "I").ToString()
+                        r.Status = If(Me(iNewMonth, iNewYear) AndAlso (Me.IsActive OrElse r.SubmittedDate <> Date.MinValue), "A", "I")
                         r.TaxRate = GlobalClass.PeriodRates.GetByPeriod(iNewYear, iNewMonth).TaxRatePercentageCustom(r.AccountID, r.ReturnYear, r.ReturnMonth)
                         ' Sub-account detail is re-synced only for returns that remain unpaid and
                         ' active.
