@@ -238,7 +238,7 @@ Public Class cAccountingDate
                     ' Any row that throws adds its message here. After the loop, a non-empty
                     ' message replaces the stored file with the error text and the method
                     ' returns 0, so one bad row blocks the whole file.
-                    sEncryptErr = sEncryptErr & ex.Message.ToString()
+                    sEncryptErr = sEncryptErr & ex.Message
                 End Try
             Next rRow
             'END ACH CHECK RECORD
@@ -482,7 +482,7 @@ Public Class cAccountingDate
                         sbFIle.AppendLine((sbLine.ToString()))
                     End If
                 Catch ex As Exception
-                    sEncryptErr = sEncryptErr & ex.Message.ToString()
+                    sEncryptErr = sEncryptErr & ex.Message
                 End Try
             Next rRow
             'END ACH CHECK RECORD
@@ -1014,7 +1014,7 @@ Public Class cAccountingDate
 
         Catch ex As Exception
             blNoProblems = False
-            sbLog.AppendLine("ERROR:  CloseDayPreProcess() failed.  No payments processed. " & ex.Message.ToString())
+            sbLog.AppendLine("ERROR:  CloseDayPreProcess() failed.  No payments processed. " & ex.Message)
         Finally
             ' The insert sits in Finally on its own connection, so the log row is written even
             ' when building it failed. An error from the insert itself propagates.
@@ -1107,7 +1107,7 @@ Public Class cAccountingDate
 
         Catch ex As Exception
             blNoProblems = False
-            Me.AddLogLine("ERROR:  CloseDayPreProcess() failed.  No payments processed. " & ex.Message.ToString())
+            Me.AddLogLine("ERROR:  CloseDayPreProcess() failed.  No payments processed. " & ex.Message)
         End Try
 
         ' The separator is written after the Try block on success or failure, so successive
