@@ -124,9 +124,9 @@ Public Class cBatchJobDef
                     sbMessages.AppendLine("6. Entry " & iCtr.ToString())
                     sbMessages.AppendLine("ScheduledDate " & .ScheduledDate.ToString())
                     sbMessages.AppendLine("BatchJobDefID " & .BatchJobDefID.ToString())
-                    sbMessages.AppendLine("CodeRule Entry " & .CodeRule.ToString())
-                    sbMessages.AppendLine("CommandText " & .CommandText.ToString())
-                    sbMessages.AppendLine("Description " & .Description.ToString())
+                    sbMessages.AppendLine("CodeRule Entry " & .CodeRule)
+                    sbMessages.AppendLine("CommandText " & .CommandText)
+                    sbMessages.AppendLine("Description " & .Description)
                 End With
             End If
             ' Step one calendar day at a time. The loop stops only after pdtDate's own day is
