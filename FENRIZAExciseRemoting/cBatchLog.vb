@@ -485,7 +485,7 @@ WHERE a.accountid = __accountid__
         Catch ex As Exception
             ' The file name is added to the message so a locked or inaccessible path can be found
             ' from the log.
-            Throw New Exception($"{fn}{Environment.NewLine}{ex.Message.ToString}")
+            Throw New Exception($"{fn}{Environment.NewLine}{ex.Message}")
         End Try
         Return fn
     End Function
@@ -526,7 +526,7 @@ WHERE a.accountid = __accountid__
             sFile.WriteLine(String.Empty)
             sFile.Close()
 
-            Me.AddLogLine($"{lcs.Count()} letter{If(lcs.Count() = 1, "", "s").ToString} needs to be sent for {Me.ScheduledDate.AddDays(1).ToShortDateString}")
+            Me.AddLogLine($"{lcs.Count()} letter{If(lcs.Count() = 1, "", "s")} needs to be sent for {Me.ScheduledDate.AddDays(1).ToShortDateString}")
             Dim tc As cCorrespondence = Nothing
             ' The list is drained rather than enumerated. Each pass takes the first item and
             ' RemoveNoEvent must drop that same CorrespondenceID, or the loop never ends.
