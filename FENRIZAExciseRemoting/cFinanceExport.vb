@@ -79,7 +79,7 @@ Public Class cFinanceExport
        ''' leaves the caller's stream open.
        ''' </summary>
        Public Sub CreateFinanceExport(ByVal oArgs() As Object)
-           Select Case tGlobal.Settings.SettingGroup.ToString.ToLower
+           Select Case tGlobal.Settings.SettingGroup.ToLower
                Case "selberio"
                    Dim fs As New IO.StreamWriter(CType(oArgs(0), System.IO.Stream), System.Text.Encoding.UTF8)
                    fs.WriteLine("No Selberio Export available")
