@@ -47,7 +47,7 @@ Public Class FENRIZADataSourceView
     Private context As System.Web.HttpContext
     Private owner As FENRIZADataSource
 
-    Dim selectCommand As System.Data.Common.DbCommand
+    Dim lastSelectCommand As System.Data.Common.DbCommand
     Dim selectException As System.Exception
     Dim currentSelectParameters As System.Data.Common.DbParameterCollection
 
@@ -151,12 +151,12 @@ Public Class FENRIZADataSourceView
 
     Private Sub RaiseOnSelected(ByVal rowCount As Integer)
         Dim e As New System.Web.UI.WebControls.SqlDataSourceStatusEventArgs( _
-                Me.selectCommand, rowCount, Me.selectException)
+                Me.lastSelectCommand, rowCount, Me.selectException)
         MyBase.OnSelected(e)
     End Sub
 
     Protected Overrides Sub OnSelected(ByVal e As System.Web.UI.WebControls.SqlDataSourceStatusEventArgs)
-        Me.selectCommand = e.Command
+        Me.lastSelectCommand = e.Command
         Me.selectException = e.Exception
         MyBase.OnSelected(e)
     End Sub
