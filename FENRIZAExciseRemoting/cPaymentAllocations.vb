@@ -222,32 +222,32 @@ Public Overridable Function LoadByPaymentAllocationID(ByVal pPaymentAllocationID
   <Description("Get an object in this collection based on the IX_tblPaymentAllocation_AllocationAccountID index on the AllocationAccountID column"), _
   Category("IndexBasedGetBy")> _
 Public Overridable Function GetByAllocationAccountID(ByVal pAllocationAccountID As Integer) As cPaymentAllocation
-    Return CType(GetItemByFieldValue("AllocationAccountID", pAllocationAccountID), cPaymentAllocation)
+    Return GetItemByFieldValue("AllocationAccountID", pAllocationAccountID)
   End Function
 
   <Description("Get an object in this collection based on the IX_tblPaymentAllocation_ToPayment index on the PaymentID column"), _
   Category("IndexBasedGetBy")> _
 Public Overridable Function GetByPaymentID(ByVal pPaymentID As Integer) As cPaymentAllocation
-    Return CType(GetItemByFieldValue("PaymentID", pPaymentID), cPaymentAllocation)
+    Return GetItemByFieldValue("PaymentID", pPaymentID)
   End Function
 
   <Description("Get an object in this collection based on the IX_tblPaymentAllocation_ToReturn index on the ReturnID column"), _
   Category("IndexBasedGetBy")> _
 Public Overridable Function GetByReturnID(ByVal pReturnID As Integer) As cPaymentAllocation
-    Return CType(GetItemByFieldValue("ReturnID", pReturnID), cPaymentAllocation)
+    Return GetItemByFieldValue("ReturnID", pReturnID)
   End Function
 
   <Description("Get an object in this collection based on the IX_tblPaymentAllocation_TransferAccountID index on the TransferAccountID column"), _
   Category("IndexBasedGetBy")> _
 Public Overridable Function GetByTransferAccountID(ByVal pTransferAccountID As Integer) As cPaymentAllocation
-    Return CType(GetItemByFieldValue("TransferAccountID", pTransferAccountID), cPaymentAllocation)
+    Return GetItemByFieldValue("TransferAccountID", pTransferAccountID)
   End Function
 
   <Description("Get an object in this collection based on the PK_tblPaymentAllocation index on the PaymentAllocationID column (PRIMARY KEY)"), _
   Category("IndexBasedGetBy")> _
 Public Overridable Function GetByPaymentAllocationID(ByVal pPaymentAllocationID As Integer) As cPaymentAllocation
     ' The lookup uses only the items already held in this collection.
-    Return CType(GetItemByFieldValue("PaymentAllocationID", pPaymentAllocationID), cPaymentAllocation)
+    Return GetItemByFieldValue("PaymentAllocationID", pPaymentAllocationID)
   End Function
 
 End Class

@@ -42,9 +42,7 @@ Public Class cPenaltyWaives
     End Function
     <Description("Get an object in this collection based on the PK_PenaltyWaive index on the PenaltyWaiveID column (PRIMARY KEY)"), Category("IndexBasedGetBy")> _
     Public Overridable Function GetByPenaltyWaiveID(ByVal pPenaltyWaiveID As Int32) As cPenaltyWaive
-        ' DirectCast passes Nothing through and throws InvalidCastException for any other
-        ' type.
-        Return DirectCast(GetItemByFieldValue("PenaltyWaiveID", pPenaltyWaiveID), cPenaltyWaive)
+        Return GetItemByFieldValue("PenaltyWaiveID", pPenaltyWaiveID)
     End Function
 
     Public Function LoadByReturnId(ByVal returnId As Integer) As Integer

@@ -170,10 +170,8 @@ Public Class cPeriodRates
                 End If
             Next
         Else
-            Return DirectCast(
-            GetItemByFieldsValues(New String() {"ReturnYear", "ReturnMonth"},
-            New Object() {pReturnYear, pReturnMonth}), cPeriodRate
-            )
+            Return GetItemByFieldsValues(New String() {"ReturnYear", "ReturnMonth"},
+            New Object() {pReturnYear, pReturnMonth})
         End If
         Return Nothing
     End Function
@@ -183,9 +181,7 @@ Public Class cPeriodRates
     Public Overridable Function GetByReturnPeriod(
     ByVal pReturnPeriod As Int32) As cPeriodRate
 
-        Return DirectCast(
-        GetItemByFieldValue("ReturnPeriod", pReturnPeriod), cPeriodRate
-        )
+        Return GetItemByFieldValue("ReturnPeriod", pReturnPeriod)
     End Function
 
     <System.ComponentModel.Description("Get an object in this collection based on the PK_tblPeriodRate_MonthYear index on the PeriodRateID column (PRIMARY KEY)"),
@@ -193,9 +189,7 @@ Public Class cPeriodRates
     Public Overridable Function GetByPeriodRateID(
     ByVal pPeriodRateID As Int32) As cPeriodRate
 
-        Return DirectCast(
-        GetItemByFieldValue("PeriodRateID", pPeriodRateID), cPeriodRate
-        )
+        Return GetItemByFieldValue("PeriodRateID", pPeriodRateID)
     End Function
 
 End Class

@@ -44,9 +44,7 @@ Public Class cPhysicalBusinessLocators
 
     <Description("Get an object in this collection based on the PK_PhysicalBusinessLocator index on the PhysicalBusinessLocatorId column (PRIMARY KEY)"), Category("IndexBasedGetBy")> _
     Public Overridable Function GetByPhysicalBusinessLocatorId(ByVal pPhysicalBusinessLocatorId As Int32) As cPhysicalBusinessLocator
-        ' DirectCast passes Nothing through and throws InvalidCastException for any other
-        ' type.
-        Return DirectCast(GetItemByFieldValue("PhysicalBusinessLocatorId", pPhysicalBusinessLocatorId), cPhysicalBusinessLocator)
+        Return GetItemByFieldValue("PhysicalBusinessLocatorId", pPhysicalBusinessLocatorId)
     End Function
 
 End Class

@@ -42,8 +42,7 @@ Public Class cRDCClassifications
     End Function
     <Description("Get an object in this collection based on the PK_RDCClassification index on the RDCClassificationId column (PRIMARY KEY)"), Category("IndexBasedGetBy")> _
     Public Overridable Function GetByRDCClassificationId(ByVal pRDCClassificationId As Int32) As cRDCClassification
-        ' DirectCast passes Nothing through; any other item type throws InvalidCastException.
-        Return DirectCast(GetItemByFieldValue("RDCClassificationId", pRDCClassificationId), cRDCClassification)
+        Return GetItemByFieldValue("RDCClassificationId", pRDCClassificationId)
     End Function
 
 End Class

@@ -69,7 +69,7 @@ Public Class cRDCDepartmentTierFees
         ' This looks only through items already loaded and never queries. It gives Nothing
         ' when absent. The "RDCDepartmentTierFeeid" string must match the property name as
         ' spelled.
-        Return CType(GetItemByFieldValue("RDCDepartmentTierFeeid", pRDCDepartmentTierFeeid), cRDCDepartmentTierFee)
+        Return GetItemByFieldValue("RDCDepartmentTierFeeid", pRDCDepartmentTierFeeid)
     End Function
 #End Region
 

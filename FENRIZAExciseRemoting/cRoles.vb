@@ -63,6 +63,6 @@ Public Class cRoles
    <System.ComponentModel.Category("IndexBasedGetBy")>
    Public Overridable Function GetByRoleID(ByVal pRoleID As Integer) As cRole
       ' Searches only the items already loaded; nothing is read from the database.
-      Return CType(GetItemByFieldValue("RoleID", pRoleID), cRole)
+      Return GetItemByFieldValue("RoleID", pRoleID)
    End Function
 End Class

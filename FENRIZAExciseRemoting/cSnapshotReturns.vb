@@ -145,14 +145,14 @@ System.ComponentModel.Category("IndexBasedLoadBy")> _
     <System.ComponentModel.Description("Get an object in this collection based on the IX_tblAmendedReturn_Account index on the AccountID column"), _
 System.ComponentModel.Category("IndexBasedGetBy")> _
     Public Overridable Function GetByAccountID(ByVal pAccountID As Integer) As cSnapshotReturn
-        Return CType(Me.GetItemByFieldValue("AccountID", pAccountID), cSnapshotReturn)
+        Return Me.GetItemByFieldValue("AccountID", pAccountID)
     End Function
 
 
     <System.ComponentModel.Description("Get an object in this collection based on the IX_tblAmendedReturn_OriginalReturnID index on the OriginalReturnID column"), _
 System.ComponentModel.Category("IndexBasedGetBy")> _
     Public Overridable Function GetByOriginalReturnID(ByVal pOriginalReturnID As Integer) As cSnapshotReturn
-        Return CType(Me.GetItemByFieldValue("OriginalReturnID", pOriginalReturnID), cSnapshotReturn)
+        Return Me.GetItemByFieldValue("OriginalReturnID", pOriginalReturnID)
     End Function
 
 
@@ -179,7 +179,7 @@ System.ComponentModel.Category("IndexBasedGetBy")> _
             ' The two arrays are paired by position, so their orders must stay aligned.
             Dim laFields() As String = {"ReturnType", "ReturnYear", "ReturnMonth"}
             Dim laValues() As Object = {pReturnType, pReturnYear, pReturnMonth}
-            Return CType(Me.GetItemByFieldsValues(laFields, laValues), cSnapshotReturn)
+            Return Me.GetItemByFieldsValues(laFields, laValues)
         End If
     End Function
 
@@ -190,7 +190,7 @@ System.ComponentModel.Category("IndexBasedGetBy")> _
     <System.ComponentModel.Description("Get an object in this collection based on the PK_tblAmendedReturn index on the SnapshotReturnID column (PRIMARY KEY)"), _
 System.ComponentModel.Category("IndexBasedGetBy")> _
     Public Overridable Function GetBySnapshotReturnID(ByVal pSnapshotReturnID As Integer) As cSnapshotReturn
-        Return CType(Me.GetItemByFieldValue("SnapshotReturnID", pSnapshotReturnID), cSnapshotReturn)
+        Return Me.GetItemByFieldValue("SnapshotReturnID", pSnapshotReturnID)
     End Function
 
 End Class

@@ -244,7 +244,7 @@ Public Class cSubReturns
      Category("IndexBasedGetBy")> _
     Public Overridable Overloads Function GetBySubReturnID(ByVal pSubReturnID As Integer) As cSubReturn 'Primary Key
         ' The lookup is on the primary key, so at most one item can match.
-        Return CType(MyBase.GetItemByFieldValue("SubReturnID", pSubReturnID), cSubReturn)
+        Return MyBase.GetItemByFieldValue("SubReturnID", pSubReturnID)
     End Function
 
     ''' <summary>
@@ -257,7 +257,7 @@ Public Class cSubReturns
     Public Overridable Overloads Function GetByParentReturnID(ByVal pParentReturnID As Integer) As cSubReturn 'Non-Unique
         ' The index is non-unique, so only one item comes back even when several share this
         ' ParentReturnID.
-        Return CType(MyBase.GetItemByFieldValue("ParentReturnID", pParentReturnID), cSubReturn)
+        Return MyBase.GetItemByFieldValue("ParentReturnID", pParentReturnID)
     End Function
 
     ''' <summary>
@@ -271,7 +271,7 @@ Public Class cSubReturns
         ' This lookup is also non-unique and returns one item even when several share the
         ' OwnerAccountID. HasSubItemForAccount relies on it returning Nothing when there is no
         ' match.
-        Return CType(MyBase.GetItemByFieldValue("OwnerAccountID", pOwnerAccountID), cSubReturn)
+        Return MyBase.GetItemByFieldValue("OwnerAccountID", pOwnerAccountID)
     End Function
 #End Region
 

@@ -47,7 +47,7 @@ Public Class cTaxAuthorityCodeAndZipCodeMaps
     <ComponentModel.Description("Get an object in this collection based on the PK_tblTaxAuthorityCodeAndZipCodeMap index on the TaxAuthorityCodeAndZipCodeMapId column (PRIMARY KEY)"), ComponentModel.Category("IndexBasedGetBy")> _
     Public Overridable Function GetByTaxAuthorityCodeAndZipCodeMapId(ByVal pTaxAuthorityCodeAndZipCodeMapId As Int32) As cTaxAuthorityCodeAndZipCodeMap
   ' Searches this collection, so only items already loaded can be found.
-  Return CType(GetItemByFieldValue("TaxAuthorityCodeAndZipCodeMapId", pTaxAuthorityCodeAndZipCodeMapId), cTaxAuthorityCodeAndZipCodeMap)
+  Return GetItemByFieldValue("TaxAuthorityCodeAndZipCodeMapId", pTaxAuthorityCodeAndZipCodeMapId)
  End Function
 #End Region
 

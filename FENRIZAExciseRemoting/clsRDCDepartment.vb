@@ -390,7 +390,7 @@ Public Class cRDCDepartments
         ' This searches only the items already in the collection and runs no query. It gives
         ' Nothing if LoadByRDCDepartmentId or another load has not brought the row in. The
         ' field name string must match the property name exactly.
-        Return CType(GetItemByFieldValue("RDCDepartmentId", pRDCDepartmentId), cRDCDepartment)
+        Return GetItemByFieldValue("RDCDepartmentId", pRDCDepartmentId)
     End Function
 #End Region
 
