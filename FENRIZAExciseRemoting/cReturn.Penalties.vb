@@ -224,7 +224,7 @@ Partial Public Class cReturn
 
                 End If
 
-                AddCalcDetailLine("For Penalty Purposes Tax Unpaid Prior to duedate was: " & CDec(dblTaxForPenalty).ToString("c") & " ie, " & CDec(Me.TotalTaxDue - dblTaxForPenalty).ToString("c") & " difference from TotalTaxDue")
+                AddCalcDetailLine("For Penalty Purposes Tax Unpaid Prior to duedate was: " & dblTaxForPenalty.ToString("c") & " ie, " & (Me.TotalTaxDue - dblTaxForPenalty).ToString("c") & " difference from TotalTaxDue")
 
                 If Me.KeepCollectionAllowance = True Then
                     ' Keeping the allowance lowers the basis by it, so 600.00 with a 15.00
@@ -250,7 +250,7 @@ Partial Public Class cReturn
 
                     'Penalty is charged at 10% per annum calculated monthly based on the net tax amount available to be paid.
                     Me.Penalty = Math.Round(CDec(newPenaltyRate / 100D * dblTaxForPenalty), 2, MidpointRounding.AwayFromZero)
-                    AddCalcDetailLine("Penalty = " & Me.Penalty.ToString("c") & " = Penalty Percentage for Period * Tax for penalty = " & (newPenaltyRate / 100D).ToString("0.00%") & " x " & CDec(dblTaxForPenalty).ToString("c"))
+                    AddCalcDetailLine("Penalty = " & Me.Penalty.ToString("c") & " = Penalty Percentage for Period * Tax for penalty = " & (newPenaltyRate / 100D).ToString("0.00%") & " x " & dblTaxForPenalty.ToString("c"))
                 End If
 
                 If dblTaxForPenalty <> 0 AndAlso AmendMode Then
@@ -305,7 +305,7 @@ Partial Public Class cReturn
                         Me.Penalty = snapshotReturn.Penalty - Math.Abs(AmendToPriorPenalty)
                     End If
 
-                    AddCalcDetailLine("Penalty = " & Me.Penalty.ToString("c") & " = Penalty Percentage for Period * Tax for penalty = " & (newPenaltyRate / 100D).ToString("0.00%") & " x " & CDec(dblTaxForPenalty).ToString("c"))
+                    AddCalcDetailLine("Penalty = " & Me.Penalty.ToString("c") & " = Penalty Percentage for Period * Tax for penalty = " & (newPenaltyRate / 100D).ToString("0.00%") & " x " & dblTaxForPenalty.ToString("c"))
 
 
 
