@@ -131,7 +131,7 @@ Public Class cPendingPayments
 
         lCmd = _DB.GetCommand(sSQL)
 
-        If psStatus <> "" Then sSQL = sSQL.Replace("@Status", psStatus.ToString)
+        If psStatus <> "" Then sSQL = sSQL.Replace("@Status", psStatus)
         sSQL = sSQL.Replace("@ScheduledDate", pdStopDate.Date.ToString)
 
         Return sSQL

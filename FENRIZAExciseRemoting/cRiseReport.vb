@@ -217,7 +217,7 @@ Public Class cRiseReport
 			tDR.Dispose()
 			tDR = Nothing
 		Catch ex As Exception
-			Dim Err1 As String = ex.Message.ToString
+			Dim Err1 As String = ex.Message
 			Throw New Exception("Error getting Excise Data in cRiseReport.FormatExciseData.  If IE 11 reset security levels. ", ex)
 		End Try
 
