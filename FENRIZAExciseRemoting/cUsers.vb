@@ -29,9 +29,7 @@ Public Class cUsers
 		cmd.CommandText = "SELECT " & Me.GetCSVListofDBFields() & " FROM " & Me.GetTableName & " WITH(NOLOCK) WHERE UserName Like @UserName"
 		cmd.Parameters.Add(Me._DB.Param("@UserName", sUserNamePrefix & "%"))
 
-		Dim iCount = Me.Load(cmd)
-
-		Return iCount
+		Return Me.Load(cmd)
 	End Function
 
 	''' <summary>
@@ -50,9 +48,7 @@ Public Class cUsers
 		cmd.CommandText = "SELECT " & Me.GetCSVListofDBFields() & " FROM " & Me.GetTableName & " WITH(NOLOCK) WHERE EMailAddress = @EMailAddress"
 		cmd.Parameters.Add(Me._DB.Param("EMailAddress", sEmailAddress))
 
-		Dim iCount = Me.Load(cmd)
-
-		Return iCount
+		Return Me.Load(cmd)
 	End Function
 
 	''' <summary>
@@ -69,9 +65,7 @@ Public Class cUsers
 		cmd.CommandText = "SELECT " & Me.GetCSVListofDBFields() & " FROM " & Me.GetTableName & " WITH(NOLOCK) WHERE Active=@Active"
 		cmd.Parameters.Add(Me._DB.Param("@Active", bActive))
 
-		Dim iCount = Me.Load(cmd)
-
-		Return iCount
+		Return Me.Load(cmd)
 	End Function
 
 	''' <summary>
@@ -91,9 +85,7 @@ Public Class cUsers
 		cmd.Parameters.Add(Me._DB.Param("@UserName", sUserNamePrefix & "%"))
 		cmd.Parameters.Add(Me._DB.Param("@Active", bActive))
 
-		Dim iCount = Me.Load(cmd)
-
-		Return iCount
+		Return Me.Load(cmd)
 	End Function
 
 	Public Function LoadByUserCodeCustom(ByVal sUserCode As String) As Integer
@@ -103,9 +95,7 @@ Public Class cUsers
 		cmd.CommandText = "SELECT " & Me.GetCSVListofDBFields() & " FROM " & Me.GetTableName & " WITH(NOLOCK) WHERE UserCode = @UserCode"
 		cmd.Parameters.Add(Me._DB.Param("@UserCode", sUserCode))
 
-		Dim iCount = Me.Load(cmd)
-
-		Return iCount
+		Return Me.Load(cmd)
 	End Function
 
 
@@ -116,9 +106,7 @@ Public Class cUsers
 		cmd.CommandText = "SELECT " & Me.GetCSVListofDBFields() & " FROM " & Me.GetTableName & " WITH(NOLOCK) WHERE username = @username"
 		cmd.Parameters.Add(Me._DB.Param("@username", suserName))
 
-		Dim iCount = Me.Load(cmd)
-
-		Return iCount
+		Return Me.Load(cmd)
 
 	End Function
 
@@ -262,12 +250,9 @@ Public Class cUsers
 	Public Overridable Function GetByUserType(ByVal pUserType As String) As cUser
 
 		'First look in the in memory collection
-		Dim objItem As cUser
 		' The in-memory match is returned, or Nothing, with no database load. UserType is not
 		' unique, so one of possibly several users comes back.
-		objItem = Me.GetItemByFieldValue("UserType", pUserType)
-
-		Return objItem
+		Return Me.GetItemByFieldValue("UserType", pUserType)
 
 	End Function
 	<System.ComponentModel.Description("Get an object in this collection based on the IX_tblUserCode index on the UserCode column")>
@@ -275,10 +260,7 @@ Public Class cUsers
 	Public Overridable Function GetByUserCode(ByVal pUserCode As String) As cUser
 
 		'First look in the in memory collection
-		Dim objItem As cUser
-		objItem = Me.GetItemByFieldValue("UserCode", pUserCode)
-
-		Return objItem
+		Return Me.GetItemByFieldValue("UserCode", pUserCode)
 
 	End Function
 	<System.ComponentModel.Description("Get an object in this collection based on the PK_tblUsers index on the UserID column (PRIMARY KEY)")>
@@ -286,10 +268,7 @@ Public Class cUsers
 	Public Overridable Function GetByUserID(ByVal pUserID As Integer) As cUser
 
 		'First look in the in memory collection
-		Dim objItem As cUser
-		objItem = Me.GetItemByFieldValue("UserID", pUserID)
-
-		Return objItem
+		Return Me.GetItemByFieldValue("UserID", pUserID)
 
 	End Function
 #End Region
