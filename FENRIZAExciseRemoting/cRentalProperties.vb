@@ -78,14 +78,14 @@ Public Class cRentalProperties
 
 
         ' ParentItem must be set, since its ID selects the rows to delete.
-        Dim idaid As Long = Me.ParentItem.ID
+        Dim accountId As Long = Me.ParentItem.ID
 
 
         'Delete the rental properties of the account that were created today.
         Dim loRentals As New cRentalProperties(Me._DB, Me.GlobalClass)
         ' "Today" is the database server's date from GETDATE(), not the client's. Only the
         ' date part is compared, so any time of day matches.
-        loRentals.Load(String.Format("select * from tblRentalProperty WITH(NOLOCK) WHERE AccountId={0} and  CAST(createdate AS DATE) = CAST(GETDATE() AS DATE)", idaid))
+        loRentals.Load(String.Format("select * from tblRentalProperty WITH(NOLOCK) WHERE AccountId={0} and  CAST(createdate AS DATE) = CAST(GETDATE() AS DATE)", accountId))
         Dim optimizedIdsToDelete As New List(Of Long)
         For Each loRental As cRentalProperty In loRentals
 

@@ -375,7 +375,7 @@ Partial Public Class cReturn
         amendStoppedByRecalculatePatialPaidReturnBeingAmendedUp_TIP_Order = False
         Dim props As cReturnAmendsInProgressProperties = Me.AmendingSetFlagsGetAmountDueAfterAmended(Me.ReturnID)
         If (GlobalClass.Settings.DoNotUseEnhancedAmendDownProcess <> "0") AndAlso (Me.AmendMode = True) Then
-            Dim StringT As String = GlobalClass.Settings.PaymentApplyOrder
+            Dim paymentApplyOrder As String = GlobalClass.Settings.PaymentApplyOrder
             If props.amendingUpDown = cAmendingUp AndAlso Me.Status = "B" Then
 
                 'Below are the two not same test cases that must come out the same. 
@@ -383,10 +383,10 @@ Partial Public Class cReturn
                 'ODE-343	Expected Result
                 'check that
                 'ODE-343&342&341	Expected Result
-                If StringT.ToUpper.StartsWith("I") Then
+                If paymentApplyOrder.ToUpper.StartsWith("I") Then
                     amendStoppedByRecalculatePatialPaidReturnBeingAmendedUp_TIP_Order = Me.RecalculatePatialPaidReturnBeingAmendedUp_IPT_Order()
                 End If
-                If StringT.ToUpper.StartsWith("T") Then
+                If paymentApplyOrder.ToUpper.StartsWith("T") Then
                     amendStoppedByRecalculatePatialPaidReturnBeingAmendedUp_TIP_Order = Me.RecalculatePatialPaidReturnBeingAmendedUp_TIP_Order()
                 End If
 
@@ -395,10 +395,10 @@ Partial Public Class cReturn
             ' Amending down is tried only if the amend-up step did not already stop the amend.
             If amendStoppedByRecalculatePatialPaidReturnBeingAmendedUp_TIP_Order = False AndAlso props.amendingUpDown = cAmendingDown Then
                 'The Current return is not the one that we are amending in the year and the amount
-                If StringT.ToUpper.StartsWith("T") Then
+                If paymentApplyOrder.ToUpper.StartsWith("T") Then
                     amendStoppedByRecalculatePatialPaidReturnBeingAmendedUp_TIP_Order = RecalculateTotalInterestForAmendingDown_TIP()
                 End If
-                If StringT.ToUpper.StartsWith("I") Then
+                If paymentApplyOrder.ToUpper.StartsWith("I") Then
                     amendStoppedByRecalculatePatialPaidReturnBeingAmendedUp_TIP_Order = RecalculateTotalInterestForAmendingDown_IPT()
                 End If
 
@@ -523,7 +523,7 @@ Partial Public Class cReturn
         If GlobalClass.Settings.DoNotUseEnhancedAmendDownProcess = "0" Then 'the option is to user the really old school methods.
             Return amendStoppedByRecalculatePatialPaidReturnBeingAmendedUp_TIP_Order
         End If
-        Dim StringT As String = GlobalClass.Settings.PaymentApplyOrder
+        Dim paymentApplyOrder As String = GlobalClass.Settings.PaymentApplyOrder
         Dim DifferanceCurrentTotalDueToSnapshotBeingAmendedToTotalDue As Decimal = 0D
         Dim snapshotReturnForAmendingReturn As cSnapshotReturn = Nothing
         ' Falls back to the youngest snapshot when none predates the amend, signalled by

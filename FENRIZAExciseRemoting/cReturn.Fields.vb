@@ -272,7 +272,7 @@ Partial Public Class cReturn
         Dim RetFields As New FENRIZALib.FieldsCollection
         Dim act As New cAccount(_DB, GlobalClass)
         Dim FullAddress As String = ""
-        Dim b As cUser
+        Dim owningUser As cUser
         Dim rp As cRentalProperty
         Dim PhysicalAddress As String
         Dim PhoneNum As String
@@ -283,8 +283,8 @@ Partial Public Class cReturn
         act.Load(Me.AccountID)
         act.AddToFieldsCollection(RetFields)
         Me.GlobalClass.Settings.AddSettingsToFieldsCollection(RetFields)
-        b = GlobalClass.Users(act.UserID)
-        b.AddToFieldsCollection(RetFields)
+        owningUser = GlobalClass.Users(act.UserID)
+        owningUser.AddToFieldsCollection(RetFields)
 
         rp = Nothing
         If Not rp Is Nothing Then
@@ -295,7 +295,7 @@ Partial Public Class cReturn
 
         End If
 
-        RetFields.Add("tblUser_FullAddress", b.FullAddress)
+        RetFields.Add("tblUser_FullAddress", owningUser.FullAddress)
 
         Me.AddToFieldsCollection(RetFields)
 

@@ -830,7 +830,7 @@ Partial Public Class cReturn
     ''' </summary>
     Public Function PayWithCredit(ByVal pdecCreditAmount As Decimal, ByVal pPostedDate As Date, ByVal psPaymentSource As String) As Integer
         '' Routine to Pay with credit
-        Dim int As Integer = 0
+        Dim newPaymentID As Integer = 0
         Dim decAmount As Decimal = pdecCreditAmount
 
         ' A zero or negative request returns 0 without starting a transaction.
@@ -879,7 +879,7 @@ Partial Public Class cReturn
                     Me.GetParentAccount.Save()
                 End If
 
-                int = pay.ID
+                newPaymentID = pay.ID
 
             End If
 
@@ -887,7 +887,7 @@ Partial Public Class cReturn
 
         End If
 
-        Return int
+        Return newPaymentID
 
     End Function
 
