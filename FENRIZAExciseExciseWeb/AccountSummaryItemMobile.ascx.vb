@@ -252,7 +252,7 @@ Partial Public Class AccountSummaryItemMobile
                 lblPaymentApplied.Text = "Payment Amount"
             End If
 
-            lblAccountHeader.Text = WebString(CType(_Account, cAccount).Name) & " -  Account #" & _account.ID
+            lblAccountHeader.Text = WebString(_Account.Name) & " -  Account #" & _account.ID
 #Region "ACH - Header"
             If _displayAccountStatus Then
                 lblAccountHeaderStatus.Visible = True
@@ -291,21 +291,21 @@ Partial Public Class AccountSummaryItemMobile
             lblAccountName.Text = WebString(_Account.Name)
 
             ' An account with no rental properties shows "N/A" and "0/0".
-            If CType(_Account, cAccount).RentalProperties.Count() = 0 Then
+            If _Account.RentalProperties.Count() = 0 Then
                 litPropAddress.Text = "N/A"
                 lblPropertyCount.Text = "0/0"
             Else
                 ' Only the first property is shown, so the count reads "1/n", for example "1/3".
-                lblPropertyCount.Text = "1/" & CType(_Account, cAccount).RentalProperties.Count()
+                lblPropertyCount.Text = "1/" & _Account.RentalProperties.Count()
 
-                CType(_Account, cAccount).RentalProperties.Sort("OwnerName")
+                _Account.RentalProperties.Sort("OwnerName")
                 ' The address shown is Items(0) in the order set here.
-                CType(_Account, cAccount).RentalProperties.Sort("SortNameFirst desc, OwnerName")
+                _Account.RentalProperties.Sort("SortNameFirst desc, OwnerName")
 
-                litPropAddress.Text = "<a class='btn btn-info' href=""EditAccount.aspx?id=" & CType(_Account, cAccount).ID & "#propertyinfo"" title=""Go to property information for this account"">" & WebUtils.NewLineToLineBreak(CType(_Account, cAccount).RentalProperties.Items(0).PropertyFullAddress, False) & "</a>"
+                litPropAddress.Text = "<a class='btn btn-info' href=""EditAccount.aspx?id=" & _Account.ID & "#propertyinfo"" title=""Go to property information for this account"">" & WebUtils.NewLineToLineBreak(_Account.RentalProperties.Items(0).PropertyFullAddress, False) & "</a>"
 
-                If CType(_Account, cAccount).HasSubAccounts Then
-                    litPropAddress.Text &= "<br/><br/><a class='btn btn-info' href=""SubaccountInfo.aspx?id=" & CType(_Account, cAccount).ID & """ title=""View Sub Accounts"">View [count] Sub Accounts</a>"
+                If _Account.HasSubAccounts Then
+                    litPropAddress.Text &= "<br/><br/><a class='btn btn-info' href=""SubaccountInfo.aspx?id=" & _Account.ID & """ title=""View Sub Accounts"">View [count] Sub Accounts</a>"
                     ' The [count] placeholder becomes the number of managed accounts.
                     litPropAddress.Text = litPropAddress.Text.Replace("[count]", _Account.ManagedAccounts.Count().ToString())
                 End If
@@ -313,18 +313,18 @@ Partial Public Class AccountSummaryItemMobile
                 ' Current manager accounts take precedence over the previous-payment link, which
                 ' adds previous=1. In the ElseIf branch the count is zero, so the text reads
                 ' "Companies".
-                If CType(_Account, cAccount).ManagerAccounts.Count() > 0 Then
-                    litPropAddress.Text &= "<br/><br/><a class='btn btn-info' href=""ManagementPaymentInfo.aspx?id=" & CType(_Account, cAccount).ID & """ title=""View Payments Made By Management Company"">View Payments Made By " & _
-                    "Management Compan" & If(CType(_Account, cAccount).ManagerAccounts.Count() = 1, "y", "ies") & "</a>"
-                ElseIf CType(_Account, cAccount).HadPreviousManagementCompanyPayment Then
-                    litPropAddress.Text &= "<br/><br/><a class='btn btn-info' href=""ManagementPaymentInfo.aspx?previous=1&id=" & CType(_Account, cAccount).ID & """ title=""View Payments Made By Management Company"">View Payments Made By " & _
-                    "Management Compan" & If(CType(_Account, cAccount).ManagerAccounts.Count() = 1, "y", "ies") & "</a>"
+                If _Account.ManagerAccounts.Count() > 0 Then
+                    litPropAddress.Text &= "<br/><br/><a class='btn btn-info' href=""ManagementPaymentInfo.aspx?id=" & _Account.ID & """ title=""View Payments Made By Management Company"">View Payments Made By " & _
+                    "Management Compan" & If(_Account.ManagerAccounts.Count() = 1, "y", "ies") & "</a>"
+                ElseIf _Account.HadPreviousManagementCompanyPayment Then
+                    litPropAddress.Text &= "<br/><br/><a class='btn btn-info' href=""ManagementPaymentInfo.aspx?previous=1&id=" & _Account.ID & """ title=""View Payments Made By Management Company"">View Payments Made By " & _
+                    "Management Compan" & If(_Account.ManagerAccounts.Count() = 1, "y", "ies") & "</a>"
                 End If
             End If
 
             ' An unknown frequency code leaves the text empty; the columns are still shown.
             If Settings.ShowSummaryPaymentFrequency Then
-                Dim fPaymentFreq As cPaymentFrequency = CType(_Account, cAccount).GlobalClass.PaymentFrequencies.GetByCode(_Account.PaymentFrequency)
+                Dim fPaymentFreq As cPaymentFrequency = _Account.GlobalClass.PaymentFrequencies.GetByCode(_Account.PaymentFrequency)
                 If fPaymentFreq IsNot Nothing Then
                     lblPaymentFrequency.Text = fPaymentFreq.Description
                 Else
@@ -337,7 +337,7 @@ Partial Public Class AccountSummaryItemMobile
                 EmptySummaryHeader.Visible = False
                 ColSummPayFreq.Visible = True
             End If
-            lblStatus.Text = WebString(CType(_Account, cAccount).GlobalClass.Lookups.GetDescriptionForObject(_Account.Status, CType(_Account, cAccount).FieldAttributes("Status")))
+            lblStatus.Text = WebString(_Account.GlobalClass.Lookups.GetDescriptionForObject(_Account.Status, _Account.FieldAttributes("Status")))
 
             ' Any nonzero credit is shown, with negative credit on a pink background.
             ' Non-employees never see frozen credit.
@@ -350,7 +350,7 @@ Partial Public Class AccountSummaryItemMobile
                     lblCreditAvailable.Visible = False
                 End If
             End If
-            hlPayHistory.NavigateUrl = "~/Payments.aspx?accountid=" & CType(_Account, cAccount).ID.ToString
+            hlPayHistory.NavigateUrl = "~/Payments.aspx?accountid=" & _Account.ID.ToString
 
             ' Only the first image document is opened.
             If _Account.ImageDocuments.Count() > 0 Then
@@ -443,7 +443,7 @@ Partial Public Class AccountSummaryItemMobile
             ReturnSummaryItems.Controls.Clear()
             Dim fdecTotalBalance As Decimal = 0
             If Me._ShowReturnDetail Then
-                If CType(_Account, cAccount).ManagerAccounts.Count() > 0 _
+                If _Account.ManagerAccounts.Count() > 0 _
                Then
                     thManagerHeader.Visible = True
                 End If
@@ -652,10 +652,10 @@ Partial Public Class AccountSummaryItemMobile
                     For Each fItem As DictionaryEntry In fReturnTotals
                         fItemDataStringBuilder.AppendLine(fItem.Key.ToString & ": " & CType(fItem.Value, Decimal).ToString("c") & "<br />")
                     Next
-                    fItemDataStringBuilder.AppendLine("Total: " & CDec(fdecTotalBalance).ToString("c"))
+                    fItemDataStringBuilder.AppendLine("Total: " & fdecTotalBalance.ToString("c"))
                     lblAmountDue.Text = fItemDataStringBuilder.ToString()
                 Else
-                    lblAmountDue.Text = CDec(fdecTotalBalance).ToString("c")
+                    lblAmountDue.Text = fdecTotalBalance.ToString("c")
                 End If
 
                 lblAmountDue.ToolTip = "This is a sum of all active return balances as of today (" & FENRIZATime.Now().ToShortDateString & ")."
@@ -713,7 +713,7 @@ Partial Public Class AccountSummaryItemMobile
                 ' This replaces the amount set by the returns block, including any per-type
                 ' breakdown, with the sum of TotalDue over the active returns that get payment
                 ' lines.
-                lblAmountDue.Text = CDec(fdecTotalBalance).ToString("c")
+                lblAmountDue.Text = fdecTotalBalance.ToString("c")
                 If fReturnCount = 0 Then
                     pnlPayments.Visible = False
                     ' pnlPayments was hidden on the line above, so only the hide flag and
