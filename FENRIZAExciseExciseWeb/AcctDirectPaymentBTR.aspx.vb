@@ -489,7 +489,7 @@ Public Class AcctDirectPaymentBTR
                 ' means the charge failed.
                 Dim parts() As String = paymentExpressResult.Split("|"c)
                 If parts(0).StartsWith("Error:") Then
-                    Me.lblErrorText.Text = CStr(parts(0))
+                    Me.lblErrorText.Text = parts(0)
                     Me.pnlErrorText.Visible = True
                     Return False
                 End If
@@ -533,7 +533,7 @@ Public Class AcctDirectPaymentBTR
                     ' The provider method takes (False, amount, "CREDITCARD", ""). Its result
                     ' array holds success in 0, the error text in 1, the authorization parts in 3
                     ' and 4, and the fee in 5.
-                    Results = CType(MethodName.Invoke(ppass, New Object() {False, CType(payment.AmountOfCash, Decimal), "CREDITCARD", ""}), String())
+                    Results = CType(MethodName.Invoke(ppass, New Object() {False, payment.AmountOfCash, "CREDITCARD", ""}), String())
                 Catch ex As Exception
                     Remoting.cPaySimpleLog.PSException(ex.ToString)
                     ' The error panel is made visible later by HandlePaymentError.
