@@ -233,7 +233,7 @@ Partial Public Class AdminPayment
                 If Not IsNothing(SaveID) Then
                     Try
                         Dim sqs As New FENRIZA.[Shared].SecureQueryString(Request.QueryString("userid"), Now)
-                        Integer.TryParse(CStr(sqs("userid")), _UserID)
+                        Integer.TryParse(sqs("userid"), _UserID)
                     Catch ex As Exception
                         Integer.TryParse(SaveID.ToString(), _UserID)
                     End Try
@@ -467,7 +467,7 @@ Partial Public Class AdminPayment
                     End If
 
                     drReturns = dtReturns.NewRow()
-                    drReturns("description") = CStr(AccountSum.Account.AccountID) & " - " & ApplicableReturn.PeriodInEnglish(False).ToString()
+                    drReturns("description") = CStr(AccountSum.Account.AccountID) & " - " & ApplicableReturn.PeriodInEnglish(False)
                     drReturns("code") = ApplicableReturn.ReturnID
                     drReturns("javascriptcode") = "GetRadWindow().BrowserWindow.applyRemainderToReturn(" & ApplicableReturn.ID.ToString() & ");"
                     dtReturns.Rows.Add(drReturns)

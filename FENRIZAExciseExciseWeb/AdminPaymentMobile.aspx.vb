@@ -383,7 +383,7 @@ Partial Public Class AdminPaymentMobile
                         If iReturn.IsSubmitted Then
                             If iReturn.IsPastDue Then pastDueReturns.Add(New Generic.KeyValuePair(Of Integer, Integer)(objItem.Account.AccountID, iReturn.ReturnID))
                             DtRow = dtReturns.NewRow
-                            DtRow("description") = objItem.Account.AccountID & " - " & iReturn.PeriodInEnglish(False).ToString
+                            DtRow("description") = objItem.Account.AccountID & " - " & iReturn.PeriodInEnglish(False)
                             DtRow("code") = iReturn.ReturnID
                             DtRow("javascriptcode") = "GetRadWindow().BrowserWindow.applyRemainderToReturn(" & iReturn.ID.ToString & ");"
                             dtReturns.Rows.Add(DtRow)
