@@ -775,7 +775,7 @@ Public Class CloseAccountingDay
         Dim _ach As New cAccountingDate(DataLayer.DataBase, Globals)
         ' The list is empty when no day is closed yet, and then there is no file to show.
         If ddlAccountingDateID.SelectedValue = String.Empty Then Exit Sub
-        _ach.Load(CInt(ddlAccountingDateID.SelectedValue.ToString))
+        _ach.Load(CInt(ddlAccountingDateID.SelectedValue))
         Try
             Dim BFdata As String = ""
             Try
