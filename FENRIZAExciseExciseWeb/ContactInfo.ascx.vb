@@ -910,7 +910,7 @@ Partial Class Controls_ContactInfo
         _FieldDefaults = New cFieldDefaults(dl.DB, Globals)
         _FieldDefaults.LoadByPageName(System.IO.Path.GetFileNameWithoutExtension(Page.AppRelativeVirtualPath))
         For Each fld As cFieldDefault In _FieldDefaults
-            ve = Me.FindControl("lbl" & fld.FieldName.ToString & "validator")
+            ve = Me.FindControl("lbl" & fld.FieldName & "validator")
             If Not ve Is Nothing Then
                 Dim l As Label = TryCast(ve, Label)
                 l.Visible = fld.IsRequired
@@ -921,20 +921,20 @@ Partial Class Controls_ContactInfo
                     Continue For
                 End If
             End If
-            ve = Me.FindControl("txt" & fld.FieldName.ToString)
+            ve = Me.FindControl("txt" & fld.FieldName)
             If Not ve Is Nothing Then
                 Dim t As TextBox = TryCast(ve, TextBox)
                 t.Enabled = Not fld.FieldReadOnly
                 t.Visible = fld.FieldVisible
                 t = Nothing
             End If
-            ve = Me.FindControl("tr" & fld.FieldName.ToString)
+            ve = Me.FindControl("tr" & fld.FieldName)
             If Not ve Is Nothing Then
                 Dim tr As HtmlTableRow = TryCast(ve, HtmlTableRow)
                 tr.Visible = fld.FieldVisible
                 tr = Nothing
             End If
-            ve = Me.FindControl("txt" & fld.FieldName.ToString & "validator")
+            ve = Me.FindControl("txt" & fld.FieldName & "validator")
             If Not ve Is Nothing Then
                 Dim rv As RequiredFieldValidator = TryCast(ve, RequiredFieldValidator)
                 rv.Enabled = fld.IsRequired

@@ -588,7 +588,7 @@ Partial Class Controls_ContactInfoMobile
         _FieldDefaults.LoadByPageName(System.IO.Path.GetFileNameWithoutExtension(Page.AppRelativeVirtualPath))
         For Each o As cFieldDefault In _FieldDefaults
             'First set the label for the validator
-            oFieldctrl = Me.FindControl("lbl" & o.FieldName.ToString & "validator")
+            oFieldctrl = Me.FindControl("lbl" & o.FieldName & "validator")
             If Not oFieldctrl Is Nothing Then
                 Dim oLbl As Label = TryCast(oFieldctrl, Label)
                 oLbl.Visible = o.IsRequired
@@ -600,7 +600,7 @@ Partial Class Controls_ContactInfoMobile
             If IsEmployee() AndAlso Globals.Settings.RequiredFieldsApplyToAdmin = False Then
                 'top of the loop goes to the next ieteration of the loop 
             Else
-                oFieldctrl = Me.FindControl("txt" & o.FieldName.ToString)
+                oFieldctrl = Me.FindControl("txt" & o.FieldName)
                 If Not oFieldctrl Is Nothing Then
                     Dim oTxt As TextBox = TryCast(oFieldctrl, TextBox)
                     oTxt.Enabled = Not o.FieldReadOnly
@@ -608,14 +608,14 @@ Partial Class Controls_ContactInfoMobile
                     oTxt = Nothing
                 End If
                 'Now Set the Control Row
-                oFieldctrl = Me.FindControl("tr" & o.FieldName.ToString)
+                oFieldctrl = Me.FindControl("tr" & o.FieldName)
                 If Not oFieldctrl Is Nothing Then
                     Dim otr As System.Web.UI.HtmlControls.HtmlControl = TryCast(oFieldctrl, System.Web.UI.HtmlControls.HtmlControl)
                     otr.Visible = o.FieldVisible
                     otr = Nothing
                 End If
 
-                oFieldctrl = Me.FindControl("txt" & o.FieldName.ToString & "validator")
+                oFieldctrl = Me.FindControl("txt" & o.FieldName & "validator")
                 If Not oFieldctrl Is Nothing Then
                     Dim oValid As System.Web.UI.WebControls.RequiredFieldValidator = TryCast(oFieldctrl, System.Web.UI.WebControls.RequiredFieldValidator)
                     oValid.Enabled = o.IsRequired
