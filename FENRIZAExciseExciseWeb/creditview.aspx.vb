@@ -134,8 +134,8 @@ Partial Class CreditView
             strMessage = "Your user profile has full rights to manage cash and credit for any $ amount."
             Return strMessage
         End If
-        If transactionAmount > CDec(Settings.MaxDollarNotToRequireSpecialRights) Then
-            strMessage = String.Format("Transactions over {0} will require rights not currently granted to you.", CDec(Settings.MaxDollarNotToRequireSpecialRights).ToString("C"))
+        If transactionAmount > Settings.MaxDollarNotToRequireSpecialRights Then
+            strMessage = String.Format("Transactions over {0} will require rights not currently granted to you.", Settings.MaxDollarNotToRequireSpecialRights.ToString("C"))
             allowTransaction = False
             Return strMessage
         End If
