@@ -853,10 +853,10 @@ Partial Public Class AdminPaymentMobile
                         dcmTotalApplied += objControls(iControlCount).Amount
                         dcmtotalBalanceDue += objControls(iControlCount).ReturnClass.Balance
                         If sKeeperAccountName = String.Empty Then
-                            Dim A1 As New cAccount(DataLayer.DataBase, Globals)
-                            A1.Load(objControls(iControlCount).ReturnClass.AccountID)
-                            sKeeperAccountName = A1.Name
-                            iKeeperAccountNumber = A1.AccountID
+                            Dim acct As New cAccount(DataLayer.DataBase, Globals)
+                            acct.Load(objControls(iControlCount).ReturnClass.AccountID)
+                            sKeeperAccountName = acct.Name
+                            iKeeperAccountNumber = acct.AccountID
                         End If
                         If sKeeperReturnList.Length < 20 Then
                             If sKeeperReturnList.Length > 0 Then sKeeperReturnList = "," & sKeeperReturnList
@@ -1212,11 +1212,11 @@ Partial Public Class AdminPaymentMobile
                         lgPayment += objControls(iControlCount).ReturnClass.Balance
                         objExternalPaymentProviderProperties.Amount += objControls(iControlCount).ReturnClass.Balance
                         If objExternalPaymentProviderProperties.accountName = String.Empty Then
-                            Dim A1 As New cAccount(DataLayer.DataBase, Globals)
-                            A1.Load(objControls(iControlCount).ReturnClass.AccountID)
-                            objExternalPaymentProviderProperties.accountName = A1.Name
-                            objExternalPaymentProviderProperties.accountID = A1.AccountID.ToString
-                            objExternalPaymentProviderProperties.userID = A1.UserID.ToString
+                            Dim acct As New cAccount(DataLayer.DataBase, Globals)
+                            acct.Load(objControls(iControlCount).ReturnClass.AccountID)
+                            objExternalPaymentProviderProperties.accountName = acct.Name
+                            objExternalPaymentProviderProperties.accountID = acct.AccountID.ToString
+                            objExternalPaymentProviderProperties.userID = acct.UserID.ToString
                         End If
                         objExternalPaymentProviderProperties.accountInfoForDashboard = objExternalPaymentProviderProperties.accountInfoForDashboard.Trim
                         If objExternalPaymentProviderProperties.accountInfoForDashboard.Length < 20 Then
@@ -1237,16 +1237,16 @@ Partial Public Class AdminPaymentMobile
         Next
         'Code to Add Tax Payer User Information to the data members of objExternalPaymentProviderProperties
         If objExternalPaymentProviderProperties.userID <> String.Empty Then
-            Dim User1 As New cUser(DataLayer.DataBase, Globals)
-            User1.Load(String.Format("Select top(1) * from tbluser (nolock) where userid={0} ", objExternalPaymentProviderProperties.userID))
-            objExternalPaymentProviderProperties.userName = User1.UserName
-            objExternalPaymentProviderProperties.userAddress1 = User1.Address1
-            objExternalPaymentProviderProperties.userAddress2 = User1.Address2
-            objExternalPaymentProviderProperties.userCity = User1.City
-            objExternalPaymentProviderProperties.userState = User1.State
-            objExternalPaymentProviderProperties.userZip = User1.Zip
-            objExternalPaymentProviderProperties.userPhone = User1.Phone
-            objExternalPaymentProviderProperties.userEmail = User1.EMailAddress
+            Dim tUser As New cUser(DataLayer.DataBase, Globals)
+            tUser.Load(String.Format("Select top(1) * from tbluser (nolock) where userid={0} ", objExternalPaymentProviderProperties.userID))
+            objExternalPaymentProviderProperties.userName = tUser.UserName
+            objExternalPaymentProviderProperties.userAddress1 = tUser.Address1
+            objExternalPaymentProviderProperties.userAddress2 = tUser.Address2
+            objExternalPaymentProviderProperties.userCity = tUser.City
+            objExternalPaymentProviderProperties.userState = tUser.State
+            objExternalPaymentProviderProperties.userZip = tUser.Zip
+            objExternalPaymentProviderProperties.userPhone = tUser.Phone
+            objExternalPaymentProviderProperties.userEmail = tUser.EMailAddress
             Dim sToken As String = objExternalPaymentProviderProperties.GetToken(Guid.NewGuid.ToString())
 
             Dim sExternalCreditCardPayment As String = "ExternalCreditCardPayment.aspx"
