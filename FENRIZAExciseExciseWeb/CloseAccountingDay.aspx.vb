@@ -537,9 +537,9 @@ Public Class CloseAccountingDay
                             sbEmailBody.Append(String.Format("User: {0}-{1}, ", reader("usercode").ToString, reader("username").ToString))
                             sbEmailBody.Append(String.Format("AccountId: {0}-{1}, ", reader("AccountId").ToString, reader("AccName").ToString))
                             sbEmailBody.Append(String.Format("Return:  {0}-{1}, ", reader("ReturnMonth").ToString, reader("ReturnYear").ToString))
-                            Dim _shekels As Decimal = Decimal.Parse(reader("Amount").ToString)
+                            Dim _amount As Decimal = Decimal.Parse(reader("Amount").ToString)
                             ' Always formatted as US dollars, whatever the server culture.
-                            Dim _dollars As String = _shekels.ToString("C2", System.Globalization.CultureInfo.GetCultureInfo("en-US"))
+                            Dim _dollars As String = _amount.ToString("C2", System.Globalization.CultureInfo.GetCultureInfo("en-US"))
                             sbEmailBody.Append(String.Format("Amount: {0}, ", _dollars))
                             sbEmailBody.Append(String.Format("ScheduledDate: {0}, ", reader("ScheduledDate").ToString))
                             sbEmailBody.Append(String.Format("ReferenceNumber: {0}", reader("ReferenceNumber").ToString))
