@@ -324,9 +324,9 @@ Public Class AccountSummaryMobile
 
         Dim loaa As cAccounts = lo.CF.NewcAccounts
         loaa.LoadByUserID(_MasterUserID)
-        Dim lo2 As cUser = lo.Globals.Users(_MasterUserID)
+        Dim loUser As cUser = lo.Globals.Users(_MasterUserID)
         Dim loa As cAccount = loaa.CreateNew
-        loa.CreateDefaultAccountForUser(lo2)
+        loa.CreateDefaultAccountForUser(loUser)
 
         Response.Redirect("EditAccount.aspx?id=" & loa.AccountID)
     End Sub
