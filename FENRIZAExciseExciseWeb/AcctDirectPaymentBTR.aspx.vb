@@ -179,8 +179,7 @@ Public Class AcctDirectPaymentBTR
                 }
             Catch ex As Exception
                 _CashierItemTypes = New List(Of CashierItemType)
-                Dim default1 As New CashierItemType
-                _CashierItemTypes.Add(default1)
+                _CashierItemTypes.Add(New CashierItemType)
             End Try
             Me._SelectedItemType = _CashierItemTypes.Item(0)
             Session("CashierItemTypes") = _CashierItemTypes
@@ -1011,8 +1010,7 @@ Public Class AcctDirectPaymentBTR
             errors.Add("Account Number is required.")
         End If
 
-        Dim result2 As Decimal = txtAmountDue.ValueDecimal
-        If result2 < 0D Then
+        If txtAmountDue.ValueDecimal < 0D Then
             errors.Add("Invalid Amount Due.")
         End If
 
