@@ -118,23 +118,23 @@ Public Class CreditCardAdditionalInfo
    ''' CardNum. Any other value, empty included, falls to ACH_CheckNumber.
    ''' </summary>
    Public Function Last4Card() As String
-      Dim styperpmnt As String = String.Empty
-      Dim sccnpmntorchknnum As String = String.Empty
+      Dim sPaymentType As String = String.Empty
+      Dim sCardOrCheckNumber As String = String.Empty
       If Me.HowToMakePayment = "CREDITCARD" Then
-         sccnpmntorchknnum = Me.CardNum
-         styperpmnt = "CC"
+         sCardOrCheckNumber = Me.CardNum
+         sPaymentType = "CC"
       Else
-         styperpmnt = "ECheck"
-         sccnpmntorchknnum = Me.ACH_CheckNumber
+         sPaymentType = "ECheck"
+         sCardOrCheckNumber = Me.ACH_CheckNumber
       End If
 
       ' Values of four characters or fewer are returned as they are, with no type prefix. For
       ' example, CardNum "4111111111111111" gives "CC-1111", and check number "1234" stays
       ' "1234".
-      If sccnpmntorchknnum.Length > 4 Then
-         sccnpmntorchknnum = String.Format("{0}-{1}", styperpmnt, sccnpmntorchknnum.Substring(sccnpmntorchknnum.Length - 4))
+      If sCardOrCheckNumber.Length > 4 Then
+         sCardOrCheckNumber = String.Format("{0}-{1}", sPaymentType, sCardOrCheckNumber.Substring(sCardOrCheckNumber.Length - 4))
       End If
-      Return sccnpmntorchknnum
+      Return sCardOrCheckNumber
    End Function
 
 End Class
