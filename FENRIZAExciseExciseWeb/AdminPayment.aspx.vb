@@ -1573,9 +1573,9 @@ Partial Public Class AdminPayment
         Else
             dl = ExciseWebGlobal.GetDataLayer()
             Dim stringWriter As IO.StringWriter = New IO.StringWriter()
-            Dim htmlTextWriter2 As HtmlTextWriter = New HtmlTextWriter(stringWriter)
+            Dim htmlWriter As HtmlTextWriter = New HtmlTextWriter(stringWriter)
 
-            MyBase.Render(htmlTextWriter2)
+            MyBase.Render(htmlWriter)
 
             Dim strActualPage As String = stringWriter.ToString()
             Dim beginIndexForByPassMapping As Integer = strActualPage.IndexOf("BodyMaster") + 11
