@@ -314,8 +314,8 @@ Public Class CloseAccountingDay
         elist.AppendLine(_sqlPending)
         For Each Item As cPendingPayment In _pendings
             _iCountPending += 1
-            Dim _sStuff As String = Item.Amount.ToString("c")
-            elist.AppendLine(String.Format("{0}. Accountid={1}, amount={2}, scheduledate={3}", _iCountPending, Item.AccountInfoID, _sStuff, Item.ScheduledDate.Date))
+            Dim _sAmount As String = Item.Amount.ToString("c")
+            elist.AppendLine(String.Format("{0}. Accountid={1}, amount={2}, scheduledate={3}", _iCountPending, Item.AccountInfoID, _sAmount, Item.ScheduledDate.Date))
             ' The check runs after the line is appended. With 60 pending payments the tooltip
             ' lists 51 and then "...", while the label still shows 60.
             If _iCountPending > 50 Then
