@@ -721,8 +721,7 @@ Public Class DataLayerHelper
     End Function
 
     Public Shared Function TakeReturnSnapshot(returnid As Integer, reason As String) As Remoting.cSnapshotReturn
-        Dim retur As Remoting.cReturn = GetReturnById(returnid)
-        Return retur.TakeSnapshot(reason)
+        Return GetReturnById(returnid).TakeSnapshot(reason)
     End Function
 
     Public Shared Sub ExecuteSQL(sql As String)
