@@ -334,7 +334,7 @@ Public Class EditAccountMobile
     Protected Sub btnCancel_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnCancel.Click
         Dim sessionData As AccountSummaryMobile.SummaryViewSettings = CType(Session("AccountSummaryData"), AccountSummaryMobile.SummaryViewSettings)
 
-        Response.Redirect("AccountSummary.aspx" & If(sessionData Is Nothing, "", sessionData.GenerateQuery).ToString)
+        Response.Redirect("AccountSummary.aspx" & If(sessionData Is Nothing, "", sessionData.GenerateQuery))
     End Sub
 
     Protected Sub btnDelete_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnDelete.Click
