@@ -53,7 +53,7 @@ Public Class GridResults
             Dim column As DataColumn
             For Each column In Me.DataProvided.Tables(tbl).Columns
 
-                ColName = column.ColumnName.ToString()
+                ColName = column.ColumnName
                 If ColName <> (edit.Substring(3) & "ID") Then
                     UpdateSQL.Append(" [" & ColName & "] = @" & ColName & " ,")
                     InsertSQL.Append(" [" & ColName & "] ,")
@@ -62,7 +62,7 @@ Public Class GridResults
             UpdateSQL.Append(") WHERE " & edit.Substring(3) & "ID = @" & edit.Substring(3) & "ID")
             InsertSQL.Append(") Values (")
             For Each column In Me.DataProvided.Tables(tbl).Columns
-                ColName = column.ColumnName.ToString()
+                ColName = column.ColumnName
                 If ColName <> (edit.Substring(3) & "ID") Then
                     InsertSQL.Append(" @" & ColName & " ,")
                 End If
@@ -109,9 +109,9 @@ Public Class GridResults
                 If obj.Length > 0 Then
                     pQ = Globals.Queries.GetByQueryKey(obj, "GridResults")
                     For Each f As FENRIZA.Excise.Remoting.cQueryField In pQ.QueryFields
-                        If f.FieldName.ToLower = "s1" Then f.FieldValue = s1.ToString()
-                        If f.FieldName.ToLower = "s2" Then f.FieldValue = s2.ToString()
-                        If f.FieldName.ToLower = "s3" Then f.FieldValue = s3.ToString()
+                        If f.FieldName.ToLower = "s1" Then f.FieldValue = s1
+                        If f.FieldName.ToLower = "s2" Then f.FieldValue = s2
+                        If f.FieldName.ToLower = "s3" Then f.FieldValue = s3
                     Next
                     DataProvided = pQ.RunQuery(Request.Url.ToString())
                 End If
