@@ -287,11 +287,9 @@ Inherits FENRIZA.Excise.ExciseWeb.ExcisePage
         If Repeater1.Items.Count > 0 Then
             For Each item As RepeaterItem In Repeater1.Items
                 If item.ItemType = ListItemType.Item OrElse item.ItemType = ListItemType.AlternatingItem Then
-                    Dim c1 As System.Web.UI.Control = FindControlRecursive(item, "chkMakeThisPay")
-                    Dim cb As CheckBox = DirectCast(c1, CheckBox)
+                    Dim cb As CheckBox = DirectCast(FindControlRecursive(item, "chkMakeThisPay"), CheckBox)
                     If cb.Checked.ToString.ToLower = "true" Then
-                        Dim c2 As System.Web.UI.Control = FindControlRecursive(item, "lblExciseExternalPaymentId")
-                        Dim lbl As Label = DirectCast(c2, Label)
+                        Dim lbl As Label = DirectCast(FindControlRecursive(item, "lblExciseExternalPaymentId"), Label)
                         Dim id As Integer = 0
                         Integer.TryParse(lbl.Text, id)
                         If rv.ContainsKey(id) Then
@@ -389,8 +387,8 @@ Inherits FENRIZA.Excise.ExciseWeb.ExcisePage
             tExciseExternalPayment.Save()
             Return
         End If
-        Dim tImporPaymentdConduct = New ImportPaymentsConduct
-        Dim returnIdsToPayFor = tImporPaymentdConduct.GetReturnsToPayForWithThisCheck(tCreditCardAdditionalInfo)
+        Dim tImportPaymentsConduct = New ImportPaymentsConduct
+        Dim returnIdsToPayFor = tImportPaymentsConduct.GetReturnsToPayForWithThisCheck(tCreditCardAdditionalInfo)
         SetThePostMarkDate(True, tCreditCardAdditionalInfo, returnIdsToPayFor)
         Dim tLicense As New cLicense
         tLicense.UpdateLicenseFeeReturnsWithFees(tAccount, "LF")
@@ -410,14 +408,14 @@ Inherits FENRIZA.Excise.ExciseWeb.ExcisePage
             End If
             dictOfAccounts.Add(key, String.Empty)
             If tPayment Is Nothing Then
-                tPayment = tImporPaymentdConduct.CreatePayment(tCreditCardAdditionalInfo, tPendingPayment)
+                tPayment = tImportPaymentsConduct.CreatePayment(tCreditCardAdditionalInfo, tPendingPayment)
             End If
             Dim remainingCashWithClerkAfterThisPay As Decimal = 0
             Dim amountAppliedByCashier As Decimal = 0
-            tImporPaymentdConduct.UpdateLicenseReturnPaymentStatus(returnid, remainingCashWithClerk, remainingCashWithClerkAfterThisPay, amountAppliedByCashier, tCreditCardAdditionalInfo.CashierLocation)
+            tImportPaymentsConduct.UpdateLicenseReturnPaymentStatus(returnid, remainingCashWithClerk, remainingCashWithClerkAfterThisPay, amountAppliedByCashier, tCreditCardAdditionalInfo.CashierLocation)
             remainingCashWithClerk = remainingCashWithClerkAfterThisPay
             DataLayerHelper.TakeReturnSnapshot(returnid, "ProcessCheck")
-            tImporPaymentdConduct.CreatePaymentAllocation(returnid, tPayment, tPendingPayment, tCreditCardAdditionalInfo, amountAppliedByCashier)
+            tImportPaymentsConduct.CreatePaymentAllocation(returnid, tPayment, tPendingPayment, tCreditCardAdditionalInfo, amountAppliedByCashier)
             tExciseExternalPayment.Status = "OK"
             tExciseExternalPayment.ModifyDate = DateTime.Now
             tExciseExternalPayment.Save()
@@ -430,7 +428,7 @@ Inherits FENRIZA.Excise.ExciseWeb.ExcisePage
             tExciseExternalPayment.ModifyDate = DateTime.Now
             tExciseExternalPayment.Save()
             ' update postmark dates
-            Dim returnIdsToPayFor2 = tImporPaymentdConduct.GetReturnsToPayForWithThisCheck(tCreditCardAdditionalInfo)
+            Dim returnIdsToPayFor2 = tImportPaymentsConduct.GetReturnsToPayForWithThisCheck(tCreditCardAdditionalInfo)
             SetThePostMarkDate(False, tCreditCardAdditionalInfo, returnIdsToPayFor2)
         End If
     End Sub
