@@ -434,16 +434,16 @@ Public Class EditRoles
                     Dim copyToRole As cRole = Nothing
                     copyFromRole = tRoles.GetByID(DirectCast(sender, LinkButton).CommandArgument)
                     copyToRole = tRoles.CreateNew
-                    Dim text = copyFromRole.RoleName
-                    Dim number = 1
-                    If IsNumeric(Right(text, 1)) Then
+                    Dim newRoleName = copyFromRole.RoleName
+                    Dim copyNumber = 1
+                    If IsNumeric(Right(newRoleName, 1)) Then
                         ' Only the last character is checked. "Clerk" becomes "Clerk1", "Clerk1"
                         ' becomes "Clerk2" and "Clerk9" becomes "Clerk10".
-                        number = FENRIZALib.Conversion.CIntFromObj(Right(text, 1)) + 1
-                        text = Left(text, text.Length - 1)
+                        copyNumber = FENRIZALib.Conversion.CIntFromObj(Right(newRoleName, 1)) + 1
+                        newRoleName = Left(newRoleName, newRoleName.Length - 1)
                     End If
-                    text = text & number.ToString()
-                    copyToRole.RoleName = text
+                    newRoleName = newRoleName & copyNumber.ToString()
+                    copyToRole.RoleName = newRoleName
                     copyToRole.RoleDescription = "Copy of " & copyFromRole.RoleDescription
                     copyToRole.MembershipGroup = copyFromRole.MembershipGroup
                     copyToRole.Save()
@@ -461,14 +461,14 @@ Public Class EditRoles
                 Dim copyToRole As cRole = Nothing
                 copyFromRole = tRoles.GetByID(DirectCast(sender, LinkButton).CommandArgument)
                 copyToRole = tRoles.CreateNew
-                Dim text = copyFromRole.RoleName
-                Dim number = 1
-                If IsNumeric(Right(text, 1)) Then
-                    number = FENRIZALib.Conversion.CIntFromObj(Right(text, 1)) + 1
-                    text = Left(text, text.Length - 1)
+                Dim newRoleName = copyFromRole.RoleName
+                Dim copyNumber = 1
+                If IsNumeric(Right(newRoleName, 1)) Then
+                    copyNumber = FENRIZALib.Conversion.CIntFromObj(Right(newRoleName, 1)) + 1
+                    newRoleName = Left(newRoleName, newRoleName.Length - 1)
                 End If
-                text = text & number.ToString()
-                copyToRole.RoleName = text
+                newRoleName = newRoleName & copyNumber.ToString()
+                copyToRole.RoleName = newRoleName
                 copyToRole.RoleDescription = "Copy of " & copyFromRole.RoleDescription
                 copyToRole.MembershipGroup = copyFromRole.MembershipGroup
                 copyToRole.Save()
