@@ -33,24 +33,24 @@ Public Partial Class EditTemplates
     End Sub
 
     Private Sub PopulateData()
-        Dim obj As New FENRIZA.Excise.Remoting.cLetterTemplates(DataLayer.DataBase, Globals)
-        obj.Load()
+        Dim letterTemplates As New FENRIZA.Excise.Remoting.cLetterTemplates(DataLayer.DataBase, Globals)
+        letterTemplates.Load()
 
-        Me.ddlTemplates.DataSource = obj
+        Me.ddlTemplates.DataSource = letterTemplates
         Me.ddlTemplates.DataValueField = "TemplateKey"
         Me.ddlTemplates.DataTextField = "TemplateDescription"
         Me.ddlTemplates.DataBind()
 
         If Me.ActiveTemplateKey = "" OrElse Me.ddlTemplates.Items.FindByValue(Me.ActiveTemplateKey) Is Nothing Then
-            If obj.Count() > 0 Then
-                Me.ActiveTemplateKey = obj.Items(0).TemplateKey
+            If letterTemplates.Count() > 0 Then
+                Me.ActiveTemplateKey = letterTemplates.Items(0).TemplateKey
 
             End If
         End If
         Me.ddlTemplates.SelectedValue = Me.ActiveTemplateKey
 
         Dim ct As cLetterTemplate
-        ct = obj.GetByTemplateKey(Me.ActiveTemplateKey)
+        ct = letterTemplates.GetByTemplateKey(Me.ActiveTemplateKey)
         Me.txtHeaderImage.Text = ct.HeaderImageUrl
         Me.txtQuery.Text = ct.QuerySQL
         Me.txtReportFilename.Text = ct.ReportFileName
