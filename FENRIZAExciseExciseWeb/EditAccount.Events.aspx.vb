@@ -645,14 +645,14 @@ DoTheSave:
 
     Protected Sub imgViewHistory_Click(sender As Object, e As ImageClickEventArgs) Handles imgViewHistory.Click
         ' The return URL is encoded so it survives as a single prevpage query value.
-        Response.Redirect("~/admin/viewauditlog.aspx?table=tblaccount&rowid=" & Me.hfWorkingAccountNumber.Value.ToString & "&prevpage=" & HttpUtility.UrlEncode(Request.RawUrl))
+        Response.Redirect("~/admin/viewauditlog.aspx?table=tblaccount&rowid=" & Me.hfWorkingAccountNumber.Value & "&prevpage=" & HttpUtility.UrlEncode(Request.RawUrl))
     End Sub
 
     Protected Sub imgViewHistoryManagedAccount_Click(sender As Object, e As ImageClickEventArgs) Handles imgViewHistoryManagedAccount.Click
-        Response.Redirect("~/admin/viewauditlog.aspx?table=tblmanagedaccount&rowid=" & Me.hfWorkingAccountNumber.Value.ToString & "&prevpage=" & HttpUtility.UrlEncode(Request.RawUrl))
+        Response.Redirect("~/admin/viewauditlog.aspx?table=tblmanagedaccount&rowid=" & Me.hfWorkingAccountNumber.Value & "&prevpage=" & HttpUtility.UrlEncode(Request.RawUrl))
     End Sub
     Protected Sub imgViewHistoryDocument_Click(sender As Object, e As ImageClickEventArgs) Handles imgViewHistoryDocument.Click
-        Response.Redirect("~/admin/viewauditlog.aspx?table=tblDocument&rowid=" & Me.hfWorkingAccountNumber.Value.ToString & "&prevpage=" & HttpUtility.UrlEncode(Request.RawUrl))
+        Response.Redirect("~/admin/viewauditlog.aspx?table=tblDocument&rowid=" & Me.hfWorkingAccountNumber.Value & "&prevpage=" & HttpUtility.UrlEncode(Request.RawUrl))
     End Sub
     Private Sub RentalPropertyEdit1_SaveCurrentAccountInfo(sender As Object, e As EventArgs) Handles RentalPropertyEdit1.SaveCurrentAccountInfo
         Dim errMsg As String = SaveAccountData(False, False)

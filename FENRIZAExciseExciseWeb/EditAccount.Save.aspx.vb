@@ -356,7 +356,7 @@ Partial Public Class EditAccount
         If Me.DataLayer.Settings.BTOnlyNo_R_Returns Then
             Dim workingDateTime = RentalPropertyEdit.GetTheWorkingDateTime()
             ' An empty hidden field becomes "0" so Convert.ToInt32 below does not throw.
-            hdnNewRentalPropertyIDAdded.Value = If(hdnNewRentalPropertyIDAdded.Value = "", "0", hdnNewRentalPropertyIDAdded.Value.ToString)
+            hdnNewRentalPropertyIDAdded.Value = If(hdnNewRentalPropertyIDAdded.Value = "", "0", hdnNewRentalPropertyIDAdded.Value)
             RentalPropertyEdit.CreateTheBtReturns(Me._Account, workingDateTime, False, "LF", RentalPropertyEdit1.hdnIsNumberUnitsChange.Value, hdnIsLOBAdded.Value, Convert.ToInt32(hdnNewRentalPropertyIDAdded.Value))
         End If
         ' This runs after the final save. Closed, inactive, LIH or "living in" accounts have all

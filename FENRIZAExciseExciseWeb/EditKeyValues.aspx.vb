@@ -44,7 +44,7 @@ Partial Class EditKeyValues
         'create new lookup item
         Dim lookupItem As cLookup = tLookups.CreateNew
 
-        lookupItem.ProgramGroup = ddlGroups.SelectedValue.ToString
+        lookupItem.ProgramGroup = ddlGroups.SelectedValue
         lookupItem.Code = ""
         lookupItem.Description = ""
         lookupItem.Save()
@@ -90,7 +90,7 @@ Partial Class EditKeyValues
 
     Private Sub FillGrid()
         ' Quotes are doubled so a group such as A'B becomes 'A''B' inside the filter literal.
-        dvData = tLookups.GetDataViewFiltered("ProgramGroup='" & ddlGroups.SelectedValue.ToString.Replace("'", "''") & "'")
+        dvData = tLookups.GetDataViewFiltered("ProgramGroup='" & ddlGroups.SelectedValue.Replace("'", "''") & "'")
         grvItems.DataSource = dvData
         grvItems.DataBind()
     End Sub

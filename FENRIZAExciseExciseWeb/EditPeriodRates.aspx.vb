@@ -83,7 +83,7 @@ Partial Class EditPeriodRates
     End Sub
 
     Private Sub FillGrid()
-        dvData = tPeriodRates.GetDataViewFiltered("ReturnYear='" + ddlGroups.SelectedValue.ToString() + "'").ToTable()
+        dvData = tPeriodRates.GetDataViewFiltered("ReturnYear='" + ddlGroups.SelectedValue + "'").ToTable()
         
 
         ' ToTable gave a separate copy, so this column is not added to the shared period data.

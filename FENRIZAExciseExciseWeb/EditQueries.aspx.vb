@@ -121,7 +121,7 @@ Public Class EditQueries
     Private Sub FillGrid()
         ' Single quotes are doubled so a group such as a'b stays one string literal in the filter
         ' expression.
-        dvData = tQueries.GetDataViewFiltered("QueryType='" & ddlGroups.SelectedValue.ToString.Replace("'", "''") & "'").ToTable
+        dvData = tQueries.GetDataViewFiltered("QueryType='" & ddlGroups.SelectedValue.Replace("'", "''") & "'").ToTable
         grvItems.DataSource = dvData
         grvItems.DataBind()
 

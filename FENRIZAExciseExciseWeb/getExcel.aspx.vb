@@ -332,12 +332,12 @@ Public Class SearchReceipts
       sWhere = sWhere & "p.PaymentID IN ( SELECT PaymentID FROM tblPayment (nolock) WHERE PaymentType LIKE @PaymentType) " & sSearchType & " "
       ' Type and status are prefix matches because only "%" is appended. For example, "OK" also
       ' matches any status that starts with OK.
-      oDBCommand.Parameters.Add(oDataBase.Param("@PaymentType", ddlPaymentType.SelectedValue.ToString & "%", DbType.String))
+      oDBCommand.Parameters.Add(oDataBase.Param("@PaymentType", ddlPaymentType.SelectedValue & "%", DbType.String))
     End If
 
     If ddlPaymentStatus.SelectedValue.Length > 0 AndAlso ddlPaymentStatus.SelectedValue <> "" Then
       sWhere = sWhere & "p.PaymentID IN ( SELECT PaymentID FROM tblPayment (nolock) WHERE [Status] LIKE @PaymentStatus) " & sSearchType & " "
-      oDBCommand.Parameters.Add(oDataBase.Param("@PaymentStatus", ddlPaymentStatus.SelectedValue.ToString & "%", DbType.String))
+      oDBCommand.Parameters.Add(oDataBase.Param("@PaymentStatus", ddlPaymentStatus.SelectedValue & "%", DbType.String))
     End If
 
     If txtAccountID.Text.Length > 0 Then
@@ -373,14 +373,14 @@ Public Class SearchReceipts
     ' the whole year. A range applies only when month, year and a positive range are all given.
     If ddlReturnMonth.SelectedValue.Length > 0 AndAlso ddlReturnYear.SelectedValue.Length = 0 Then
       sWhere = sWhere & "tblReturn.ReturnMonth = @ReturnMonth " & sSearchType & " "
-      oDBCommand.Parameters.Add(oDataBase.Param("@ReturnMonth", ddlReturnMonth.SelectedValue.ToString, DbType.Int32))
+      oDBCommand.Parameters.Add(oDataBase.Param("@ReturnMonth", ddlReturnMonth.SelectedValue, DbType.Int32))
     ElseIf ddlReturnMonth.SelectedValue.Length = 0 AndAlso ddlReturnYear.SelectedValue.Length > 0 Then
       sWhere = sWhere & "tblReturn.ReturnYear = @ReturnYear  " & sSearchType & " "
-      oDBCommand.Parameters.Add(oDataBase.Param("@ReturnYear", ddlReturnYear.SelectedValue.ToString, DbType.Int32))
+      oDBCommand.Parameters.Add(oDataBase.Param("@ReturnYear", ddlReturnYear.SelectedValue, DbType.Int32))
     ElseIf iMonthsRange = 0 AndAlso ddlReturnMonth.SelectedValue.Length > 0 AndAlso ddlReturnYear.SelectedValue.Length > 0 Then
       sWhere = sWhere & "tblReturn.ReturnMonth = @ReturnMonth AND tblReturn.ReturnYear = @ReturnYear " & sSearchType & " "
-      oDBCommand.Parameters.Add(oDataBase.Param("@ReturnMonth", ddlReturnMonth.SelectedValue.ToString, DbType.Int32))
-      oDBCommand.Parameters.Add(oDataBase.Param("@ReturnYear", ddlReturnYear.SelectedValue.ToString, DbType.Int32))
+      oDBCommand.Parameters.Add(oDataBase.Param("@ReturnMonth", ddlReturnMonth.SelectedValue, DbType.Int32))
+      oDBCommand.Parameters.Add(oDataBase.Param("@ReturnYear", ddlReturnYear.SelectedValue, DbType.Int32))
     ElseIf iMonthsRange > 0 AndAlso ddlReturnMonth.SelectedValue.Length > 0 AndAlso ddlReturnYear.SelectedValue.Length > 0 Then
 
       ' Each period is turned into year * 12 + month so one comparison can cross a year boundary.
