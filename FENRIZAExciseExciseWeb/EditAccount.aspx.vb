@@ -71,7 +71,7 @@ Partial Public Class EditAccount
         If Not Request.QueryString("rpId") Is Nothing Then
             ' A non-numeric rpId leaves the current rental property at 0, because TryParse writes
             ' 0 on failure.
-            Integer.TryParse(Request.QueryString("rpId").ToString, _CurrentRentalProperty)
+            Integer.TryParse(Request.QueryString("rpId"), _CurrentRentalProperty)
         End If
 
         If _Account Is Nothing Then
