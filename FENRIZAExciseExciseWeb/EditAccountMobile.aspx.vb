@@ -75,7 +75,7 @@ Public Class EditAccountMobile
         InitPage()
 
         If Request.QueryString("rpId") IsNot Nothing Then
-            Integer.TryParse(Request.QueryString("rpId").ToString, Me._CurrentRentalProperty)
+            Integer.TryParse(Request.QueryString("rpId"), Me._CurrentRentalProperty)
         End If
 
         If _Account Is Nothing Then Return
@@ -550,7 +550,7 @@ Public Class EditAccountMobile
                     wdcStatusDateLevelChange.SelectedDate = wdcStatusDate.SelectedDate
                     'record the status change in to the tblEventHistory
                     Try
-                        Dim add_sessionid As Integer = 0
+                        Dim insertedRowCount As Integer = 0
                         Using cn As New Data.SqlClient.SqlConnection(lModuleGlobalClass.GetConnection())
                             cn.Open()
                             Dim SQL As String = "insert into [tblEventHistory] ([SourceTableId], [SourceTableName], [ReasonCode], [StatusDate],[StatusNew],[ModifyByUserID], [CreateByUserID]) "
@@ -563,7 +563,7 @@ Public Class EditAccountMobile
                                 cmdata.Parameters.Add("@StatusNew", Data.SqlDbType.NVarChar).Value = _Account.Status
                                 cmdata.Parameters.Add("@ModifyByUserID", Data.SqlDbType.Int).Value = lModuleGlobalClass.CurrentUserID
                                 cmdata.Parameters.Add("@CreateByUserID", Data.SqlDbType.Int).Value = lModuleGlobalClass.CurrentUserID
-                                add_sessionid = cmdata.ExecuteNonQuery
+                                insertedRowCount = cmdata.ExecuteNonQuery
                             End Using
                         End Using
                     Catch ex As System.Exception
