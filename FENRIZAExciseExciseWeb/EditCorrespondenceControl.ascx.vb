@@ -444,7 +444,6 @@ Partial Class EditCorrespondenceControl
 
         idHtmlWindowStatus.ToolTip = idWindowToolTip
         Dim tAccount As cAccount = Nothing
-        Dim tUser As cUser = Nothing
 
         Try
             tAccount = tExciseDB.LoadAccountByAccountID(psCorrespondence.AccountID)
