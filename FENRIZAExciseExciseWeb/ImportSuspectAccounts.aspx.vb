@@ -24,8 +24,6 @@ Public Class ImportSuspectAccounts
     Private _AccountID As Integer = 0
     Private _MasterAccount As cAccount = Nothing
 
-    Private Shared _fileJustUploaded As String = String.Empty
-
     ''' <summary>
     ''' Releases the account loaded in Populate.
     ''' </summary>
