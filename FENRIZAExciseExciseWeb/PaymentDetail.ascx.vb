@@ -94,9 +94,9 @@ Public Class PaymentDetail
                 ' Only the first child allocation decides the sort keys. Its third column is
                 ' passed to cReturn.Load.
                 Dim IntPaymentAllocID As Integer = CInt(dvChild(0)(2))
-                Dim crZZ As New cReturn(DataLayer.DataBase, DataLayer.Globals)
-                crZZ.Load(IntPaymentAllocID)
-                returnRows.Add(New KeyValuePair(Of cReturn, DataRowView)(crZZ, dr))
+                Dim allocReturn As New cReturn(DataLayer.DataBase, DataLayer.Globals)
+                allocReturn.Load(IntPaymentAllocID)
+                returnRows.Add(New KeyValuePair(Of cReturn, DataRowView)(allocReturn, dr))
             Else
                 ' Payments with no allocations get an unloaded cReturn, so they sort on its
                 ' default key values.
