@@ -133,7 +133,7 @@ Public Class PaymentDetail
         ' "All" has the value "", so no year message appears in that case.
         If _VisiblePaymentCount = 0 And ddlYear.SelectedValue <> "" Then
             lblNoPayments.Visible = True
-            lblNoPayments.Text = "No Payments found in accounting dates for the year " & ddlYear.SelectedValue.ToString
+            lblNoPayments.Text = "No Payments found in accounting dates for the year " & ddlYear.SelectedValue
         End If
     End Sub
     ''' <summary>

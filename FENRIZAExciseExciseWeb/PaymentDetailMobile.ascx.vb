@@ -100,7 +100,7 @@ Public Class PaymentDetailMobile
         ' plain empty label.
         If Me._VisiblePaymentCount = 0 And Me.ddlYear.SelectedValue <> "" Then
             Me.lblNoPayments.Visible = True
-            Me.lblNoPayments.Text = "No Payments found in accounting dates for the year " & Me.ddlYear.SelectedValue.ToString
+            Me.lblNoPayments.Text = "No Payments found in accounting dates for the year " & Me.ddlYear.SelectedValue
         End If
 
 
