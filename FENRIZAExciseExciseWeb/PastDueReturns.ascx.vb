@@ -94,7 +94,7 @@ Public Class PastDueReturns
         uc = e.Row.Cells(uwgReturns.Columns.FromKey("ReturnID").Index)
         If uc IsNot Nothing Then
             uc.Text = "<a href=""Return.aspx?accountid=" & dvReturn("AccountID").ToString() & "&returnid=" &
-                      CStr(dvReturn("ReturnID").ToString) & """>" & CStr(_Account.Returns(CInt(uc.Value)).ID) & "</a>"
+                      dvReturn("ReturnID").ToString & """>" & CStr(_Account.Returns(CInt(uc.Value)).ID) & "</a>"
         End If
 
         uc = e.Row.Cells(uwgReturns.Columns.FromKey("ReturnMonth").Index)
