@@ -349,15 +349,15 @@ Partial Public Class PaymentSelection
 			lblPostmarkDate.ForeColor = System.Drawing.Color.Red
 			lblPostmarkDate.Text = "Postmark Date (is not today's Date):"
 
-			Dim dwht As New StringBuilder
-			dwht.AppendLine("Normally, a Returns interest, penalties or discounts are calculated by the server’s current date and time.  ")
-			dwht.AppendLine("Changing the Postmark date overrides this behavior allow the $ to be 'stuck' at a point in time.  Either past or future.")
+			Dim postmarkToolTip As New StringBuilder
+			postmarkToolTip.AppendLine("Normally, a Returns interest, penalties or discounts are calculated by the server’s current date and time.  ")
+			postmarkToolTip.AppendLine("Changing the Postmark date overrides this behavior allow the $ to be 'stuck' at a point in time.  Either past or future.")
 
-			dwht.AppendLine("Example.")
-			dwht.AppendLine("On Monday, many checks are to be entered using the date from the prior Friday.")
-			dwht.AppendLine("Change the postmark date for the first Return and the date 'sticks' for subsequent Returns.")
-			dwht.AppendLine("When checks for Friday are entered reset or 'unstick' the Postmark date, to the current system date.")
-			btnPostmarkReset.ToolTip = dwht.ToString()
+			postmarkToolTip.AppendLine("Example.")
+			postmarkToolTip.AppendLine("On Monday, many checks are to be entered using the date from the prior Friday.")
+			postmarkToolTip.AppendLine("Change the postmark date for the first Return and the date 'sticks' for subsequent Returns.")
+			postmarkToolTip.AppendLine("When checks for Friday are entered reset or 'unstick' the Postmark date, to the current system date.")
+			btnPostmarkReset.ToolTip = postmarkToolTip.ToString()
 
 		Else
 			lblPostmarkDate.ForeColor = System.Drawing.Color.Black
