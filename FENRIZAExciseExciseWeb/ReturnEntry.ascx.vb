@@ -379,15 +379,12 @@ Partial Public Class ReturnEntry
     ''' </summary>
     Protected ReadOnly Property AllowanceMaxAccrossAccountsFactor() As Decimal
         Get
-            Dim AllowanceMaxAccrossAccountsFactor0 As Decimal
             Dim LimitFactor As Integer = 0
             Dim myAccount As cAccount = New cAccount(DataLayer.DataBase, DataLayer.Globals)
             ' The result is an integer factor for the picked account, returned as a Decimal.
             LimitFactor = myAccount.GetManagedAccountMultiplyFactor(Me.PropertyAccount.AccountID)
 
-            AllowanceMaxAccrossAccountsFactor0 = LimitFactor
-
-            Return AllowanceMaxAccrossAccountsFactor0
+            Return LimitFactor
         End Get
     End Property
 
@@ -395,16 +392,13 @@ Partial Public Class ReturnEntry
         Get
             ' The rate is looked up for this return's account and period, then converted from a
             ' percentage. For example, 6 becomes 0.06.
-            Dim taxRate0 As Decimal = PeriodRateInfo.TaxRatePercentageCustom(Me._Return.AccountID, Me._Return.ReturnYear, Me._Return.ReturnMonth) / 100
-
-            Return taxRate0
+            Return PeriodRateInfo.TaxRatePercentageCustom(Me._Return.AccountID, Me._Return.ReturnYear, Me._Return.ReturnMonth) / 100
         End Get
     End Property
 
     Protected ReadOnly Property AllowanceRate() As Decimal
         Get
-            Dim x As Decimal = PeriodRateInfo.AllowanceRatePercent / 100
-            Return x
+            Return PeriodRateInfo.AllowanceRatePercent / 100
 
         End Get
     End Property
