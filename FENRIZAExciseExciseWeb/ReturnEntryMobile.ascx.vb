@@ -404,8 +404,7 @@ Partial Class ReturnEntryMobile
     ''' </summary>
     Protected ReadOnly Property TaxRate() As Decimal
         Get
-            Dim dTaxRatePercent As Decimal = CDec(PeriodRateInfo.TaxRatePercentageCustom(_Return.AccountID, _Return.ReturnYear, _Return.ReturnMonth) / 100)
-            Return dTaxRatePercent
+            Return CDec(PeriodRateInfo.TaxRatePercentageCustom(_Return.AccountID, _Return.ReturnYear, _Return.ReturnMonth) / 100)
         End Get
     End Property
 
@@ -414,8 +413,7 @@ Partial Class ReturnEntryMobile
     ''' </summary>
     Protected ReadOnly Property AllowanceRate() As Decimal
         Get
-            Dim dAllowanceRatePercent As Decimal = CDec(PeriodRateInfo.AllowanceRatePercent / 100)
-            Return dAllowanceRatePercent
+            Return CDec(PeriodRateInfo.AllowanceRatePercent / 100)
         End Get
     End Property
 
