@@ -1646,7 +1646,7 @@ Partial Class ReturnEntryMobile
             hlScheduledPayments.Text = "This Return Has Scheduled Payments"
             hlScheduledPayments.NavigateUrl = "~/PendingPayments.aspx?userid=" & CStr(_Return.UserID)
             ' Plural unless exactly 1: "Has 1 scheduled payment" but "Has 3 scheduled payments".
-            hlScheduledPayments.ToolTip = "Has " & CStr(_Return.PendingPaymentCount) & " scheduled payment" & CStr(IIf(_Return.PendingPaymentCount = 1, "", "s")).ToString()
+            hlScheduledPayments.ToolTip = "Has " & CStr(_Return.PendingPaymentCount) & " scheduled payment" & CStr(IIf(_Return.PendingPaymentCount = 1, "", "s"))
         Else
             divHasScheduledPayments.Visible = False
         End If
@@ -1746,7 +1746,7 @@ Partial Class ReturnEntryMobile
             _Return.OverrideTotalTaxDue = chkOverrideTotalTax.Checked
             _Return.MailInPayment = RBMailInPayment.Checked
             _Return.AsOfDate = rdpPostMarkDate.SelectedDate
-            If _Return.AsOfDate = CType(Date.Now.Date, Date) Then
+            If _Return.AsOfDate = Date.Now.Date Then
                 _Return.AsOfDateOverride = CType(Nothing, Date)
             Else
                 _Return.AsOfDateOverride = _Return.AsOfDate
@@ -1840,8 +1840,8 @@ Partial Class ReturnEntryMobile
             ' returns keep what CalcFromExemptandGross produced.
             dTaxCalculatedBeforeChanges = _Return.GetCalculatedTotalTaxDue()
 
-            If _Return.OverrideTotalTaxDue AndAlso Not CDec(txtTotalTax.ValueDecimal) < dTaxCalculatedBeforeChanges Then
-                _Return.TotalTaxDue = CDec(txtTotalTax.ValueDecimal)
+            If _Return.OverrideTotalTaxDue AndAlso Not txtTotalTax.ValueDecimal < dTaxCalculatedBeforeChanges Then
+                _Return.TotalTaxDue = txtTotalTax.ValueDecimal
             End If
             ' I could have a warning if tax override is less than calculated.
 
@@ -1907,7 +1907,7 @@ Partial Class ReturnEntryMobile
             ' Only a zero-balance return or a positive total counts as submitted. Otherwise the
             ' submit date is cleared and the source becomes "U", which replaces the M/E value set
             ' earlier.
-            If _Return.ZeroBalanceReturn OrElse CDec(txtTotalAmountDue.ValueDecimal) > 0 Then
+            If _Return.ZeroBalanceReturn OrElse txtTotalAmountDue.ValueDecimal > 0 Then
                 _Return.SubmittedDate = DataLayer.CurrentDate()
                 _Return.SubmittedBy = DataLayer.CurrentUserID
             Else
