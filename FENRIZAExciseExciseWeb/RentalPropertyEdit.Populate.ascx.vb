@@ -209,8 +209,8 @@ Partial Public Class RentalPropertyEdit
         End If
 
         CorrespondenceSettings = RentalPropertyPopulate.CorrespondenceFlag
-        txtBusinessCode.Text = RentalPropertyPopulate.BusinessCode.ToString
-        txtPropertyReference.Text = RentalPropertyPopulate.PropertyReference.ToString
+        txtBusinessCode.Text = RentalPropertyPopulate.BusinessCode
+        txtPropertyReference.Text = RentalPropertyPopulate.PropertyReference
         txtSalesTaxNumber.Text = RentalPropertyPopulate.SalesTaxNumber
 
         ' Without the EditTaxID right the field is disabled, masked and greyed.

@@ -151,7 +151,7 @@ Partial Public Class RentalPropertyEdit
         ' hdnNumberUnits holds the earlier unit count, and blank is read as 0. A change is flagged
         ' only from a positive earlier count. For example, "4" to 6 sets "yes", while blank to 6
         ' does not.
-        hdnNumberUnits.Value = If(hdnNumberUnits.Value = "", "0", hdnNumberUnits.Value.ToString)
+        hdnNumberUnits.Value = If(hdnNumberUnits.Value = "", "0", hdnNumberUnits.Value)
         If Convert.ToInt32(hdnNumberUnits.Value) > 0 AndAlso rp.NumberUnits <> Convert.ToInt32(hdnNumberUnits.Value.Trim) Then
             hdnIsNumberUnitsChange.Value = "yes"
         End If

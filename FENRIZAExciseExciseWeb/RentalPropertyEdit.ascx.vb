@@ -131,7 +131,7 @@ Partial Public Class RentalPropertyEdit
     Protected Sub imgViewHistory_Click(sender As Object, e As System.Web.UI.ImageClickEventArgs) Handles imgViewHistory.Click
         ' This requires an id query parameter, because Get returns Nothing without it and
         ' ToString then throws.
-        Response.Redirect("~/admin/viewauditlog.aspx?table=tblRentalProperty&rowid=" + Me.hfActivePropertyID.Value.ToString + "&prevpage=~/editaccount.aspx?id=" + Request.QueryString.Get("id").ToString)
+        Response.Redirect("~/admin/viewauditlog.aspx?table=tblRentalProperty&rowid=" + Me.hfActivePropertyID.Value + "&prevpage=~/editaccount.aspx?id=" + Request.QueryString.Get("id").ToString)
 
     End Sub
 
@@ -164,7 +164,7 @@ Partial Public Class RentalPropertyEdit
 
             For Each fd As cFieldDefault In _FieldDefaults
                 ' change the "visible" to false for the text box and surrounding table row
-                c = FindControl("txt" & fd.FieldName.ToString)
+                c = FindControl("txt" & fd.FieldName)
                 If c IsNot Nothing Then
                     Dim textbox As WebControls.TextBox
                     textbox = TryCast(c, WebControls.TextBox)
@@ -173,7 +173,7 @@ Partial Public Class RentalPropertyEdit
                     textbox = Nothing
                 End If
 
-                c = FindControl("tr" & fd.FieldName.ToString)
+                c = FindControl("tr" & fd.FieldName)
                 If c IsNot Nothing Then
                     Dim tablerow As HtmlControls.HtmlControl
                     tablerow = TryCast(c, HtmlControls.HtmlControl)
@@ -185,7 +185,7 @@ Partial Public Class RentalPropertyEdit
                 End If
 
                 ' change "required field validators"
-                c = FindControl("txt" & fd.FieldName.ToString & "validator")
+                c = FindControl("txt" & fd.FieldName & "validator")
                 If c IsNot Nothing Then
                     Dim rfv As WebControls.RequiredFieldValidator
                     rfv = TryCast(c, WebControls.RequiredFieldValidator)
@@ -193,7 +193,7 @@ Partial Public Class RentalPropertyEdit
                     rfv = Nothing
                 End If
 
-                c = FindControl("lbl" & fd.FieldName.ToString & "validator")
+                c = FindControl("lbl" & fd.FieldName & "validator")
                 If c IsNot Nothing Then
                     Dim lbl As WebControls.Label
                     lbl = TryCast(c, WebControls.Label)
