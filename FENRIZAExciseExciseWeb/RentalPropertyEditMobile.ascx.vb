@@ -76,7 +76,7 @@ Partial Class RentalPropertyEditMobile
 
     Protected Sub imgViewHistory_Click(sender As Object, e As System.Web.UI.ImageClickEventArgs) Handles imgViewHistory.Click
 
-        Response.Redirect("~/admin/viewauditlog.aspx?table=tblRentalProperty&rowid=" & hfActivePropertyID.Value.ToString & "&prevpage=~/editaccount.aspx?id=" & Request.QueryString.Get("id").ToString)
+        Response.Redirect("~/admin/viewauditlog.aspx?table=tblRentalProperty&rowid=" & hfActivePropertyID.Value & "&prevpage=~/editaccount.aspx?id=" & Request.QueryString.Get("id").ToString)
 
     End Sub
 
@@ -88,7 +88,7 @@ Partial Class RentalPropertyEditMobile
             Me._FieldDefaults = New Remoting.cFieldDefaults(dl.DB, Globals)
             Me._FieldDefaults.LoadByPageName(IO.Path.GetFileNameWithoutExtension(Me.Page.AppRelativeVirtualPath))
             For Each fd As Remoting.cFieldDefault In Me._FieldDefaults
-                ctrl = FindControl("txt" & fd.FieldName.ToString)
+                ctrl = FindControl("txt" & fd.FieldName)
                 If (ctrl IsNot Nothing) Then
                     With CType(ctrl, TextBox)
                         .Enabled = Not fd.FieldReadOnly
@@ -96,20 +96,20 @@ Partial Class RentalPropertyEditMobile
                     End With
                 End If
 
-                ctrl = FindControl("tr" & fd.FieldName.ToString)
+                ctrl = FindControl("tr" & fd.FieldName)
                 If (ctrl IsNot Nothing) Then
                     With CType(ctrl, HtmlControl)
                         .Visible = (fd.FieldVisible = True) AndAlso (IsEmployee() = True OrElse fd.AdminOnly = False)
                     End With
                 End If
 
-                ctrl = FindControl("txt" & fd.FieldName.ToString & "validator")
+                ctrl = FindControl("txt" & fd.FieldName & "validator")
                 If (ctrl IsNot Nothing) Then
                     With CType(ctrl, RequiredFieldValidator)
                         .Enabled = fd.IsRequired
                     End With
                 End If
-                ctrl = FindControl("lbl" & fd.FieldName.ToString & "validator")
+                ctrl = FindControl("lbl" & fd.FieldName & "validator")
                 If ctrl IsNot Nothing Then
                     With CType(ctrl, Label)
                         .Visible = fd.IsRequired
@@ -352,7 +352,7 @@ Partial Class RentalPropertyEditMobile
                 acct.Load(rp.AccountID)
                 If acct.ID > 0 Then
 
-                    lcStatus = "Status " & acct.Status.ToString
+                    lcStatus = "Status " & acct.Status
 
                     If (acct.Status = "A") Then
                         lcStatus = "Active"
@@ -406,8 +406,8 @@ Partial Class RentalPropertyEditMobile
             End If
 
             Me.CorrespondenceSettings = rp.CorrespondenceFlag
-            Me.txtBusinessCode.Text = rp.BusinessCode.ToString
-            Me.txtPropertyReference.Text = rp.PropertyReference.ToString
+            Me.txtBusinessCode.Text = rp.BusinessCode
+            Me.txtPropertyReference.Text = rp.PropertyReference
             txtSalesTaxNumber.Text = rp.SalesTaxNumber
             If Not ExciseWebGlobal.CurrentUser().Rights.CanAccess("EditTaxID") Then
                 'Cant Access field
