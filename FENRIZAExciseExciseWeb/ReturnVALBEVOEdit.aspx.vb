@@ -66,7 +66,7 @@ Public Class ReturnVALBEVOEdit
                 btnDeleteAccount.BackColor = Drawing.Color.Gray
             Else
                 ' The confirm prompt is attached only when the account can be deleted.
-                FENRIZA.[Shared].Web.WebUtils.AddConfirmToControl(CType(btnDeleteAccount, WebControls.WebControl), "Are you sure you want to DELETE this account?")
+                FENRIZA.[Shared].Web.WebUtils.AddConfirmToControl(btnDeleteAccount, "Are you sure you want to DELETE this account?")
                 msg = String.Format("Account {0} has never received a payment and therefore can be deleted.  Delete this account?", iAccountId)
                 btnDeleteAccount.Enabled = True
             End If

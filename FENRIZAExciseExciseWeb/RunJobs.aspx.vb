@@ -107,7 +107,7 @@ Partial Public Class RunJobs
 				End If
 				phJobs.Controls.Add(loButton)
 
-				FENRIZA.Shared.Web.WebUtils.DisableButtonOnClick(CType(loButton, Web.UI.WebControls.WebControl), "Please Wait...", "")
+				FENRIZA.Shared.Web.WebUtils.DisableButtonOnClick(loButton, "Please Wait...", "")
 
 				sb.Length = 0
 				sb.Append("<br />" & vbCrLf)
@@ -136,7 +136,7 @@ Partial Public Class RunJobs
 			AddHandler loButton.Click, AddressOf RunButton_Click
 			phJobs.Controls.Add(loButton)
 
-			FENRIZA.Shared.Web.WebUtils.DisableButtonOnClick(CType(loButton, Web.UI.WebControls.WebControl), "Please Wait...", "")
+			FENRIZA.Shared.Web.WebUtils.DisableButtonOnClick(loButton, "Please Wait...", "")
 		End If
 	End Sub
 
