@@ -121,15 +121,14 @@ Public Class ReturnVALBEVOEdit
         Dim dicReturnsWithOkAllocation As New Dictionary(Of Integer, Integer)
         Dim dicPayments As New Dictionary(Of Integer, Integer)
         If sReturnIdString <> String.Empty Then
-            Dim s1 As String = ""
-            Dim s2 As String = String.Format("select * from tblpaymentallocation (nolock) where returnid in ({0}) and status='ok'", sReturnIdString)
-            idtxtRelatedSql.Text = s2
-            Dim allos2 As cPaymentAllocations = DataLayerHelper.GetPaymentAllocationsBySQL(s2)
+            Dim sSql As String = String.Format("select * from tblpaymentallocation (nolock) where returnid in ({0}) and status='ok'", sReturnIdString)
+            idtxtRelatedSql.Text = sSql
+            Dim allos2 As cPaymentAllocations = DataLayerHelper.GetPaymentAllocationsBySQL(sSql)
             For Each item As cPaymentAllocation In allos2
                 If Not dicReturnsWithOkAllocation.ContainsKey(item.ReturnID) Then dicReturnsWithOkAllocation.Add(item.ReturnID, 0)
                 If Not dicPayments.ContainsKey(item.PaymentID) Then dicPayments.Add(item.PaymentID, 0)
             Next
-            idtxtRelatedSql.Text = String.Format("--{0} Payments for {1} Returns. {2}", dicPayments.Count, dicReturnsWithOkAllocation.Count, s2)
+            idtxtRelatedSql.Text = String.Format("--{0} Payments for {1} Returns. {2}", dicPayments.Count, dicReturnsWithOkAllocation.Count, sSql)
         End If
 
     End Sub
