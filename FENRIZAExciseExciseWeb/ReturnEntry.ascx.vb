@@ -254,11 +254,11 @@ Partial Public Class ReturnEntry
 
     Protected ReadOnly Property ReturnEditable() As Boolean
         Get
-            Dim returnEditable0 As Boolean = False
+            Dim bReturnEditable As Boolean = False
 
-            If (_Return IsNot Nothing) Then returnEditable0 = _Return.ReturnEditable
+            If (_Return IsNot Nothing) Then bReturnEditable = _Return.ReturnEditable
 
-            Return returnEditable0
+            Return bReturnEditable
         End Get
     End Property
 
