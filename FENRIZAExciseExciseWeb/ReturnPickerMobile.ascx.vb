@@ -101,12 +101,10 @@ Public Class ReturnPickerMobile
     ''' other users the list is left empty.
     ''' </summary>
     Public Sub SetDateAndReturnTypeAU(pMonth As Integer, pYear As Integer, psReturnType As String)
-        Dim _d As DateTime
         If pMonth > 0 AndAlso pYear > 0 Then
             ' The text is parsed with the current culture; with a month-first culture, 3 and 2024
             ' give the first day of that month. A zero month or year keeps the existing date.
-            _d = Date.Parse(pMonth.ToString & "/" & pYear.ToString)
-            rdpReturnDate.SelectedDate = _d
+            rdpReturnDate.SelectedDate = Date.Parse(pMonth.ToString & "/" & pYear.ToString)
         End If
 
         Dim mDataLayer As ExciseDataLayer = Me.DataLayer
@@ -125,7 +123,6 @@ Public Class ReturnPickerMobile
         ddlReturnType.SelectedValue = Nothing
         ddlReturnType.DataBind()
 
-        Dim _dummyIndex As Integer = -1
         ' The loop runs backwards so RemoveAt does not shift items that have not been visited yet.
         For _i As Integer = ddlReturnType.Items.Count - 1 To 0 Step -1
             If (ddlReturnType.Items(_i).Value.ToUpper = "AU") Or (ddlReturnType.Items(_i).Value.ToUpper = "AU2") Then
@@ -145,8 +142,7 @@ Public Class ReturnPickerMobile
 
     Public Sub SetDateAndReturnType(pMonth As Integer, pYear As Integer, psReturnType As String)
         If pMonth > 0 AndAlso pYear > 0 Then
-            Dim _d As Date = Date.Parse(pMonth.ToString & "/" & pYear.ToString)
-            rdpReturnDate.SelectedDate = _d
+            rdpReturnDate.SelectedDate = Date.Parse(pMonth.ToString & "/" & pYear.ToString)
         End If
 
         ' The list is filled only when empty, so a list cut down to AU types by
@@ -167,10 +163,8 @@ Public Class ReturnPickerMobile
     Public ReadOnly Property MonthYearString As String
         Get
             If Me.ReturnMonth = 0 Then Return ""
-            Dim _s As String
             Dim dtfi As New DateTimeFormatInfo
-            _s = dtfi.GetMonthName(Me.ReturnMonth) & " " & Me.ReturnYear.ToString
-            Return _s
+            Return dtfi.GetMonthName(Me.ReturnMonth) & " " & Me.ReturnYear.ToString
         End Get
     End Property
 
