@@ -185,9 +185,7 @@ Public Class ReturnMultiNote
                 End If
 
                 If lblUser IsNot Nothing AndAlso lcNote IsNot Nothing Then
-                    Dim lcResult As String = lcNote.ModifiedUsername("(Unknown)")
-
-                    lblUser.Text = lcResult
+                    lblUser.Text = lcNote.ModifiedUsername("(Unknown)")
                     lblUser.ToolTip = "User ID " & lcNote.ModifyByUserID.ToString
                 End If
 
