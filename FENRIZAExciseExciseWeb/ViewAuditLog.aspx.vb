@@ -397,7 +397,7 @@ Public Class ViewAuditLog
             If e.Item.DataItem Is Nothing Then
                 Return
             End If
-            Dim row = CType(CType(e.Item.DataItem, DataRowView).Row, DataRow)
+            Dim row = CType(e.Item.DataItem, DataRowView).Row
             Dim ii As Integer = 0
             For ii = 0 To grvItems.Columns.Count - 1
                 If TypeOf row(ii) Is String Then
@@ -428,7 +428,7 @@ Public Class ViewAuditLog
         txt = DirectCast(e.Item.FindControl("txtOriginalValue"), TextBox)
         If txt IsNot Nothing AndAlso e.Item.DataItem IsNot Nothing Then
             ' The text box is bound only after ItemCreated, so the length is read from the data item.
-            txt.Rows = CType(Math.Max(1, Math.Min(10, GetString(CType(e.Item.DataItem, DataRowView)("BeforeValue"), "").Length \ 10)), Integer)
+            txt.Rows = Math.Max(1, Math.Min(10, GetString(CType(e.Item.DataItem, DataRowView)("BeforeValue"), "").Length \ 10))
             If txt.Rows <= 1 Then
                 txt.TextMode = TextBoxMode.SingleLine
             End If
@@ -436,7 +436,7 @@ Public Class ViewAuditLog
         End If
         txt = DirectCast(e.Item.FindControl("txtNewValue"), TextBox)
         If txt IsNot Nothing AndAlso e.Item.DataItem IsNot Nothing Then
-            txt.Rows = CType(Math.Max(1, Math.Min(10, GetString(CType(e.Item.DataItem, DataRowView)("ChangedTo"), "").Length \ 10)), Integer)
+            txt.Rows = Math.Max(1, Math.Min(10, GetString(CType(e.Item.DataItem, DataRowView)("ChangedTo"), "").Length \ 10))
             If txt.Rows <= 1 Then
                 txt.TextMode = TextBoxMode.SingleLine
             End If
@@ -482,7 +482,7 @@ Public Class ViewAuditLog
             End If
         ElseIf TypeOf e.Item Is GridEditFormItem And Not e.Item.DataItem Is Nothing Then
             'encode/decode the string to prevent form errors.
-            Dim row = CType(CType(e.Item.DataItem, DataRowView).Row, DataRow)
+            Dim row = CType(e.Item.DataItem, DataRowView).Row
             Dim ii As Integer = 0
             For ii = 0 To grvItems.Columns.Count - 1
                 If TypeOf row(ii) Is String Then
