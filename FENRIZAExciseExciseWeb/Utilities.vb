@@ -13,7 +13,7 @@ Public Module Utilities
       ssHTMLLink.Attributes.Add("type", "text/css")
       ssHTMLLink.Attributes.Add("rel", "stylesheet")
       tPage.Header.Controls.Add(ssHTMLLink)
-      Dim dType As Type = CType(tPage.GetType(), Type)
+      Dim dType As Type = tPage.GetType()
       Const FileName As String = "jquery-3.5.1.min.js"
       Const FileName2 As String = "jquery-ui-1.8.10.custom.min.js"
       Dim sJquery As String = "~/js/jQuery/" & FileName
