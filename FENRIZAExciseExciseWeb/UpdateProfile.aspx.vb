@@ -49,7 +49,7 @@ Public Class UpdateProfile
                 Try
                     Dim SecureQueryString As New SecureQueryString(Request.QueryString("x"), Date.Now)
                     Dim uid As String = SecureQueryString("UserId") 'decrypt the userid
-                    Integer.TryParse(CStr(uid), _UserID) 'try to get the userid
+                    Integer.TryParse(uid, _UserID) 'try to get the userid
                     If Session("PasswordValidator_ServerValidate_JustCalled") IsNot Nothing Then
                         'do nothing
                     Else

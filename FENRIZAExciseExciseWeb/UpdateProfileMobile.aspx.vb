@@ -22,7 +22,7 @@ Public Class UpdateProfileMobile
             Try
                 Dim SecureQueryString As New SecureQueryString(Request.QueryString("x"), Date.Now)
                 Dim uid As String = SecureQueryString("UserId") 'decrypt the userid
-                Integer.TryParse(CStr(uid), _UserID) 'try to get the userid
+                Integer.TryParse(uid, _UserID) 'try to get the userid
 
                 Dim pwdc As Boolean = False
                 Boolean.TryParse(SecureQueryString("PwdChange"), pwdc)
