@@ -515,7 +515,7 @@ Partial Public Class SearchAccounts
             If ddlCommunity.SelectedValue.ToLower.Trim <> "all" Then
                 sbWhere.Append(" Community = @Community ")
                 sbWhere.Append(GetSearchOperator())
-                cmd.Parameters.Add(db.Param("@Community", ddlCommunity.SelectedValue.ToString, DbType.String))
+                cmd.Parameters.Add(db.Param("@Community", ddlCommunity.SelectedValue, DbType.String))
             End If
         End If
 

@@ -312,7 +312,7 @@ Public Class SearchProperties
         ' skips the filter.
         If ddlStatus.SelectedIndex > 0 And (ddlStatus.SelectedValue.Length > 0) Then
             sPartialWhere = sPartialWhere & "Status IN (SELECT Code FROM tblLookup WHERE ProgramGroup='rentalpropertystatus' AND Code LIKE @Status) " & sSearchType & " "
-            cmd.Parameters.Add(masterDatabase.Param("@Status", "%" & ddlStatus.SelectedValue.ToString & "%", DbType.String))
+            cmd.Parameters.Add(masterDatabase.Param("@Status", "%" & ddlStatus.SelectedValue & "%", DbType.String))
         End If
 
         ' Text criteria are substring matches: a parcel value of "12" also matches "0123".
@@ -345,7 +345,7 @@ Public Class SearchProperties
             ' The selected code is matched with LIKE against the lookup codes, so any code that
             ' contains it also matches.
             sPartialWhere = sPartialWhere & "BusinessType IN (SELECT Code FROM tblLookup WHERE ProgramGroup='businesstype' AND Code LIKE @BusinessType) " & sSearchType & " "
-            cmd.Parameters.Add(masterDatabase.Param("@BusinessType", "%" & ddlBusinessType.SelectedValue.ToString & "%", DbType.String))
+            cmd.Parameters.Add(masterDatabase.Param("@BusinessType", "%" & ddlBusinessType.SelectedValue & "%", DbType.String))
         End If
 
         If txtRentalPropertyAddress1.Text.Length > 0 Then
@@ -411,7 +411,7 @@ Public Class SearchProperties
 
         If ddlOwnerBusinessType.SelectedValue.Length > 0 Then
             sPartialWhere = sPartialWhere & "OwnerBusinessType IN (SELECT Code FROM tblLookup WHERE ProgramGroup='OwnerBusinessType' AND Code LIKE @OwnerBusinessType) " & sSearchType & " "
-            cmd.Parameters.Add(masterDatabase.Param("@OwnerBusinessType", "%" & ddlOwnerBusinessType.SelectedValue.ToString & "%", DbType.String))
+            cmd.Parameters.Add(masterDatabase.Param("@OwnerBusinessType", "%" & ddlOwnerBusinessType.SelectedValue & "%", DbType.String))
         End If
 
         If txtTID.Text.Length > 0 Then

@@ -99,13 +99,13 @@ Public Class SelectOption
         OK = True
         Session("SelectOptionOK") = "True"
         If ddlOptions.SelectedIndex > -1 Then
-            Session("SelectOptionValue") = ddlOptions.SelectedValue.ToString()
+            Session("SelectOptionValue") = ddlOptions.SelectedValue
         End If
         'Attempt to handle summary data
         Dim javascript As String = ""
         If Options IsNot Nothing AndAlso Options.Columns.Contains("javascriptcode") Then
             For Each s As DataRow In Options.Rows
-                If String.Compare(s("code").ToString(), ddlOptions.SelectedValue.ToString(), True) = 0 Then
+                If String.Compare(s("code").ToString(), ddlOptions.SelectedValue, True) = 0 Then
                     javascript = s("javascriptcode").ToString()
                     Exit For
                 End If
@@ -123,7 +123,7 @@ Public Class SelectOption
     End Sub
 
     Protected Sub ddlOptions_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles ddlOptions.SelectedIndexChanged
-        Session("SelectOptionValue") = ddlOptions.SelectedValue.ToString()
+        Session("SelectOptionValue") = ddlOptions.SelectedValue
     End Sub
 
 End Class

@@ -228,7 +228,7 @@ Public Class Users
 
         If Me.ddlActive.SelectedValue.Length > 0 Then
             hasWhere &= "Active = @Active " & Me.ddlSearchType.SelectedValue & " "
-            cmd.Parameters.Add(db.Param("@Active", Me.ddlActive.SelectedValue.ToString))
+            cmd.Parameters.Add(db.Param("@Active", Me.ddlActive.SelectedValue))
         End If
 
         If Me.ddlRoles.SelectedValue.Length > 0 Then
@@ -253,7 +253,7 @@ Public Class Users
 
         If (_ViewType.Length > 0) Then
             hasWhere &= "(UserType = @UserType)"
-            cmd.Parameters.Add(db.Param("@UserType", _ViewType.ToString))
+            cmd.Parameters.Add(db.Param("@UserType", _ViewType))
             _EmployeeLookup = (_ViewType = "admin")
         End If
 
