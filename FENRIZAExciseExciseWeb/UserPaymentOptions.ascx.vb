@@ -243,7 +243,7 @@ Partial Class UserPaymentOptions
             End If
             Return toret
         Catch ex As Exception
-            errorMessage.Text = ex.Message.ToString()
+            errorMessage.Text = ex.Message
             ExciseWebGlobal.LogException(ex, "UserPayemntOptions.ascs.vb - GetAccountInfo", TraceEventType.Critical)
             Return Nothing
         End Try

@@ -162,7 +162,7 @@ Partial Public Class UserPaymentOptionsMobile
             End If
             Return ai
         Catch ex As Exception
-            errorMessage.Text = ex.Message.ToString
+            errorMessage.Text = ex.Message
             LogException(ex, "UserPayemntOptions.ascs.vb - GetAccountInfo", TraceEventType.Critical)
             Return Nothing
         End Try
