@@ -637,8 +637,7 @@ Partial Public Class SearchAccounts
             sbSQL.Append(sParsedSortExpression)
         End If
 
-        Dim sCommand As String = sbSQL.ToString()
-        cmd.CommandText = sCommand
+        cmd.CommandText = sbSQL.ToString()
 
         Try
             Dim timeout As Integer = 300

@@ -385,8 +385,7 @@ Public Class ShowPDF
     Function GetEmailAddressForOutLookAttachments() As String
 
         Dim dl = GetDataLayer()
-        Dim strClerkEmailAddress = dl.Settings.ClerksEmailAddressForOutlookAttachments.Trim()
-        Return strClerkEmailAddress
+        Return dl.Settings.ClerksEmailAddressForOutlookAttachments.Trim()
 
     End Function
 
