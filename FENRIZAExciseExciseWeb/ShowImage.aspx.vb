@@ -54,10 +54,10 @@ Partial Public Class ShowImage
                     Response.AddHeader("content-disposition", "inline; filename=thumb" & doc.ID & "_" & img.ID & ".png")
                     Response.ContentType = "image/png"
 
-                    Dim x2() As Byte = img.GetThumbnailBytes()
-                    If x2 IsNot Nothing Then
+                    Dim thumbnailBytes() As Byte = img.GetThumbnailBytes()
+                    If thumbnailBytes IsNot Nothing Then
                         Try
-                            Response.OutputStream.Write(x2, 0, x2.Length)
+                            Response.OutputStream.Write(thumbnailBytes, 0, thumbnailBytes.Length)
                         Catch ex As Exception
                             Response.Redirect("~/images/thumbnailna.png")
                             Return
