@@ -63,7 +63,7 @@ Public Class SubReturnEntryLine
         SubReturnClass = pSubReturn
         AllowEdit = bAllowEdit
         Dim goDAL As Remoting.ExciseDataLayer = ExciseWebGlobal.GetDataLayer()
-        Dim x As Remoting.cAccount
+        Dim ownerAccount As Remoting.cAccount
 
         wceExemptReceipt.ClientSideEvents.ValueChange = "recalcValues"
         wceGrossReceipts.ClientSideEvents.ValueChange = "recalcValues"
@@ -108,19 +108,19 @@ Public Class SubReturnEntryLine
         Session("SubReturnCounter") = iSubReturnCounter
         lblLineNumber.Text = iSubReturnCounter.ToString
         lblAccountID.Text = SubReturnClass.OwnerAccountID.ToString()
-        x = SubReturnClass.GetOwnerAccountClass()
+        ownerAccount = SubReturnClass.GetOwnerAccountClass()
 
         ' An ID of 0 or below means the owner account was not found, so no link is set.
-        If x.ID > 0 Then
+        If ownerAccount.ID > 0 Then
             If Not UseNickname Then
-                hlAccountName.Text = x.Name
+                hlAccountName.Text = ownerAccount.Name
             Else
                 hlAccountName.Text = SubReturnClass.NickName
             End If
-            hlAccountName.ToolTip = "1st Property Address:" + vbNewLine + x.PropertyFullAddress
+            hlAccountName.ToolTip = "1st Property Address:" + vbNewLine + ownerAccount.PropertyFullAddress
             If IsEmployee() Then
-                hlAccountName.NavigateUrl = "~/EditAccount.aspx?id=" & x.ID.ToString
-                If SubReturnClass.NickName <> x.Name Then hlAccountName.ToolTip &= vbNewLine & "Nickname: " & SubReturnClass.NickName
+                hlAccountName.NavigateUrl = "~/EditAccount.aspx?id=" & ownerAccount.ID.ToString
+                If SubReturnClass.NickName <> ownerAccount.Name Then hlAccountName.ToolTip &= vbNewLine & "Nickname: " & SubReturnClass.NickName
             End If
         Else
             hlAccountName.Text = "ACCOUNT ID # " & SubReturnClass.OwnerAccountID.ToString + " NOT FOUND"
