@@ -423,10 +423,10 @@ Partial Class UserPaymentOptions
         ddlAccounts.DataBind()
         ddlAccounts.Items.Insert(0, "Please Select One")
 
-        Dim x As cUser = DataLayer.GetCurrentUserClass()
-        If Not IsEmployee() AndAlso ExciseWebGlobal.CurrentUser.IsSubUser Then x.Load(ExciseWebGlobal.CurrentUser.ParentId)
-        If x.DefaultBankAccountID > 0 Then
-            If Not IsPostBack Then ddlAccounts.SelectedValue = CStr(x.DefaultBankAccountID)
+        Dim tUser As cUser = DataLayer.GetCurrentUserClass()
+        If Not IsEmployee() AndAlso ExciseWebGlobal.CurrentUser.IsSubUser Then tUser.Load(ExciseWebGlobal.CurrentUser.ParentId)
+        If tUser.DefaultBankAccountID > 0 Then
+            If Not IsPostBack Then ddlAccounts.SelectedValue = CStr(tUser.DefaultBankAccountID)
         Else
 
             ddlAccounts.SelectedIndex = 0
@@ -525,12 +525,12 @@ Partial Class UserPaymentOptions
                 bolValid = False
                 sValidationMessage &= "Account Holder Name is required.<br />"
             End If
-            Dim x As Integer = FENRIZALib.Conversion.CIntFromObj(CheckRoutingNumber.Trim())
+            Dim iRoutingNumber As Integer = FENRIZALib.Conversion.CIntFromObj(CheckRoutingNumber.Trim())
             If CheckRoutingNumber.Length = 0 Then
                 bolValid = False
                 sValidationMessage &= "Routing Number is required.<br />"
             Else
-                If x = 0 Or CheckRoutingNumber.Trim().Length <> 9 Then
+                If iRoutingNumber = 0 Or CheckRoutingNumber.Trim().Length <> 9 Then
                     bolValid = False
                     sValidationMessage &= "A valid 9 digit routing number is required.<br />"
                 End If
