@@ -418,7 +418,7 @@ Partial Public Class AccountSummaryItem
                 Me.BusinessItems.Controls.Clear()
             End If
 
-            'Rev 35070 If there are no business items, hide the business detail
+            'If there are no business items, hide the business detail
             If Me.BusinessItems.Controls.Count = 0 Then
                 Me.pnlBusiness.Visible = False
             End If

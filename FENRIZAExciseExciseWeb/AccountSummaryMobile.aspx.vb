@@ -70,7 +70,7 @@ Public Class AccountSummaryMobile
             _PrimaryAccountID = Conversion.CIntFromObj(Request.QueryString("accountid"))
             _MasterUserID = Conversion.CIntFromObj(Request.QueryString("userid"))
             If _MasterUserID = 0 Then
-                'Case #100 If your last action was to look lup a taxpayer by searching use that user ID
+                'If your last action was to look lup a taxpayer by searching use that user ID
                 _MasterUserID = ExciseWebGlobal.ActiveAdminUserID
                 If _MasterUserID = 0 Then _MasterUserID = lo.CurrentUser.UserID
 
@@ -193,7 +193,7 @@ Public Class AccountSummaryMobile
                             Page.Title = "Showing Single Account"
                         Catch ex As Exception
                             'a new account creator is looking at a summary page that is unavailable 
-                            'to them and that generates a null exception page (PayBox 5742)
+                            'to them and that generates a null exception page
                             Page.Title = "Showing Single Account"
                         End Try
 

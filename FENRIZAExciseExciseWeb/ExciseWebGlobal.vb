@@ -334,7 +334,7 @@ Public Module ExciseWebGlobal
         Catch e As Exception
             Dim lsMessage As String = e.Message
             Dim lsFullError As String = e.ToString()
-            If lsMessage.ToLower.Contains("Could not Open Database Connection".ToLower) Then                                        'RG4569 Remoting Server dratically changed will catch this better now
+            If lsMessage.ToLower.Contains("Could not Open Database Connection".ToLower) Then                                        'Remoting Server dratically changed will catch this better now
                 Throw New Exception("Could not connect to Database or Remoting Server at verify the catalog, user and password.", Nothing)  'new catch so as to get a more usefull explination of the issue.
             End If
             Throw New Exception("Could not connect to Database or Remoting Server at " & vbCrLf & e.Message, e)
@@ -360,7 +360,7 @@ Public Module ExciseWebGlobal
         Dim loResult As ExciseDataLayer = Nothing
         'Monday nights APP pool recycle causes app._Datalayer to disappear even though Application is not in crisis.
         If HttpContext.Current Is Nothing Then
-            'RG4569 IIS recyles web.server processes where there are no current sessions (literally all apps).  GoJump was the first thing I saw break.
+            'IIS recyles web.server processes where there are no current sessions (literally all apps).  GoJump was the first thing I saw break.
             Return Nothing
         End If
         If HttpContext.Current.Session Is Nothing OrElse CType(HttpContext.Current.Session.Item("LoggedInUser"), FENRIZAUser) Is Nothing Then
@@ -1004,7 +1004,7 @@ Public Module ExciseWebGlobal
                 LogException(If(oHTTPContext.Error.InnerException, oHTTPContext.Error), sMessage, TraceEventType.Error)
             End If
 
-            'RG4963 Send the user to the error page
+            'Send the user to the error page
             If Not IsNothing(oHTTPContext.Session) Then
                 oHTTPContext.Session("errorURL") = sPage
                 oHTTPContext.Session("errorMessage") = sMessage
@@ -1014,7 +1014,6 @@ Public Module ExciseWebGlobal
             End If
 
 
-            ' end of RG4963
         End If
 
     End Sub
@@ -1186,7 +1185,7 @@ Public Module ExciseWebGlobal
                     End If
                 End If
                 If lbPasswordMatch = False Then
-                    'RG360 added a trim comparason to work with (NO_Returns Web.config key, as well as set password from phone excise user conversions.
+                    'Added a trim comparason to work with (NO_Returns Web.config key, as well as set password from phone excise user conversions.
                     If loTempUser.UserGUID = 0 Then
                         If loTempUser.Password.Trim = psPassword.Trim = True Then
                             lbPasswordMatch = True
@@ -1306,7 +1305,7 @@ Public Module ExciseWebGlobal
                     End If
                 Else
                     'Code used this far back is kinda a hoot.
-                    'RG4917 adding a check that allows a no password check only after the temp password if forced
+                    'Adding a check that allows a no password check only after the temp password if forced
                     If blnIsPasswordEncrypted = True OrElse bBypassConfirm = True Then
                         If psPassword = loTempUser.Password Then
                             lbPasswordMatch = True
@@ -1322,8 +1321,8 @@ Public Module ExciseWebGlobal
                 End If
 
                 If lbPasswordMatch = False Then
-                    'RG360 added a trim comparason to work with (NO_Returns Web.config key, as well as set password from phone excise user conversions.
-                    If loTempUser.UserGUID = 0 Then             'RG5083 This Test Should only ever happen NOT after password encryption, because many older password still have capital letters in them and match after trimmming 
+                    'Added a trim comparason to work with (NO_Returns Web.config key, as well as set password from phone excise user conversions.
+                    If loTempUser.UserGUID = 0 Then             'This Test Should only ever happen NOT after password encryption, because many older password still have capital letters in them and match after trimmming 
                         If loTempUser.Password.Trim = psPassword.Trim = True Then
                             lbPasswordMatch = True
                         End If

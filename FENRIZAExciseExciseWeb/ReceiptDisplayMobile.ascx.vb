@@ -158,7 +158,7 @@ Public Class ReceiptDisplayMobile
             'Populate tblReciept
             Dim blnPopulateAllPaymentIntoTable As Boolean = True
             'Show only the First Allocation ID and Payment Returned details for 'PENDING' Payment 
-            'Bug fix 597 - only pending payments have payment application to returns that should be shown.
+            'Only pending payments have payment application to returns that should be shown.
             If txtPaymentStatus.Text.ToLower = "pending" And tPayment.ConfirmationNumber = "" Then
                 blnPopulateAllPaymentIntoTable = False
                 For Each tPayRow As cPaymentAllocation In tPayment.PaymentAllocations
@@ -169,7 +169,7 @@ Public Class ReceiptDisplayMobile
 
             If blnPopulateAllPaymentIntoTable Then
                 For Each tPayAlloc As cPaymentAllocation In tPayment.PaymentAllocations
-                    'Bug fix 598 - do not show reversal alloc
+                    'Do not show reversal alloc
                     If tPayAlloc.Status.ToLower.Contains("reversal") Then Continue For
 
                     tblReceipt.Rows.Add(PopulateAllocationPaymentRow(tPayAlloc, tReturn, tPaymentReturnDetails))
@@ -195,7 +195,7 @@ Public Class ReceiptDisplayMobile
 
             End If
 
-            'Bug fix 593.  Changed the display text to reflect what was said in the development meeting.
+            'Changed the display text to reflect what was said in the development meeting.
             'Fix pending.
             If txtPaymentStatus.Text = "pending" Then
                 txtPaymentReturnDetails.Text = "Payment scheduled for " + tPayment.EStatusDate.ToShortDateString
@@ -205,8 +205,8 @@ Public Class ReceiptDisplayMobile
             lblPenalty.Text = TotalCityPenalty.ToString("c")
             lblInterest.Text = TotalCityInterest.ToString("c")
 
-            'Bug fix 631. Need to remove charactar return and line feed in the address text before showing it in the clientside
-            'Bug Fix 633. Show the CollectionAllowance in the Receipt only once 
+            'Need to remove charactar return and line feed in the address text before showing it in the clientside
+            'Show the CollectionAllowance in the Receipt only once 
             lblCollectionAllowance.Text = tCollectionAllowanceDetails.ToString.Replace(Environment.NewLine, "<br />")
             lblTotalDue.Text = TotalCityDue.ToString("c")
             lblBalance.Text = TotalBalance.ToString("c")
@@ -248,7 +248,7 @@ Public Class ReceiptDisplayMobile
             idDepartmentOfRevenueUrlText.Text = ED.Settings.UrlforStateOfFloridaDepartentOfRevenueText
         End If
 
-        'Bug fix 57 Receipts are being sent to multiple emails all the time
+        'Receipts are being sent to multiple emails all the time
         Dim AutoSendEmailOccured As Boolean = False
         If IsPostBack = False Then
             'Retrieve the payment id for which the receipt email was already sent

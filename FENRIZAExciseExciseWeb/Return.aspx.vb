@@ -259,17 +259,17 @@ Public Class _Return
     ''' touched.
     ''' </summary>
     Private Sub IsReturnLockedFromTaxpayer()
-        'RDL-319, If a return is locked, then it can no longer be amended and the Return Entry Module should not give the tax payer any way to post the return, period. Hide all controls that allow for them to change anything on the return.
+        'If a return is locked, then it can no longer be amended and the Return Entry Module should not give the tax payer any way to post the return, period. Hide all controls that allow for them to change anything on the return.
         Dim isLocked As Boolean = False
         If _ActiveReturn IsNot Nothing Then
             If _ActiveReturn.ReturnLockedFromTaxPayer Then
-                'RDL-356 - Lock the tax rate on a return if the payment is returned, this is responsibility of Web Admin to call Phone Center to place lock/unlock of Tax Rate on this specific return/period.
+                'Lock the tax rate on a return if the payment is returned, this is responsibility of Web Admin to call Phone Center to place lock/unlock of Tax Rate on this specific return/period.
                 isLocked = True
             End If
         End If
         ' The account-level flag is looked up only when the return itself is not locked.
         If Not isLocked AndAlso _ActiveReturn IsNot Nothing Then isLocked = DataLayerHelper.DoesAccountHaveLockedFlag(_ActiveReturn.AccountID)
-        'RDL-329, Add a screen tip to the screen to give the tax payer a form they can fill out to unlock the tax rate.
+        'Add a screen tip to the screen to give the tax payer a form they can fill out to unlock the tax rate.
         If isLocked Then
             Session("litInfoMessageText") = Settings.ReturnLockedFromTaxPayerMsg
 
@@ -634,7 +634,6 @@ Public Class _Return
         ' btnAmendReturn_Click sets True and btnCancel_Click sets False.
         _ActiveReturn.AmendMode = _InAmendMode
 
-        'RDL-511
         '<SA> add the ability to pick a completion date
         If Request.QueryString("asof") IsNot Nothing Then
             Dim asof As Date = CDateFromObj(Request.QueryString("asof"))
@@ -644,13 +643,13 @@ Public Class _Return
         ReturnEntry1.ReturnClass = _ActiveReturn
 
         If IsEmployee() Then
-            'RDL-318, Doing away with this if statement so we can control the display of controls on this screen that allow someone to change the data that is displayed.
+            'Doing away with this if statement so we can control the display of controls on this screen that allow someone to change the data that is displayed.
             'IF AMD Tax Rete, anything else that controls the state of the amended tax rate has been changed this event will never trigger on a return that has been submitted. 
             'This is not an Admin function and should be disabled for an Admin user as well.
         End If
 
         If ReturnEntry1.AccountValid Then
-            'RDL-318, Doing away with this if statement so we can control the display of controls on this screen that allow someone to change the data that is displayed.
+            'Doing away with this if statement so we can control the display of controls on this screen that allow someone to change the data that is displayed.
             'IF AMD Tax Rete, anything else that controls the state of the amended tax rate has been changed this event will never trigger on a return that has been submitted. 
             'This is not an Admin function and should be disabled for an Admin user as well.
         End If
@@ -738,7 +737,7 @@ Public Class _Return
                     'If there is no return, create one
                     ChildReturn = ChildAccount.Returns.CreateNew()
                     ChildReturn.AccountID = ChildAccount.AccountID
-                    ChildReturn.Status = "I" 'RDL-316, Child Return Should be marked as an inactive return in normal operations until the other payer has paid the tax this month and the True Parent Account is marked as paid.
+                    ChildReturn.Status = "I" 'Child Return Should be marked as an inactive return in normal operations until the other payer has paid the tax this month and the True Parent Account is marked as paid.
                     ChildReturn.ReturnMonth = _ActiveReturn.ReturnMonth
                     ChildReturn.ReturnYear = _ActiveReturn.ReturnYear
                     ChildReturn.ReturnType = _ActiveReturn.ReturnType
@@ -872,7 +871,7 @@ Public Class _Return
         End If
     End Sub
 
-    'RDL-214 Btn Submit
+    'Btn Submit
     Protected Sub btnSubmit_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnSubmit.Click
         ' Set before saving so ReturnEntry1_ReturnGenerated, if raised during the save, takes
         ' the payment route.

@@ -323,7 +323,7 @@ Partial Class ReturnEntry
             End If
 
             Dim bDeleteBtnVisible As Boolean = True
-            'DT2250: Allow Amended returns to be deleted
+            'Allow Amended returns to be deleted
             If Not _Return.ReturnEditable OrElse _Return.AmendMode Then bDeleteBtnVisible = False
             rdpPostMarkDate.AutoPostBack = Not _Return.ReturnEditable
 
@@ -452,7 +452,7 @@ Partial Class ReturnEntry
     Private Sub RemoveAdminColumns()
         lblPaperCoupon.Visible = False
 
-        'pps 10371 remove paper coupon from Non-Employees
+        'remove paper coupon from Non-Employees
         Dim i As Integer
         For Each row As HtmlControls.HtmlTableRow In Me.MainReturnTable.Rows
             ' The second and third rows lose cells 3 and 2, and every other row loses cells 3 and

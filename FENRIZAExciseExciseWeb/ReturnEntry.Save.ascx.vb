@@ -94,7 +94,7 @@ Partial Public Class ReturnEntry
         If chkZeroBalanceReturn.Checked Then
             Me._Return.ZeroBalanceReturn = chkZeroBalanceReturn.Checked
             If Me._Return.ZeroBalanceReturn = True Then
-                'TFS 4652 Remove item 4 fee selection on zero balance returns
+                'Remove item 4 fee selection on zero balance returns
                 If _Return.Fee3Type = "FS_213_755" Then
                     _Return.Fee3Type = ""
                     _Return.Fee3Amount = cZERO
@@ -386,8 +386,8 @@ Partial Public Class ReturnEntry
         ' default).
         If Me.IsAmendMode Or Me._Return.LastAmendedDate > Nothing Then
             Me._Return.LastAmendedDate = FENRIZALib.FENRIZATime.Now
-            'Moved this code from cReturn to webpage for greater flexibility - TFS 17917
-            If storeType = "AmendSave" Then 'TFS 14012 
+            'Moved this code from cReturn to webpage for greater flexibility
+            If storeType = "AmendSave" Then
                 ModifyPriciplePaidForPaymentApplyOrder()
             End If
             Dim bts_payApplyOrder As String = DataLayer.Settings.PaymentApplyOrder
@@ -447,7 +447,6 @@ Partial Public Class ReturnEntry
             Me._Return.ReturnSource = "U"
         End If
 
-        'TFS 21083 +20220804
         If Me._Return.ZeroBalanceReturn = True AndAlso
             Me._Return.HasValidPayments = False AndAlso
             Me._Return.TotalDue = cZERO Then
@@ -461,7 +460,6 @@ Partial Public Class ReturnEntry
             Me._Return.LastPaymentDate = Me._Return.GetLastPayment(True).GetNonReversalByReturnID(Me._Return.ID).AsOfDate
         End If
 
-        'TFS 20472 start
         If Me._Return.TotalTaxDue = cZERO And
             actualTotalAmountDue = cZERO AndAlso
             Me._Return.HasValidPayments = False And
@@ -480,7 +478,6 @@ Partial Public Class ReturnEntry
                 Me._Return.LastPaymentDate = Me._Return.GetLastPayment(True).GetNonReversalByReturnID(Me._Return.ID).AsOfDate
             End If
         End If
-        'TFS 20472 end 
 
         If Me._Return.AmendMode Then
             cReturn.AmendingGetEnableAmendCodeSet(Me._Return.ReturnID, True) 'must be before Recalculate Flow (Cnt-A>B>C>D-/)

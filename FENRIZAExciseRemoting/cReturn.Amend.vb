@@ -378,11 +378,6 @@ Partial Public Class cReturn
             Dim paymentApplyOrder As String = GlobalClass.Settings.PaymentApplyOrder
             If props.amendingUpDown = cAmendingUp AndAlso Me.Status = "B" Then
 
-                'Below are the two not same test cases that must come out the same. 
-                'check that
-                'ODE-343	Expected Result
-                'check that
-                'ODE-343&342&341	Expected Result
                 If paymentApplyOrder.ToUpper.StartsWith("I") Then
                     amendStoppedByRecalculatePatialPaidReturnBeingAmendedUp_TIP_Order = Me.RecalculatePatialPaidReturnBeingAmendedUp_IPT_Order()
                 End If
