@@ -375,7 +375,7 @@ Public Class cAccountingDate
         ' holding it as yyyyMMdd. The expanded query is what SaveAchNotes records.
         sqlText = sqlText.Replace(sqlvar, "{'" + ACHSettlementDate.Value.ToShortDateString() + "'}")
         sqlvar = "{ACHSettlementDateTextForAchFile}"
-        sqlText = sqlText.Replace(sqlvar, "let sEncryptedData = '" + ACHSettlementDate.Value.ToString("yyyyMMdd") + "'")
+        sqlText = sqlText.Replace(sqlvar, "'" + ACHSettlementDate.Value.ToString("yyyyMMdd") + "'")
 
         oCmdPayments = _DB.GetCommand(sqlText)
 

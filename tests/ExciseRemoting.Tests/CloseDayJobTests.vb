@@ -128,6 +128,17 @@ Public Class CloseDayJobTests
         Assert.Equal("No NACHA records for this day (" & day.PrimaryDate.ToShortDateString() & ")!", day.GetEncryptedData())
     End Sub
 
+    ' CloseAccountingDay's "just build the ACH file" query may name {ACHSettlementDateTextForAchFile}: it becomes the
+    ' settlement date as yyyyMMdd text, so the query runs and the notes file holds it.
+    <Fact>
+    Public Sub AchTextFile_SettlementDateTokenBecomesDateText()
+        Dim day As cAccountingDate = NewDay()
+        Dim sql As String = "SELECT PaymentID, PaymentAmount, {ACHSettlementDateTextForAchFile} AS strACHSettlementDate FROM tblPayment WHERE 1 = 0"
+        Assert.Equal(0D, day.ProcessACHJustBuildTextFile(sql, day.PrimaryDate, New Date(2041, 2, 22)))
+        Dim notes As String = IO.File.ReadAllText(IO.Path.Combine(IO.Path.GetTempPath(), "achFileNotes_" & day.PrimaryDate.ToShortDateString().Replace("/", "_") & ".txt"))
+        Assert.Contains("'20410222' AS strACHSettlementDate", notes)
+    End Sub
+
     ' Only an OPEN day closes; a closed day stays as it is.
     <Theory>
     <InlineData("OPEN", True)>
