@@ -64,7 +64,7 @@ Public Class cBatchLogs
     End Sub
 
     ''' <summary>
-    ''' Loads the items with Status "NEED" (unless justCorrespondance is set); if none are loaded, loads the first "SendCorrespondence" item
+    ''' Loads the items with Status "NEED" (unless justCorrespondance is set); if none are loaded, loads the first "SendCorrespondence" item still at "NEED"
     ''' </summary>
     Public Function LoadNeeded(justCorrespondance As Boolean) As Integer
         Dim sqlStr As String, tmpCount As Integer = 0
@@ -86,12 +86,12 @@ Public Class cBatchLogs
 
         If (tmpCount = 0) Then
             ' Reached when no NEED row was loaded or justCorrespondance is True. It loads the
-            ' single earliest SendCorrespondence row whatever its Status, so a return of 1 here
-            ' does not mean that row still needs work.
+            ' single earliest SendCorrespondence row that is still NEED.
             sqlStr = "SELECT TOP(1) " & GetCSVListofDBFields() & " FROM " & GetTableName() &
-           " WITH(NOLOCK) WHERE CodeRule='SendCorrespondence' ORDER BY ScheduledDate, ModifyDate"
+           " WITH(NOLOCK) WHERE CodeRule='SendCorrespondence' AND Status = @Status ORDER BY ScheduledDate, ModifyDate"
 
             tDBCmd = _DB.GetCommand(sqlStr)
+            tDBCmd.Parameters.Add(_DB.Param("Status", "NEED"))
             tmpCount = Load(tDBCmd)
             tDBCmd = Nothing
 

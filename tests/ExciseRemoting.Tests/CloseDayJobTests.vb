@@ -249,6 +249,27 @@ Public Class RunJobTests
         If def IsNot Nothing Then def.Delete(True)
     End Sub
 
+    ' LoadNeeded(True) fetches the oldest SendCorrespondence row still NEED, not an older one already done.
+    <Fact>
+    Public Sub LoadNeeded_JustCorrespondence_SkipsAFinishedRow()
+        Dim logs As New cBatchLogs(_dl.DataBase, _dl.Globals)
+        Dim made As New List(Of cBatchLog)
+        For Each status As String In {"SUCCESS", "NEED"}
+            Dim log As cBatchLog = logs.CreateNew("Send letters", status)
+            log.CodeRule = "SendCorrespondence"
+            log.ScheduledDate = New Date(1950, 1, made.Count + 1)
+            log.Save()
+            made.Add(log)
+        Next
+        Dim needed As New cBatchLogs(_dl.DataBase, _dl.Globals)
+        Dim count As Integer = needed.LoadNeeded(True)
+        For Each log As cBatchLog In made
+            log.Delete(True)
+        Next
+        Assert.Equal(1, count)
+        Assert.Equal(made(1).ID, needed.Items(0).ID)
+    End Sub
+
     ' A DAYLATE job is scheduled on the day after returns are due (October 2026 is due 2026-11-20).
     <Theory>
     <InlineData(20, False)>
