@@ -85,6 +85,7 @@ Public Class cCorrespondences
 		End If
 		' Reached only after the template lookup succeeded.
 		lReturn = CreateNew()
+		lReturn.InitFromTemplate(lTempate, False)
 		
 		Return lReturn
 

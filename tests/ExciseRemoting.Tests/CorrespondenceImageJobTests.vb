@@ -72,6 +72,19 @@ Public Class CorrespondenceImageJobTests
         End Try
     End Sub
 
+    ' SendLetter's new letter starts from the chosen template's text and subject.
+    <Fact>
+    Public Sub CreateNewFromTemplate_TakesTheTemplatesTextAndSubject()
+        Dim t As cLetterTemplate = NewTemplate("<p>Template body</p>")
+        Try
+            Dim letter As cCorrespondence = New cCorrespondences(_dl.DataBase, _dl.Globals).CreateNewFromTemplate(t.TemplateKey)
+            Assert.Equal("<p>Template body</p>", letter.CorrespondenceHTML)
+            Assert.Equal("Test subject", letter.Subject)
+        Finally
+            t.Delete(True)
+        End Try
+    End Sub
+
     ' UploadAttachment: a file becomes one document whose page is linked to it; executables are refused.
     <Theory>
     <InlineData("pdf", True)>
