@@ -5,8 +5,8 @@ Imports System.Web.UI.WebControls
 Imports USAePayAPI
 
 ''' <summary>
-''' Audit trail of payment gateway calls in tblPaySimpleLog. All state is Shared, so every caller in
-''' the process shares one connection string and one current parent row.
+''' Audit trail of payment gateway calls in tblPaySimpleLog. All state is Shared: every caller in
+''' the process shares one connection string, and each thread keeps its own current parent row.
 ''' </summary>
 Public Class cPaySimpleLog
 
@@ -19,6 +19,7 @@ Public Class cPaySimpleLog
     ''' Id of the row written by PSAskInfo. PSReponse and PSHowUsed update this row, and PSException
     ''' links its error rows to it. 0 means no current row.
     ''' </summary>
+    <ThreadStatic>
     Private Shared m_ParentIdRow As Integer
 
     Private Const cAnswerText As String = "Answered"

@@ -119,6 +119,27 @@ Public Class PaymentJobTests
         Assert.Equal(12.5D, loaded.PendingAllocations.TotalPaymentAmount())
     End Sub
 
+    ' A gateway call's error row (PSException) is linked to that call's request row (PSAskInfo), while another
+    ' request logs its own call on another thread in between.
+    <Fact>
+    Public Sub PaySimpleLog_ErrorIsLinkedToItsOwnRequestRow()
+        Dim code As String = Guid.NewGuid().ToString("N").Substring(0, 9)
+        cPaySimpleLog.PSStartLogGroup(DatabaseFixture.ConnectionString)
+        cPaySimpleLog.PSAskInfo(code, 1D)
+        Dim other As New Threading.Thread(Sub()
+                                              cPaySimpleLog.PSStartLogGroup(DatabaseFixture.ConnectionString)
+                                              cPaySimpleLog.PSAskInfo("other", 2D)
+                                          End Sub)
+        other.Start()
+        other.Join()
+        cPaySimpleLog.PSException("declined " & code)
+        cPaySimpleLog.PSStopLogGroup()
+
+        Dim asked = _dl.DataBase.ExecuteScalar("SELECT PaySimpleLogId FROM tblPaySimpleLog WHERE UserCode = '" & code & "'")
+        Dim linked = _dl.DataBase.ExecuteScalar("SELECT ParentId FROM tblPaySimpleLog WHERE ErrorMsg = 'declined " & code & "'")
+        Assert.Equal(CInt(asked), CInt(linked))
+    End Sub
+
     ' AdminPayment calls the e-check provider at once only for providers that settle later (a scheduled payment).
     <Theory>
     <InlineData("ProcessPAYMENTEXPRESSTransaction", True)>
