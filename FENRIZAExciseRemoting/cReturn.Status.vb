@@ -82,11 +82,10 @@ Partial Public Class cReturn
           ' At least one day is always allowed, even if the setting is zero or negative.
           If expires < 1 Then expires = 1
 
-          ' The override counts as expired once its date plus the allowed days falls after the
-          ' last second of the due date. Example: with a 3-day limit and a due date of the 15th,
-          ' an override on the 13th expires (16th is after the limit), while one on the 12th
-          ' stays.
-          If AsOfDateOverride.Date.AddDays(expires) > pastDueLimit Then
+          ' The override counts as expired once its date plus the allowed days is before the
+          ' current time. Example: with a 3-day limit, an override on the 13th is used through
+          ' the 15th and cleared from the 16th on.
+          If AsOfDateOverride.Date.AddDays(expires) < FENRIZATime.Now Then
             'this has expired, so clear the AsOfDateOverride
             _DB.ExecuteNonQuery($"update tblReturn set AsOfDateOverride=null where returnid={ReturnID}")
             Me.AsOfDateOverride = Nothing

@@ -102,6 +102,23 @@ Public Class ReturnJobTests
         Assert.Equal("P", saved.Status)
     End Sub
 
+    ' A late return's balance frozen as of an earlier day (AsOfDateOverride, as AdminPayment sets it) is worked out
+    ' as of that day until the setting's days (10) have run out from it; then the override is cleared.
+    <Theory>
+    <InlineData(-1, True)>
+    <InlineData(-20, False)>
+    Public Sub AsOfDateOverride_OnALateReturn_HoldsForTheSettingsDays(daysAgo As Integer, holds As Boolean)
+        Dim ret As cReturn = _account.CreateNewReturn(2026, 1, "R")
+        ret.AsOfDate = Now
+        ret.AsOfDateOverride = Now.Date.AddDays(daysAgo)
+        ret.Save()
+        Assert.True(ret.IsPastDue)
+        Assert.Equal(holds, ret.AsOfDate = Now.Date.AddDays(daysAgo))
+        Dim saved As New cReturn(_dl.DataBase, _dl.Globals)
+        saved.Load(ret.ID)
+        Assert.Equal(holds, saved.AsOfDateOverride > Date.MinValue)
+    End Sub
+
     ' The account's address is its lowest-ID property's (PropertyAccountPicker on Return.aspx).
     <Fact>
     Public Sub PropertyFullAddress_FromLowestIdProperty()
