@@ -3227,9 +3227,9 @@ Public Class PaymentProviders
                             CardNumber.Replace("-", "")
                         Int32.TryParse(CardExpMonth, EGov18sync.card.exp_month)
                         Int32.TryParse(CardExpYear, EGov18sync.card.exp_year)
-                        ' TryParse leaves 0 when parsing fails. The CVV is held as an integer, so
-                        ' leading zeros are lost ("012" becomes 12).
-                        Int32.TryParse(CardCVV, EGov18sync.card.cvv)
+                        ' TryParse leaves 0 when parsing fails. The CVV is sent as the text entered,
+                        ' so a leading zero is kept ("012" stays "012").
+                        EGov18sync.card.cvv = CardCVV
                     End If
                     If decConveniencefee > 0 Then
                         Dim fee1 As cFee =

@@ -45,7 +45,7 @@ Public Class cCard
     Property number As String
     Property exp_month As Integer
     Property exp_year As Integer
-    Property cvv As Integer
+    Property cvv As String
 End Class
 
 Public Class cFee

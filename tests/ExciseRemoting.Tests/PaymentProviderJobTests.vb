@@ -25,4 +25,11 @@ Public Class PaymentProviderJobTests
         Assert.Equal({"True", "The *test* transaction was successful", "ECHECK", "1012", "test1234"}, result)
     End Sub
 
+    ' The EGov18 card charge sends the card's security code as the card holds it, with its leading zero.
+    <Fact>
+    Public Sub EGov18Charge_SendsTheSecurityCodeAsWritten()
+        Dim charge As New EGov18PostCharge With {.charge_method = "CC", .card = New cCard With {.number = "4111111111111111", .cvv = "012"}}
+        Assert.Contains("""cvv"":""012""", Newtonsoft.Json.JsonConvert.SerializeObject(charge))
+    End Sub
+
 End Class
