@@ -1072,8 +1072,10 @@ Public Class AcctDirectPaymentBTR
                 End If
             End If
 
-            txtCreditCardNumber.Text = .CreditCard
-            txtCVV.Text = .CVV
+            ' The card number and CVV stay only in the session list, for the charge at submit; they
+            ' are not written back into the page.
+            txtCreditCardNumber.Text = String.Empty
+            txtCVV.Text = String.Empty
             txtExpiration.Text = .Expiration
 
             txtCheckNumber.Text = .CheckNumber

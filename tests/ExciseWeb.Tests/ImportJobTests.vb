@@ -104,4 +104,29 @@ Public Class ImportJobTests
         End Try
     End Sub
 
+    ' The cashier screen (AcctDirectPaymentBTR) keeps a manual card payment's number and CVV in its session list for
+    ' the charge at submit; the page it shows after Update Payment Type holds neither.
+    <Fact>
+    Public Sub CashierCardPayment_NumberAndCvvNotWrittenBackIntoThePage()
+        Dim ctx = SiteRequest.NewContext("AcctDirectPaymentBTR.aspx", _dl)
+        Dim flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        Try
+            Dim page As New AcctDirectPaymentBTR()
+            GetType(System.Web.UI.Page).GetMethod("SetContext", flags).Invoke(page, {ctx})
+            For Each p In GetType(AcctDirectPaymentBTR).GetProperties(flags Or Reflection.BindingFlags.DeclaredOnly).Where(Function(x) GetType(System.Web.UI.Control).IsAssignableFrom(x.PropertyType))
+                p.SetValue(page, Activator.CreateInstance(p.PropertyType))
+            Next
+            Dim card As New CashierPaymentType With {.Index = 1, .Selected = True, .PaymentTypeHowToMake = PaymentTypeHowToMake.CREDITCARD, .CreditCard = "4111111111111111", .CVV = "123", .Expiration = "12/2030", .AmountOfCash = 25D}
+            GetType(AcctDirectPaymentBTR).GetField("_CashierPaymentTypes", flags).SetValue(page, New List(Of CashierPaymentType) From {card})
+            GetType(AcctDirectPaymentBTR).GetField("_CashierItemTypes", flags).SetValue(page, New List(Of CashierItemType))
+            GetType(AcctDirectPaymentBTR).GetField("_SelectedPaymentType", flags).SetValue(page, card)
+            GetType(AcctDirectPaymentBTR).GetMethod("SaveAndRefreshCashierPayments", flags).Invoke(page, Nothing)
+            Dim shown = Function(name As String) DirectCast(GetType(AcctDirectPaymentBTR).GetProperty(name, flags).GetValue(page), System.Web.UI.WebControls.TextBox).Text
+            Assert.Equal("", shown("txtCreditCardNumber") & shown("txtCVV"))
+            Assert.Equal("4111111111111111", DirectCast(ctx.Session("CashierPaymentTypes"), List(Of CashierPaymentType))(0).CreditCard)
+        Finally
+            System.Web.HttpContext.Current = Nothing
+        End Try
+    End Sub
+
 End Class
