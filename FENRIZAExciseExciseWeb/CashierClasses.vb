@@ -93,10 +93,10 @@ Public Class CashierPaymentType
                 T = "ECheck"
                 R = CheckNumber
             End If
-            ' Only values longer than four characters that are not purely numeric are shortened,
-            ' and "Multi" values never are. For example, a card "4111-1111-1111-1234" shows as
-            ' "CC-1234".
-            If R.Length > 4 AndAlso T.ToLower <> "multi" AndAlso Not IsNumeric(R) Then R = String.Format("{0}-{1}", T, R.Substring(R.Length - 4))
+            ' Card numbers longer than four characters are shortened, other values only when they
+            ' are not purely numeric, and "Multi" values never are. For example, a card
+            ' "4111111111111234" shows as "CC-1234".
+            If R.Length > 4 AndAlso T.ToLower <> "multi" AndAlso (T = "CC" OrElse Not IsNumeric(R)) Then R = String.Format("{0}-{1}", T, R.Substring(R.Length - 4))
             Return R
         End Get
     End Property

@@ -23,6 +23,13 @@ Public Class WebRulesTests
         Assert.Equal(expected, info.Last4Card())
     End Sub
 
+    ' The cashier screen (AcctDirectPaymentBTR) stores a manual card payment as its last four digits too.
+    <Fact>
+    Public Sub CashierLast4Card_MasksTheCardNumber()
+        Dim card As New CashierPaymentType With {.PaymentTypeHowToMake = PaymentTypeHowToMake.CREDITCARD, .CreditCard = "4111111111111111"}
+        Assert.Equal("CC-1111", card.Last4Card)
+    End Sub
+
     ' The log line of a payment never carries the card number or CVV.
     <Fact>
     Public Sub ToStr_LeavesOutCardNumberAndCvv()
