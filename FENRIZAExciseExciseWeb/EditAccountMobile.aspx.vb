@@ -534,8 +534,10 @@ Public Class EditAccountMobile
                 End If
 
             Else
-                'close date was erased.
-                _Account.CloseEffectiveDate = CDate(Nothing)
+                'close date was erased. An employee's close from active keeps the date set to today above.
+                If Not (IsEmployee() AndAlso prevStatus = "A" AndAlso (_Account.Status = "C" Or _Account.Status = "LIH" Or _Account.StatusDescription.Contains("living in"))) Then
+                    _Account.CloseEffectiveDate = CDate(Nothing)
+                End If
             End If
         Else
             'make sure that this can not be used otherwise
