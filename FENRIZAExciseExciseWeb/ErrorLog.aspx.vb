@@ -8,6 +8,8 @@ Imports System.Web.UI
 Public Class ErrorLog
    Inherits ExcisePage
    Dim _LoginGood As Boolean = False
+   ' Only an administrator (RoleID 1, as for FENRIZASupport's $ commands) chooses the query with t, w, o, c or raw.
+   Dim _QueryAllowed As Boolean = False
 
    Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
       _LoginGood = False
@@ -16,6 +18,7 @@ Public Class ErrorLog
             Dim SecStr = New SecureQueryString(Request.QueryString.Item("auth"), Date.Now)
             If (ExciseWebGlobal.IsLoginValid(SecStr("u"), SecStr("p"), True, DataLayer, True)) Then
                _LoginGood = True
+               _QueryAllowed = Globals.Users.GetByUserCodeCustom(SecStr("u")).RoleID = 1
                Exit Sub
             End If
          Catch ex As Exception
@@ -35,6 +38,7 @@ Public Class ErrorLog
          Exit Sub
       End If
       _LoginGood = True
+      _QueryAllowed = ExciseWebGlobal.CurrentUser.RoleID = 1
    End Sub
 
    Private Sub rgResults_NeedDataSource(ByVal source As Object, ByVal e As GridNeedDataSourceEventArgs) Handles rgResults.NeedDataSource
@@ -45,21 +49,21 @@ Public Class ErrorLog
       Dim ThisColumns As String = "TOP 5000 *"
       Dim ThisOrderBy As String = "ORDER BY ErrorLogID DESC"
 
-      If Request.QueryString.Item("t") IsNot Nothing Then
+      If _QueryAllowed AndAlso Request.QueryString.Item("t") IsNot Nothing Then
          ThisTable = StringUtils.GetString(Request.QueryString.Item("t"), "")
       End If
-      If Request.QueryString.Item("w") IsNot Nothing Then
+      If _QueryAllowed AndAlso Request.QueryString.Item("w") IsNot Nothing Then
          ThisWhere = StringUtils.GetString(Request.QueryString.Item("w"), "")
       End If
-      If Request.QueryString.Item("o") IsNot Nothing Then
+      If _QueryAllowed AndAlso Request.QueryString.Item("o") IsNot Nothing Then
          ThisOrderBy = "ORDER BY " & StringUtils.GetString(Request.QueryString.Item("o"), "")
       End If
-      If Request.QueryString.Item("c") IsNot Nothing Then
+      If _QueryAllowed AndAlso Request.QueryString.Item("c") IsNot Nothing Then
          ThisColumns = StringUtils.GetString(Request.QueryString.Item("c"), "")
       End If
 
       Dim ThisSQL As String = "SELECT " & ThisColumns & " FROM " & ThisTable & " WITH (NOLOCK) " & ThisWhere & " " & ThisOrderBy
-      If (Request.QueryString.Item("raw") IsNot Nothing) Then
+      If _QueryAllowed AndAlso (Request.QueryString.Item("raw") IsNot Nothing) Then
          ThisSQL = StringUtils.GetString(Request.QueryString.Item("raw"), "")
       End If
 

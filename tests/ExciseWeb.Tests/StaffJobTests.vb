@@ -158,6 +158,58 @@ Public Class StaffJobTests
         Assert.Contains("Fax=5550199", rows)
     End Sub
 
+    Private Const AnyMember = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.Instance
+
+    ' A page run as the site would for a staff user of the role and with only the rights given, on a request with the
+    ' query given: the controls named get fresh ones, then the handlers named run. Returns the controls by name.
+    Private Shared Function AsStaff(Of T As Web.UI.Page)(piRole As Integer, psQuery As String, psRights As String(), psControls As String(), ParamArray psHandlers() As String) As Dictionary(Of String, Object)
+        Dim controls As New Dictionary(Of String, Object)
+        OnSite(
+            Sub(dl)
+                HttpContext.Current.RewritePath("/CountyHome.aspx", "", psQuery)
+                ExciseWebGlobal.CurrentUser().UserType = "Employee"
+                ExciseWebGlobal.CurrentUser().RoleID = piRole
+                ExciseWebGlobal.CurrentUser().Rights = New FENRIZALib.FENRIZARights()
+                For Each sRight In psRights
+                    ExciseWebGlobal.CurrentUser().Rights.Add(sRight, FENRIZALib.FENRIZARight.PermissionFull)
+                Next
+                Dim page As T = Activator.CreateInstance(Of T)()
+                page.AppRelativeVirtualPath = "~/CountyHome.aspx"
+                For Each f In GetType(Web.UI.Page).GetFields(AnyMember)
+                    For Each o As Object In {HttpContext.Current, HttpContext.Current.Request, HttpContext.Current.Response}
+                        If f.FieldType Is o.GetType() Then f.SetValue(page, o)
+                    Next
+                Next
+                For Each sControl In psControls
+                    Dim prop = GetType(T).GetProperty(sControl, AnyMember)
+                    controls(sControl) = Activator.CreateInstance(prop.PropertyType)
+                    controls(sControl).Page = page
+                    prop.SetValue(page, controls(sControl))
+                Next
+                For Each sHandler In psHandlers
+                    Dim m = GetType(T).GetMethod(sHandler, AnyMember)
+                    m.Invoke(page, {Nothing, If(m.GetParameters()(1).ParameterType Is GetType(EventArgs), EventArgs.Empty, Nothing)})
+                Next
+            End Sub)
+        Return controls
+    End Function
+
+    Private Shared Function Scalar(psSql As String) As String
+        Using cn As New SqlConnection(DatabaseFixture.ConnectionString)
+            cn.Open()
+            Using cmd As New SqlCommand(psSql, cn)
+                Return Convert.ToString(cmd.ExecuteScalar())
+            End Using
+        End Using
+    End Function
+
+    ' ErrorLog.aspx?raw=... for staff who are not administrators: the grid shows the error log, not the query's result.
+    <Fact>
+    Public Sub ErrorLog_Raw_StaffNotAdministrator_ShowsTheErrorLog()
+        Dim controls = AsStaff(Of ErrorLog)(4, "raw=SELECT%201%20AS%20Marker", {}, {"rgResults", "divError"}, "Page_Load", "rgResults_NeedDataSource")
+        Assert.Equal("ErrorLogID", DirectCast(controls("rgResults").DataSource, DataSet).Tables(0).Columns(0).ColumnName)
+    End Sub
+
 End Class
 
 ' A request to a page of the site's folder, with a session, as the host would give it (Server.MapPath, Redirect).
