@@ -36,6 +36,9 @@ Partial Public Class FENRIZASupport
 			lblCommand.Text = "$" & _Command
 			lblArgs.Text = _Args
 			Dim dl As ExciseDataLayer = ExciseWebGlobal.GetDataLayer()
+			' A command runs only when this session's Run button sent it here; a link only fills the box.
+			_NoLoad = Session("FENRIZASupportRun") Is Nothing
+			Session.Remove("FENRIZASupportRun")
 
 			If _NoLoad = False Then
 
@@ -218,6 +221,7 @@ Partial Public Class FENRIZASupport
 	End Sub
 
 	Protected Sub btnRun_Click(sender As Object, e As EventArgs) Handles btnRun.Click
+		If txtCommand.Text.StartsWith("$") Then Session("FENRIZASupportRun") = True
 		ExciseWebGlobal.GoJumpToAccount(txtCommand.Text, True)
 		_NoLoad = True
 	End Sub

@@ -210,6 +210,14 @@ Public Class StaffJobTests
         Assert.Equal("ErrorLogID", DirectCast(controls("rgResults").DataSource, DataSet).Tables(0).Columns(0).ColumnName)
     End Sub
 
+    ' FENRIZASupport.aspx?cmd=supportmode followed as a link by an administrator: the box is filled, the command waits for Run.
+    <Fact>
+    Public Sub FENRIZASupport_CommandByLink_OnlyFillsTheBox()
+        Dim controls = AsStaff(Of FENRIZASupport)(1, "cmd=supportmode&arg=", {}, {"divCommandInput", "ltlNoAccess", "btnRun", "txtCommand", "lblCommand", "lblArgs", "litResults"}, "Page_Load")
+        Assert.Equal("$supportmode ", controls("txtCommand").Text)
+        Assert.Equal("", controls("litResults").Text)
+    End Sub
+
 End Class
 
 ' A request to a page of the site's folder, with a session, as the host would give it (Server.MapPath, Redirect).
