@@ -27,6 +27,7 @@ Partial Class EditTaxAuthority
     End Sub
 
     Protected Sub btnCreateNew_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnCreateNew.Click
+        If Not ExciseWebGlobal.CurrentUser().Rights.CanAccess("AdminEditor") Then Exit Sub
         NewItem()
     End Sub
 
@@ -54,6 +55,7 @@ Partial Class EditTaxAuthority
     End Sub
 
     Protected Sub grvItems_RowDeleting(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.GridViewDeleteEventArgs) Handles grvItems.RowDeleting
+        If Not ExciseWebGlobal.CurrentUser().Rights.CanAccess("AdminEditor") Then Exit Sub
         TaxAuth = tTaxAuth.GetByID(CInt(grvItems.DataKeys(e.RowIndex).Value))
         TaxAuth.Delete(True)
         FillGrid()
@@ -65,6 +67,7 @@ Partial Class EditTaxAuthority
     End Sub
 
     Protected Sub grvItems_RowUpdating(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.GridViewUpdateEventArgs) Handles grvItems.RowUpdating
+        If Not ExciseWebGlobal.CurrentUser().Rights.CanAccess("AdminEditor") Then Exit Sub
 
         TaxAuth = tTaxAuth.GetByID(CInt(grvItems.DataKeys(e.RowIndex).Value))
 

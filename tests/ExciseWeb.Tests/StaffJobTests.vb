@@ -203,6 +203,14 @@ Public Class StaffJobTests
         End Using
     End Function
 
+    ' EditTaxAuthority.aspx's Create New, for staff who may open the admin editors (ViewAdminEditor) but not edit (AdminEditor).
+    <Fact>
+    Public Sub EditTaxAuthority_CreateNew_ViewRightOnly_AddsNoRow()
+        Dim sBefore = Scalar("SELECT COUNT(*) FROM tblTaxAuthority")
+        AsStaff(Of EditTaxAuthority)(4, "", {"ViewAdminEditor"}, {"grvItems", "btnCreateNew"}, "btnCreateNew_Click")
+        Assert.Equal(sBefore, Scalar("SELECT COUNT(*) FROM tblTaxAuthority"))
+    End Sub
+
     ' ErrorLog.aspx?raw=... for staff who are not administrators: the grid shows the error log, not the query's result.
     <Fact>
     Public Sub ErrorLog_Raw_StaffNotAdministrator_ShowsTheErrorLog()
