@@ -34,8 +34,8 @@ Public Class Rise
             End If
             btnGenerate.Visible = InSupportMode
             ' A true "save" query value makes the page load itself produce the download, before
-            ' the buttons are enabled below.
-            If CBoolFromObj(Request.QueryString("save")) Then
+            ' the buttons are enabled below, for a user with the right that enables the save link.
+            If CBoolFromObj(Request.QueryString("save")) AndAlso ExciseWebGlobal.CurrentUser.Rights.CanAccess("CreateRISEReport") Then
                 GenerateRise()
             End If
             hlSaveFile.Enabled = ExciseWebGlobal.CurrentUser.Rights.CanAccess("CreateRISEReport")

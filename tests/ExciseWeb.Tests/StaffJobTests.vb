@@ -218,6 +218,14 @@ Public Class StaffJobTests
         Assert.Equal("ErrorLogID", DirectCast(controls("rgResults").DataSource, DataSet).Tables(0).Columns(0).ColumnName)
     End Sub
 
+    ' rise.aspx?save=1 (the Save File link, which CreateRISEReport enables) for staff without that right.
+    <Fact>
+    Public Sub Rise_Save_WithoutCreateRISEReport_KeepsTheLastRun()
+        Scalar("UPDATE tblSetting SET SettingValue = '2020-01-01' WHERE SettingKey = 'RiseLastRun'")
+        AsStaff(Of Rise)(4, "save=1", {"ViewRISE"}, {"wcdRiseStart", "litOutput", "btnGenerate", "hlSaveFile", "btnUploadDOR"}, "Page_Load")
+        Assert.Equal("2020-01-01", Scalar("SELECT SettingValue FROM tblSetting WHERE SettingKey = 'RiseLastRun'"))
+    End Sub
+
     ' FENRIZASupport.aspx?cmd=supportmode followed as a link by an administrator: the box is filled, the command waits for Run.
     <Fact>
     Public Sub FENRIZASupport_CommandByLink_OnlyFillsTheBox()
