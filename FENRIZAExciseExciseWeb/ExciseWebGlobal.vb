@@ -786,6 +786,8 @@ Public Module ExciseWebGlobal
                             args = Right(sCode, sCode.Length - sCode.IndexOf(" ") - 1)
                         End If
                         'a sample command to test with "$ usernow"
+                        ' The support page runs a command only when a staff box's postback sent it there.
+                        HttpContext.Current.Session("FENRIZASupportRun") = True
                         HttpContext.Current.Response.Redirect("~/FENRIZASupport.aspx?cmd=" & System.Web.HttpUtility.UrlEncode(script) & "&arg=" & System.Web.HttpUtility.UrlEncode(args))
                     Case "o"
                         'here we lookup by old account id in our merged account than go to the view page

@@ -36,7 +36,7 @@ Partial Public Class FENRIZASupport
 			lblCommand.Text = "$" & _Command
 			lblArgs.Text = _Args
 			Dim dl As ExciseDataLayer = ExciseWebGlobal.GetDataLayer()
-			' A command runs only when this session's Run button sent it here; a link only fills the box.
+			' A command runs only when a staff box's postback (Run, or the master's Go) sent it here; a link only fills the box.
 			_NoLoad = Session("FENRIZASupportRun") Is Nothing
 			Session.Remove("FENRIZASupportRun")
 
@@ -221,7 +221,6 @@ Partial Public Class FENRIZASupport
 	End Sub
 
 	Protected Sub btnRun_Click(sender As Object, e As EventArgs) Handles btnRun.Click
-		If txtCommand.Text.StartsWith("$") Then Session("FENRIZASupportRun") = True
 		ExciseWebGlobal.GoJumpToAccount(txtCommand.Text, True)
 		_NoLoad = True
 	End Sub
