@@ -192,7 +192,8 @@ Partial Public Class PAODataLookup
         rental.Load(RentalPropertyId)
         pao.Load(PAODataId)
 
-        If pao.ID > 0 AndAlso rental.ID > 0 Then
+        ' A non-employee may set only a property of an account EditAccount lets them open.
+        If pao.ID > 0 AndAlso rental.ID > 0 AndAlso (IsEmployee() OrElse DataLayerHelper.GetAllRelatedUsersByAccountId(rental.AccountID).Exists(Function(u) u = DataLayer.CurrentUserID OrElse u = DataLayer.CurrentUser.ParentId)) Then
 
             Me.txtParcelId.Text = pao.FolioNumber
 

@@ -1,7 +1,10 @@
 Imports FENRIZA.Excise.ExciseWeb
+Imports FENRIZA.Excise.Remoting
 Imports Xunit
 
-' The rule a saved bank account must pass before CheckingAccountEntry stores it.
+' The rule a saved bank account must pass before CheckingAccountEntry stores it, and the parcel a taxpayer picks
+' for a rental property in PAODataLookup.
+<Collection("Database")>
 Public Class AccountJobTests
 
     ' Nine digits whose 3-7-1 weighted sum is a multiple of ten, or the test number 123456789.
@@ -16,6 +19,33 @@ Public Class AccountJobTests
     <InlineData("", False)>
     Public Sub ValidRoutingNumber_ChecksTheChecksum(psRouting As String, pbValid As Boolean)
         Assert.Equal(pbValid, CheckingAccountEntry.ValidRoutingNumber(psRouting))
+    End Sub
+
+    ' PAODataLookup.aspx?id=&rpId=, a taxpayer picking a parcel: their own rental property takes it, another
+    ' user's keeps its own.
+    <Theory>
+    <InlineData(True, "PICKED")>
+    <InlineData(False, "KEPT")>
+    Public Sub PAODataLookup_PickParcel_OnlyForTheTaxpayersOwnProperty(pbOwn As Boolean, psExpected As String)
+        Dim dl As New ExciseDataLayer(True, DatabaseFixture.ConnectionString) With {.SettingsGroup = "Default"}
+        SiteRequest.NewContext("PAODataLookup.aspx", dl)
+        Try
+            Dim mine = NewAccount(dl, "paomine"), theirs = NewAccount(dl, "paotheirs")
+            Dim rental As New cRentalProperty(dl.DataBase, dl.Globals) With {.AccountID = If(pbOwn, mine, theirs).AccountID, .ParcelID = "KEPT"}
+            rental.Save()
+            Dim pao As New cPAOData(dl.DataBase, dl.Globals) With {.FolioNumber = "PICKED"}
+            pao.Save()
+            ExciseWebGlobal.CurrentUser().UserID = mine.UserID
+            ExciseWebGlobal.CurrentUser().PartyID = mine.UserID
+            Dim page As New PAODataLookup()
+            Dim flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+            GetType(PAODataLookup).GetProperty("txtParcelId", flags).SetValue(page, New Web.UI.WebControls.TextBox())
+            GetType(PAODataLookup).GetMethod("LoadRentalPropertyData", flags).Invoke(page, {pao.ID, rental.ID})
+            rental.Load(rental.ID)
+            Assert.Equal(psExpected, rental.ParcelID)
+        Finally
+            Web.HttpContext.Current = Nothing
+        End Try
     End Sub
 
 End Class
