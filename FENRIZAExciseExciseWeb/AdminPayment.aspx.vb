@@ -238,6 +238,8 @@ Partial Public Class AdminPayment
                         Integer.TryParse(SaveID.ToString(), _UserID)
                     End Try
                 End If
+                ' A taxpayer pays only their own accounts (a sub-user's parent user's), as the menu's pay link gives them.
+                If Not IsEmployee() Then _UserID = dl.CurrentUserID
                 Session("SecureUserId") = Nothing
                 If _UserID = 0 Then
                     Response.Redirect("Users.aspx")

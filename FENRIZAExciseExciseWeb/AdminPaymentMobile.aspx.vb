@@ -226,6 +226,8 @@ Partial Public Class AdminPaymentMobile
             End Try
         End If
 
+        ' A taxpayer pays only their own accounts (a sub-user's parent user's), as the menu's pay link gives them.
+        If Not IsEmployee() Then _UserID = dl.CurrentUserID
         Session("SecureUserId") = Nothing
         If _UserID = 0 Then Response.Redirect("Users.aspx")
         If _Accounts Is Nothing Then _Accounts = dl.CF.NewcAccounts
