@@ -108,6 +108,12 @@ Public Class AccountSummary
                     Dim myuser = DataLayerHelper.GetUserById(myacc.UserID)
                     _MasterUserID = myuser.UserID
                 End If
+                ' A sub-user is kept to its parent user's accounts: another user's id or account shows those instead.
+                If Not IsEmployee() Then
+                    Dim owner As Integer = DataLayerHelper.GetAccount(_PrimaryAccountID).UserID
+                    If owner <> 0 AndAlso owner <> .CurrentUser.ParentId Then _PrimaryAccountID = 0
+                    _MasterUserID = .CurrentUser.ParentId
+                End If
                 If _MasterUserID = 0 Then
                     _MasterUserID = ExciseWebGlobal.ActiveAdminUserID
                     If _MasterUserID = 0 Then _MasterUserID = .CurrentUser.UserID

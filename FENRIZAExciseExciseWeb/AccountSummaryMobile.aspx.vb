@@ -69,6 +69,12 @@ Public Class AccountSummaryMobile
         If Me.IsEmployee OrElse (ExciseWebGlobal.CurrentUser.IsSubUser AndAlso Me.IsEmployee = False) Then
             _PrimaryAccountID = Conversion.CIntFromObj(Request.QueryString("accountid"))
             _MasterUserID = Conversion.CIntFromObj(Request.QueryString("userid"))
+            ' A sub-user is kept to its parent user's accounts: another user's id or account shows those instead.
+            If Not Me.IsEmployee Then
+                Dim liOwnerID As Integer = DataLayerHelper.GetAccount(_PrimaryAccountID).UserID
+                If liOwnerID <> 0 AndAlso liOwnerID <> lo.CurrentUser.ParentId Then _PrimaryAccountID = 0
+                _MasterUserID = lo.CurrentUser.ParentId
+            End If
             If _MasterUserID = 0 Then
                 'If your last action was to look lup a taxpayer by searching use that user ID
                 _MasterUserID = ExciseWebGlobal.ActiveAdminUserID
