@@ -191,10 +191,12 @@ Public Class PropertyAccountPicker
                 txtAccount.Visible = False
                 ddlAccounts.Visible = True
                 ' ShowComboForUser may change ExciseWebGlobal.ActiveAdminUserID, so nActiveUserID
-                ' is read only after it runs.
-                ShowComboForUser(oAcct.UserID)
-
-                ddlAccounts.SelectedValue = _AccountID.ToString
+                ' is read only after it runs. A missing account is not bound, as the list cannot
+                ' select it.
+                If oAcct.ID > 0 Then
+                    ShowComboForUser(oAcct.UserID)
+                    ddlAccounts.SelectedValue = _AccountID.ToString
+                End If
                 Dim nActiveUserID As Integer = ExciseWebGlobal.ActiveAdminUserID
                 ReturnPicker1.SetDateAndReturnType(_ReturnMonth, _ReturnYear, ReturnPicker1.ReturnType)
                 If oAcct.ID > 0 Then

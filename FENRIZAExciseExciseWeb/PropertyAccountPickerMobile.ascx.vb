@@ -152,8 +152,9 @@ Partial Public Class PropertyAccountPickerMobile
                 ddlAccounts.Visible = True
 
 
-                ' The list is bound both when the account was not found and when it is allowed.
-                If cbAcct.ID = 0 OrElse bAccountAllowed Then
+                ' The list is bound only when the account exists and is allowed, as it cannot select
+                ' a missing account.
+                If cbAcct.ID > 0 AndAlso bAccountAllowed Then
                     ShowComboForUser(cbAcct.UserID)
                     ddlAccounts.SelectedValue = _AccountID.ToString
                 End If
