@@ -190,14 +190,14 @@ Public Class PropertyAccountPicker
                 End If
                 txtAccount.Visible = False
                 ddlAccounts.Visible = True
-                ' ShowComboForUser may change ExciseWebGlobal.ActiveAdminUserID, so nActiveUserID
-                ' is read only after it runs. A missing account is not bound, as the list cannot
-                ' select it.
+                ' ShowComboForUser may change ExciseWebGlobal.ActiveAdminUserID to the account's
+                ' owner, so nActiveUserID, the customer selected before, is read before it runs. A
+                ' missing account is not bound, as the list cannot select it.
+                Dim nActiveUserID As Integer = ExciseWebGlobal.ActiveAdminUserID
                 If oAcct.ID > 0 Then
                     ShowComboForUser(oAcct.UserID)
                     ddlAccounts.SelectedValue = _AccountID.ToString
                 End If
-                Dim nActiveUserID As Integer = ExciseWebGlobal.ActiveAdminUserID
                 ReturnPicker1.SetDateAndReturnType(_ReturnMonth, _ReturnYear, ReturnPicker1.ReturnType)
                 If oAcct.ID > 0 Then
                     'validations
@@ -205,6 +205,7 @@ Public Class PropertyAccountPicker
                     If nActiveUserID > 0 Then
                         'if we are an admin user then make sure the account belongs to the customer we have selected
                         If oAcct.UserID <> nActiveUserID Then
+                            ExciseWebGlobal.ActiveAdminUserID = nActiveUserID
                             lblInvalidEntry.Text = "Account # " & _AccountID & " does not belong to user " & ExciseWebGlobal.ActiveAdminUser.UserName
                             lblInvalidEntry.ToolTip = "Account " & _AccountID & " (" & oAcct.Name & " belongs to " & oAcct.GlobalClass.Users(oAcct.UserID).UserName & " (" & oAcct.GlobalClass.Users(oAcct.UserID).UserCode & ")"
                             lblInvalidEntry.Visible = True

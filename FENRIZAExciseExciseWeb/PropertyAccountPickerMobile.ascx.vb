@@ -152,14 +152,14 @@ Partial Public Class PropertyAccountPickerMobile
                 ddlAccounts.Visible = True
 
 
-                ' The list is bound only when the account exists and is allowed, as it cannot select
-                ' a missing account.
+                ' ShowComboForUser may change the active user to the account's owner, so the one
+                ' selected before is read first. The list is bound only when the account exists and
+                ' is allowed, as it cannot select a missing account.
+                nActiveUserID = ActiveAdminUserID()
                 If cbAcct.ID > 0 AndAlso bAccountAllowed Then
                     ShowComboForUser(cbAcct.UserID)
                     ddlAccounts.SelectedValue = _AccountID.ToString
                 End If
-
-                nActiveUserID = ActiveAdminUserID()
 
                 ReturnPicker1.SetDateAndReturnType(_ReturnMonth, _ReturnYear, ReturnPicker1.ReturnType)
                 If cbAcct.ID > 0 AndAlso bAccountAllowed Then
@@ -167,6 +167,7 @@ Partial Public Class PropertyAccountPickerMobile
                     ' This exits before the AutoPostBack and tblRightSide settings at the end.
                     ' Those then keep their earlier values for this request.
                     If nActiveUserID > 0 AndAlso cbAcct.UserID <> nActiveUserID Then
+                        ActiveAdminUserID = nActiveUserID
                         lblInvalidEntry.Text = "Account # " & _AccountID & " does not belong to user " & ActiveAdminUser.UserName
                         lblInvalidEntry.ToolTip = "Account " & _AccountID & " (" & cbAcct.Name & " belongs to " & cbAcct.GlobalClass.Users(cbAcct.UserID).UserName & " (" & cbAcct.GlobalClass.Users(cbAcct.UserID).UserCode & ")"
                         lblInvalidEntry.Visible = True
