@@ -795,8 +795,8 @@ Partial Class Controls_ContactInfo
                             Session("PasswordValidator_ServerValidate_JustCalled") = True
                             Session("UpdateProfileTempPasswordChange") = True
                             If objUser.UserGUID = 0 Then
-                                UpdateProfile._txtUserCodeForReLogin = txtUserCode.Text
-                                UpdateProfile._txtPasswordForReLogin = txtPassword1.Text
+                                Session("txtUserCodeForReLogin") = txtUserCode.Text
+                                Session("txtPasswordForReLogin") = txtPassword1.Text
                                 Dim url As String = Request.Url.ToString()
                                 Response.Redirect(url)
                             Else

@@ -14,8 +14,6 @@ Public Class UpdateProfile
     Private _UserID As Integer = 0
     Private mUserInfo As cUser = Nothing
     Public Const cShowUpdateProfileTempPasswordChange As String = "UpdateProfileTempPasswordChange"
-    Public Shared _txtUserCodeForReLogin As String = String.Empty
-    Public Shared _txtPasswordForReLogin As String = String.Empty
 
     Private Sub LogOutUpdateProfile()
         'Don't log out employee
@@ -44,7 +42,7 @@ Public Class UpdateProfile
         InsertControl1.Visible = False
         Dim PasswordReset As Boolean = False
 
-        If _txtUserCodeForReLogin = String.Empty Then
+        If Session("txtUserCodeForReLogin") Is Nothing Then
             If Request.QueryString("x") IsNot Nothing Then
                 Try
                     Dim SecureQueryString As New SecureQueryString(Request.QueryString("x"), Date.Now)
@@ -70,17 +68,17 @@ Public Class UpdateProfile
             End If
         End If
 
-        If _txtUserCodeForReLogin <> String.Empty Then
+        If Session("txtUserCodeForReLogin") IsNot Nothing Then
             PasswordReset = True
             Dim DataLayer As ExciseDataLayer = ExciseWebGlobal.GetDataLayer()
 
             'Log in user right away to new server.
-            Dim ret As String = ExciseWebGlobal.ExciseLoginUser(_txtUserCodeForReLogin, _txtPasswordForReLogin, False, DataLayer, False, False, "")
+            Dim ret As String = ExciseWebGlobal.ExciseLoginUser(Session("txtUserCodeForReLogin").ToString, Session("txtPasswordForReLogin").ToString, False, DataLayer, False, False, "")
             ret = ret.Trim()
 
             _UserID = ExciseWebGlobal.CurrentUser.UserID
-            _txtUserCodeForReLogin = String.Empty
-            _txtPasswordForReLogin = String.Empty
+            Session("txtUserCodeForReLogin") = Nothing
+            Session("txtPasswordForReLogin") = Nothing
         End If
 
         If PasswordReset Then

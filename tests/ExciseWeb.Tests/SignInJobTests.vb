@@ -211,4 +211,75 @@ Public Class SignInJobTests
         Assert.Equal("", SignIn(u, "Newpass77", False, "", sRedirect))
     End Sub
 
+    ' UpdateProfile.aspx with the profile form (ContactInfo) it holds; the form's fields are blank until set.
+    Private Class ProfilePage
+        Inherits UpdateProfile
+        Public Sub New()
+            ContactInfo1 = New ProfileForm With {.Page = Me}
+            lblEditRegister = New UI.WebControls.Label
+            InsertControl1 = New FENRIZA.Shared.Web.InsertControl
+            lblPasswordSuccess = New UI.HtmlControls.HtmlGenericControl
+        End Sub
+        Public Sub Open()
+            Page_Load(Me, EventArgs.Empty)
+        End Sub
+        ' A postback of the Save button: the page loads, then the form validates the new password.
+        Public Sub SaveNewPassword(psUserCode As String, psPassword As String)
+            Page_Load(Me, EventArgs.Empty)
+            DirectCast(ContactInfo1, ProfileForm).SaveNewPassword(psUserCode, psPassword)
+        End Sub
+    End Class
+
+    Private Class ProfileForm
+        Inherits Controls_ContactInfo
+        Public Sub New()
+            For Each f In GetType(Controls_ContactInfo).GetFields(Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Where(Function(x) GetType(UI.Control).IsAssignableFrom(x.FieldType))
+                f.SetValue(Me, Activator.CreateInstance(f.FieldType))
+            Next
+        End Sub
+        ' The new password typed twice and validated.
+        Public Sub SaveNewPassword(psUserCode As String, psPassword As String)
+            txtUserCode.Text = psUserCode
+            txtPassword1.Text = psPassword
+            txtPassword2.Text = psPassword
+            PasswordValidator_ServerValidate(Nothing, New UI.WebControls.ServerValidateEventArgs("", True))
+        End Sub
+    End Class
+
+    ' A request to UpdateProfile.aspx?x= for the user, in the given browser session (Nothing: a new one); returns that session.
+    Private Shared Function OnProfilePage(pUser As cUser, pSession As IHttpSessionState, pAction As Action(Of ProfilePage)) As IHttpSessionState
+        Dim ctx = SiteRequest.NewContext("UpdateProfile.aspx", New ExciseDataLayer(True, DatabaseFixture.ConnectionString) With {.SettingsGroup = "Default"})
+        ' web.config's connection string, with which the site makes a signed-in session's data layer.
+        Dim connections = Global.System.Configuration.ConfigurationManager.ConnectionStrings
+        If connections("ExciseConnectionString") Is Nothing Then connections.Add(New Global.System.Configuration.ConnectionStringSettings("ExciseConnectionString", DatabaseFixture.ConnectionString))
+        Dim x As New FENRIZA.Shared.SecureQueryString
+        x("UserId") = pUser.UserID.ToString
+        ctx.RewritePath("/UpdateProfile.aspx", "", "x=" & x.ToString)
+        If pSession IsNot Nothing Then
+            SessionStateUtility.RemoveHttpSessionStateFromContext(ctx)
+            SessionStateUtility.AddHttpSessionStateToContext(ctx, pSession)
+        End If
+        Try
+            Dim page As New ProfilePage()
+            GetType(UI.Page).GetMethod("SetContext", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(page, {ctx})
+            pAction(page)
+        Finally
+            HttpContext.Current = Nothing
+        End Try
+        Return SessionStateUtility.GetHttpSessionStateFromContext(ctx)
+    End Function
+
+    ' A temporary (unhashed) password changed on UpdateProfile: the page's next load signs the taxpayer in
+    ' with the new one in the taxpayer's own browser session, and in no other user's who has the page open.
+    <Fact>
+    Public Sub UpdateProfile_NewPassword_SignsInAgainInItsOwnSessionOnly()
+        Dim u = NewUser(False, True)
+        Dim other = NewUser(True, True)
+        Dim own = OnProfilePage(u, Nothing, Sub(p) p.SaveNewPassword(u.UserCode, "Newpass77"))
+        OnProfilePage(other, Nothing, Sub(p) p.Open())
+        Assert.Equal(0, CInt(Scalar("SELECT COUNT(*) FROM tblLoginHistory WHERE UserId = @UserID", u)))
+        OnProfilePage(u, own, Sub(p) p.Open())
+        Assert.Equal(1, CInt(Scalar("SELECT COUNT(*) FROM tblLoginHistory WHERE UserId = @UserID AND LoginFailed = 0", u)))
+    End Sub
+
 End Class
