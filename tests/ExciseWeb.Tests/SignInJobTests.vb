@@ -215,6 +215,7 @@ Public Class SignInJobTests
     Private Class ProfilePage
         Inherits UpdateProfile
         Public Sub New()
+            AppRelativeVirtualPath = "~/UpdateProfile.aspx"
             ContactInfo1 = New ProfileForm With {.Page = Me}
             lblEditRegister = New UI.WebControls.Label
             InsertControl1 = New FENRIZA.Shared.Web.InsertControl
@@ -228,6 +229,12 @@ Public Class SignInJobTests
             Page_Load(Me, EventArgs.Empty)
             DirectCast(ContactInfo1, ProfileForm).SaveNewPassword(psUserCode, psPassword)
         End Sub
+        ' A postback of the Save button with the form as the page filled it.
+        Public Sub Save()
+            DirectCast(ContactInfo1, ProfileForm).Init()
+            Page_Load(Me, EventArgs.Empty)
+            btnSave_Click(Me, EventArgs.Empty)
+        End Sub
     End Class
 
     Private Class ProfileForm
@@ -236,6 +243,10 @@ Public Class SignInJobTests
             For Each f In GetType(Controls_ContactInfo).GetFields(Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Where(Function(x) GetType(UI.Control).IsAssignableFrom(x.FieldType))
                 f.SetValue(Me, Activator.CreateInstance(f.FieldType))
             Next
+        End Sub
+        ' Fills the form's lists (security questions, roles).
+        Public Shadows Sub Init()
+            OnInit(EventArgs.Empty)
         End Sub
         ' The new password typed twice and validated.
         Public Sub SaveNewPassword(psUserCode As String, psPassword As String)
@@ -280,6 +291,71 @@ Public Class SignInJobTests
         Assert.Equal(0, CInt(Scalar("SELECT COUNT(*) FROM tblLoginHistory WHERE UserId = @UserID", u)))
         OnProfilePage(u, own, Sub(p) p.Open())
         Assert.Equal(1, CInt(Scalar("SELECT COUNT(*) FROM tblLoginHistory WHERE UserId = @UserID AND LoginFailed = 0", u)))
+    End Sub
+
+    ' The outgoing mail server (web.config's mailSettings) for the mail that pSend sends; returns the mail's text.
+    Private Shared Function ReceiveMail(pSend As Action) As String
+        Dim listener As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        listener.Start()
+        Dim smtp = CType(Global.System.Configuration.ConfigurationManager.GetSection("system.net/mailSettings/smtp"), Net.Configuration.SmtpSection)
+        smtp.Network.Host = "127.0.0.1"
+        smtp.Network.Port = CType(listener.LocalEndpoint, Net.IPEndPoint).Port
+        Dim received = Threading.Tasks.Task.Run(Of String)(
+            Function()
+                Using client = listener.AcceptTcpClient(), reader As New IO.StreamReader(client.GetStream()), writer As New IO.StreamWriter(client.GetStream()) With {.AutoFlush = True, .NewLine = vbCrLf}
+                    Dim text As New Text.StringBuilder
+                    writer.WriteLine("220 ready")
+                    Dim line As String = reader.ReadLine()
+                    Do Until line Is Nothing OrElse line = "QUIT"
+                        If line = "DATA" Then
+                            writer.WriteLine("354 go on")
+                            line = reader.ReadLine()
+                            Do Until line Is Nothing OrElse line = "."
+                                text.AppendLine(line)
+                                line = reader.ReadLine()
+                            Loop
+                        End If
+                        writer.WriteLine("250 ok")
+                        line = reader.ReadLine()
+                    Loop
+                    writer.WriteLine("221 bye")
+                    Return text.ToString()
+                End Using
+            End Function)
+        Try
+            pSend()
+            Return If(received.Wait(TimeSpan.FromSeconds(10)), received.Result, "")
+        Finally
+            listener.Stop()
+        End Try
+    End Function
+
+    ' Sets a setting of the Default group in the database; returns its value before.
+    Private Shared Function SetSetting(psKey As String, psValue As String) As String
+        Dim dl As New ExciseDataLayer(True, DatabaseFixture.ConnectionString)
+        Dim cmd = dl.DataBase.GetCommand("SELECT SettingValue FROM tblSetting WHERE SettingGroup = 'Default' AND SettingKey = @SettingKey; UPDATE tblSetting SET SettingValue = @SettingValue WHERE SettingGroup = 'Default' AND SettingKey = @SettingKey")
+        cmd.Parameters.Add(dl.DataBase.Param("SettingKey", psKey))
+        cmd.Parameters.Add(dl.DataBase.Param("SettingValue", psValue))
+        Return CStr(dl.DataBase.ExecuteScalar(cmd))
+    End Function
+
+    ' A taxpayer's Save on UpdateProfile with EmailWhenProfileUpdated on mails a copy of the profile, which
+    ' leaves out the security answer.
+    <Fact>
+    Public Sub UpdateProfile_Save_MailsTheProfileWithoutTheSecurityAnswer()
+        Dim u = NewUser(True, True)
+        u.SecurityQuestion = "pet"
+        u.SecurityAnswer = "Rexanswer26"
+        u.Save()
+        Dim sBefore As String = SetSetting("EmailWhenProfileUpdated", "true")
+        Dim sMail As String = ""
+        Try
+            OnProfilePage(u, Nothing, Sub(p) sMail = ReceiveMail(AddressOf p.Save))
+        Finally
+            SetSetting("EmailWhenProfileUpdated", sBefore)
+        End Try
+        Assert.Contains("User Code: " & u.UserCode, sMail)
+        Assert.DoesNotContain("Rexanswer26", sMail)
     End Sub
 
 End Class
