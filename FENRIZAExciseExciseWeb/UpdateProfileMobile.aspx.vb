@@ -95,7 +95,7 @@ Public Class UpdateProfileMobile
             Else
                 Dim SecurityQuestion As String = ""
                 For Each dsRow As DataRow In Globals.Lookups.SecurityQuestions.Rows
-                    SecurityQuestion = dsRow("Description").ToString
+                    If dsRow("Code").ToString = mUserInfo.SecurityQuestion Then SecurityQuestion = dsRow("Description").ToString
                 Next
                 'make custom message if using redirect email
                 Dim customMessage As String = ""

@@ -339,12 +339,12 @@ Public Class SignInJobTests
         Return CStr(dl.DataBase.ExecuteScalar(cmd))
     End Function
 
-    ' A taxpayer's Save on UpdateProfile with EmailWhenProfileUpdated on mails a copy of the profile, which
-    ' leaves out the security answer.
+    ' A taxpayer's Save on UpdateProfile with EmailWhenProfileUpdated on mails a copy of the profile, with the
+    ' taxpayer's own security question and without the answer.
     <Fact>
     Public Sub UpdateProfile_Save_MailsTheProfileWithoutTheSecurityAnswer()
         Dim u = NewUser(True, True)
-        u.SecurityQuestion = "pet"
+        u.SecurityQuestion = "defaultcode"
         u.SecurityAnswer = "Rexanswer26"
         u.Save()
         Dim sBefore As String = SetSetting("EmailWhenProfileUpdated", "true")
@@ -355,6 +355,7 @@ Public Class SignInJobTests
             SetSetting("EmailWhenProfileUpdated", sBefore)
         End Try
         Assert.Contains("User Code: " & u.UserCode, sMail)
+        Assert.Contains("Security Question: What is 10+1", sMail)
         Assert.DoesNotContain("Rexanswer26", sMail)
     End Sub
 
