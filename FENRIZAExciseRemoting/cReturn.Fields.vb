@@ -549,6 +549,7 @@ Partial Public Class cReturn
             ReturnFound = True
             existingSumPaymentAllocationInterest += pa.InterestAmended
             existingSumPaymentAllocationPenalty += pa.PenaltyAmended
+            existingSumPaymentAllocationPrinciple += pa.PrincipalAmended
 
         Next
 
@@ -556,7 +557,7 @@ Partial Public Class cReturn
         existingSumPaymentAllocationInterest = (existingSumPaymentAllocationInterest * -1)
         ' Amended amounts are stored negated when created, so negating the sum gives back the
         ' sign the caller passed in. Example: an amend-down of 12.50 interest is stored as
-        ' -12.50 and returned as 12.50. The principal output is never summed and stays 0.
+        ' -12.50 and returned as 12.50.
         existingSumPaymentAllocationPenalty = (existingSumPaymentAllocationPenalty * -1)
         existingSumPaymentAllocationPrinciple = (existingSumPaymentAllocationPrinciple * -1)
 

@@ -137,4 +137,14 @@ Public Class ReturnJobTests
         Assert.StartsWith("1 First Street" & vbCrLf & "Town, FL 32000", reloaded.PropertyFullAddress)
     End Sub
 
+    ' An amend-down allocation's principal comes back from AllocationExistForAmendToAdjustCredit as given.
+    <Fact>
+    Public Sub AmendDownAllocation_PrincipalIsSummed()
+        Dim ret As cReturn = _account.CreateNewReturn(2026, 11, "R")
+        ret.CreatePaymentAllocationRecordWhenAmendingDown(_account.ID, -20D, 0D, ret.ID, New Date(2026, 12, 14), "Amend down", 1D, 2D, 20D, 0D)
+        Dim interest, penalty, principal As Decimal
+        Assert.True(ret.AllocationExistForAmendToAdjustCredit(_account.ID, ret.ID, interest, penalty, principal))
+        Assert.Equal(20D, principal)
+    End Sub
+
 End Class
