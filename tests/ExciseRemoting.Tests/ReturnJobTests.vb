@@ -137,6 +137,16 @@ Public Class ReturnJobTests
         Assert.StartsWith("1 First Street" & vbCrLf & "Town, FL 32000", reloaded.PropertyFullAddress)
     End Sub
 
+    ' The $recalcreturn summary (FENRIZASupport) shows the tax due on its Total Tax line, not the taxable receipts.
+    <Fact>
+    Public Sub TextSummary_TotalTaxLineShowsTaxDue()
+        Dim ret As cReturn = _account.CreateNewReturn(2026, 11, "R")
+        ret.GrossReceipts = 4321D
+        ret.AsOfDate = New Date(2026, 12, 14)
+        ret.Save()
+        Assert.Contains("): " & 129.63D.ToString("c") & " Balance", ret.GetTextSummary())
+    End Sub
+
     ' An amend-down allocation's principal comes back from AllocationExistForAmendToAdjustCredit as given.
     <Fact>
     Public Sub AmendDownAllocation_PrincipalIsSummed()
