@@ -267,7 +267,7 @@ Partial Public Class cReturn
       summary.AppendLine($"Reward Points: {RewardPoints.ToString("c")}")
     End If
     summary.AppendLine($"Taxable Rental Receipts: {TaxableReceipts.ToString("c")}")
-    summary.AppendLine($"Total Tax/Balance ({PeriodRate.TaxRatePercentageCustom(AccountID, ReturnYear, ReturnMonth).ToString("0.0%")}): {TotalTaxDue.ToString("c")} Balance {PrincipalBalance.ToString("c")}")
+    summary.AppendLine($"Total Tax/Balance ({(PeriodRate.TaxRatePercentageCustom(AccountID, ReturnYear, ReturnMonth) / 100).ToString("0.0%")}): {TotalTaxDue.ToString("c")} Balance {PrincipalBalance.ToString("c")}")
     summary.AppendLine($"Less Collection Allowance: {CollectionAllowance.ToString("c")}")
 
     summary.AppendLine($"Plus Penalty: {Penalty.ToString("c")}{IIf(WaivePenalty, " (Overridden)", "").ToString} Balance: {PenaltyBalance.ToString("c")}")

@@ -157,4 +157,11 @@ Public Class ReturnJobTests
         Assert.Equal(20D, principal)
     End Sub
 
+    ' The summary's tax rate is the period's percentage (3), shown as 3.0%.
+    <Fact>
+    Public Sub TextSummary_ShowsTaxRateAsPercent()
+        Dim ret As cReturn = _account.CreateNewReturn(2026, 11, "R")
+        Assert.Contains("Total Tax/Balance (" & 0.03.ToString("0.0%") & ")", ret.GetTextSummary())
+    End Sub
+
 End Class
