@@ -837,6 +837,7 @@ Partial Public Class cReturn
         If decAmount > 0D Then
 
             _DB.PushTrans("Paywithcredit")
+            Try
 
             'Because there is a Credit Row in the tblReturn record, we do not have to add that to the available credit on a clerk entering a credit via the dialog, but we do for a -1 sec or later GL entry from the payment screen.
             'The return row already has any credit amount in the existing return total received as opposed to some other payment which could add credits such as a late zero payment for example.
@@ -883,7 +884,9 @@ Partial Public Class cReturn
 
             End If
 
+            Finally
             _DB.PopTrans()
+            End Try
 
         End If
 
