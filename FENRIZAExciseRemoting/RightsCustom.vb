@@ -62,9 +62,10 @@ Public Class RightsCustom
             Next
 
         Catch ex As Exception
-            ' Any exception stops the remaining rights from being processed and is not
-            ' rethrown, so the caller receives no failure.
+            ' Any exception stops the remaining rights from being processed and is
+            ' rethrown, so the caller sees the failure.
             Dim s As String = ex.ToString
+            Throw
         End Try
 
     End Sub

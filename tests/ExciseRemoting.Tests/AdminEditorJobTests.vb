@@ -102,4 +102,13 @@ Public Class AdminEditorJobTests
         Assert.Equal({"FieldDefaultID", "TableName", "FieldName"}, result.Columns.Cast(Of DataColumn)().Take(3).Select(Function(c) c.ColumnName).ToArray())
     End Sub
 
+    ' EditRoles adds the custom rights on each load: when the database cannot be reached, the call
+    ' fails instead of returning as if the rights had been added.
+    <Fact>
+    Public Sub CustomRights_DatabaseUnreachable_Fails()
+        Dim dl As New ExciseDataLayer(True, DatabaseFixture.ConnectionString)
+        GetType(ExciseDataLayer).GetField("_ConnectionString", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(dl, "Data Source=127.0.0.1,1;Initial Catalog=Excise;User ID=sa;Password=excise")
+        Assert.ThrowsAny(Of Exception)(Sub() Call New RightsCustom().AddNewRightsWithDefaults(dl))
+    End Sub
+
 End Class
