@@ -494,7 +494,7 @@ Partial Class Controls_ContactInfoMobile
                     Password1Validator.IsValid = False
                     Password1Validator.Text = "*"
                     args.IsValid = False
-                ElseIf args.IsValid Then
+                ElseIf args.IsValid AndAlso Loginvalidator.IsValid AndAlso OldPasswordValidator.IsValid Then
                     Dim strPassword As String = txtPassword1.Text
                     Dim intNewGuid As Integer = FENRIZA.Shared.Utilities.Password.CreateRandomSalt()
                     Dim oPassword = New FENRIZA.Shared.Utilities.Password(strPassword, intNewGuid)

@@ -359,4 +359,43 @@ Public Class SignInJobTests
         Assert.DoesNotContain("Rexanswer26", sMail)
     End Sub
 
+    ' UpdateProfileMobile's form (ContactInfoMobile) on a page of the request; its fields are blank until set.
+    Private Class MobileProfileForm
+        Inherits Controls_ContactInfoMobile
+        Public Sub New(pPage As UI.Page)
+            For Each f In GetType(Controls_ContactInfoMobile).GetFields(Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Where(Function(x) GetType(UI.Control).IsAssignableFrom(x.FieldType))
+                f.SetValue(Me, Activator.CreateInstance(f.FieldType))
+            Next
+            Page = pPage
+        End Sub
+        ' Save with a login name and the new password typed twice, validated in the form's order: login name, then password.
+        Public Sub SaveNewPassword(psUserCode As String, psPassword As String)
+            txtUserCode.Text = psUserCode
+            txtPassword1.Text = psPassword
+            txtPassword2.Text = psPassword
+            Dim login As New UI.WebControls.ServerValidateEventArgs("", True)
+            Loginvalidator_ServerValidate(Nothing, login)
+            Loginvalidator.IsValid = login.IsValid
+            PasswordValidator_ServerValidate(Nothing, New UI.WebControls.ServerValidateEventArgs("", True))
+        End Sub
+    End Class
+
+    ' A new password saved on UpdateProfileMobile with a login name another user has: the form is refused,
+    ' and the stored password stays as it was.
+    <Fact>
+    Public Sub UpdateProfileMobile_TakenLoginName_KeepsThePassword()
+        Dim u = NewUser(True, True)
+        Dim other = NewUser(True, True)
+        Dim ctx = SiteRequest.NewContext("UpdateProfileMobile.aspx", New ExciseDataLayer(True, DatabaseFixture.ConnectionString) With {.SettingsGroup = "Default"})
+        Try
+            Dim page As New UI.Page()
+            GetType(UI.Page).GetMethod("SetContext", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(page, {ctx})
+            Dim form As New MobileProfileForm(page) With {.ChangePasswordUserID = u.UserID}
+            form.SaveNewPassword(other.UserCode, "Newpass77")
+        Finally
+            HttpContext.Current = Nothing
+        End Try
+        Assert.Equal(u.Password, CStr(Scalar("SELECT Password FROM tblUser WHERE UserID = @UserID", u)))
+    End Sub
+
 End Class
