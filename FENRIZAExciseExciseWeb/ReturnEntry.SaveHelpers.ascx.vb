@@ -78,7 +78,7 @@ Partial Public Class ReturnEntry
     litInfoMessage.Text = String.Empty
     If Me._Return Is Nothing Then Exit Function
     If Me._Return.ReturnLocked Then Exit Function
-    If Me._Return.ReturnEditable = False Then litInfoMessage.Text = "Error:  You cannot change this return, it has been submitted and/or payments have been applied."
+    If Me._Return.ReturnEditable = False Then litInfoMessage.Text = "Error:  You cannot change this return, it has been submitted and/or payments have been applied." : Exit Function
 
     ' Fees 4 and 5 are set only for employees on this setting and county, but the recalculation
     ' and save below run for every employee.

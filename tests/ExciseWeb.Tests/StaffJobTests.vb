@@ -234,6 +234,37 @@ Public Class StaffJobTests
         Assert.Equal("", controls("litResults").Text)
     End Sub
 
+    ' Return.aspx's Save Extra Fee (ReturnEntry.SaveReturnDataXtraFeeOnly) on a paid return, which can't be edited:
+    ' the error is shown and the return keeps its fees and status.
+    <Fact>
+    Public Sub ReturnEntry_SaveXtraFee_PaidReturn_KeepsTheReturn()
+        Dim iReturn As Integer
+        OnSite(
+            Sub(dl)
+                ExciseWebGlobal.CurrentUser().UserType = "Employee"
+                Dim bOnlyNoR = dl.Settings.BTOnlyNo_R_Returns, sCounty = dl.Settings.CountyName
+                dl.Settings.BTOnlyNo_R_Returns = True
+                dl.Settings.CountyName = "Volusia"
+                Dim iAcct = Insert("INSERT INTO tblAccount (UserID, Name, Status) VALUES (@p0, 'Extra Fee Test', 'A')", NewUser(3).UserID)
+                iReturn = Insert("INSERT INTO tblReturn (AccountID, ReturnYear, ReturnMonth, ReturnType, Status) VALUES (@p0, 2026, 1, 'R', 'P')", iAcct)
+                Dim ctl As New ReturnEntry()
+                ctl.ReturnClass = New cReturn(dl.DataBase, dl.Globals)
+                ctl.ReturnClass.Load(iReturn)
+                Dim controls As New Dictionary(Of String, Object)
+                For Each sControl In {"litInfoMessage", "ddlFee4", "txtFee4Description", "txtFee4", "ddlFee5", "txtFee5Description", "txtFee5"}
+                    Dim prop = GetType(ReturnEntry).GetProperty(sControl, AnyMember)
+                    controls(sControl) = Activator.CreateInstance(prop.PropertyType)
+                    prop.SetValue(ctl, controls(sControl))
+                Next
+                controls("ddlFee4").Items.Add("HW")
+                controls("txtFee4").ValueDecimal = 25D
+                ctl.SaveReturnDataXtraFeeOnly()
+                dl.Settings.BTOnlyNo_R_Returns = bOnlyNoR
+                dl.Settings.CountyName = sCounty
+            End Sub)
+        Assert.Equal("0 P", Scalar("SELECT CONCAT(CAST(Fee4Amount AS int), ' ', Status) FROM tblReturn WHERE ReturnID = " & iReturn))
+    End Sub
+
 End Class
 
 ' A request to a page of the site's folder, with a session, as the host would give it (Server.MapPath, Redirect).
