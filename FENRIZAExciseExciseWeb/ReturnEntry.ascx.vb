@@ -687,9 +687,10 @@ Partial Public Class ReturnEntry
     Private Sub InsReturnMessage_PreRenderContent(ByRef psContent As String) Handles InsReturnMessage.PreRenderContent
         Dim myDataLayer = DataLayer
         ' Standard replacements run first. The return, account and period-rate fields are then
-        ' replaced in the result.
+        ' replaced in the result when a return is loaded.
         psContent = ExciseWebGlobal.DoStandardTextReplacement(psContent, Me.Page)
 
+        If _Return Is Nothing Then Exit Sub
         Dim fc As New FENRIZALib.FieldsCollection
         _Return.AddToFieldsCollection(fc)
         _Return.GetAccount.AddToFieldsCollection(fc)

@@ -511,12 +511,13 @@ Partial Class ReturnEntryMobile
     End Sub
 
     ''' <summary>
-    ''' Standard replacements run first, then the return, account and period-rate fields. _Return
-    ''' must be set.
+    ''' Standard replacements run first, then the return, account and period-rate fields when the
+    ''' return is on an account.
     ''' </summary>
     Private Sub InsReturnMessage_PreRenderContent(ByRef psContent As String) Handles InsReturnMessage.PreRenderContent
         With DataLayer
             psContent = ExciseWebGlobal.DoStandardTextReplacement(psContent, Page)
+            If _Return Is Nothing OrElse _Return.AccountID = 0 Then Exit Sub
             Dim fc As FieldsCollection = New FieldsCollection
             _Return.AddToFieldsCollection(fc)
             _Return.GetAccount().AddToFieldsCollection(fc)

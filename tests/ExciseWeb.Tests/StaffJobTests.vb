@@ -265,6 +265,14 @@ Public Class StaffJobTests
         Assert.Equal("0 P", Scalar("SELECT CONCAT(CAST(Fee4Amount AS int), ' ', Status) FROM tblReturn WHERE ReturnID = " & iReturn))
     End Sub
 
+    ' Return.aspx?AddNew=1 without an account, as staff open it to pick one: the return message renders with no return.
+    <Fact>
+    Public Sub ReturnEntry_ReturnMessage_NoReturnYet_Renders()
+        Dim args As Object() = {"Enter the amounts"}
+        OnSite(Sub(dl) GetType(ReturnEntry).GetMethod("InsReturnMessage_PreRenderContent", AnyMember).Invoke(New ReturnEntry(), args))
+        Assert.Equal("Enter the amounts", args(0))
+    End Sub
+
 End Class
 
 ' A request to a page of the site's folder, with a session, as the host would give it (Server.MapPath, Redirect).
