@@ -112,7 +112,7 @@ Public Class MoveReturn
 
     ''' <summary>
     ''' Exchanges account, year, month and type between the two returns, so each takes the other's
-    ''' slot. Returns False on any error, and no redirect follows.
+    ''' slot. Returns False on any error, which is shown, and no redirect follows.
     ''' </summary>
     Private Function SwapReturn(penalityMsg As String) As Boolean
         Try
@@ -144,7 +144,8 @@ Public Class MoveReturn
             End If
             _ToReturn.AddNote("GEN", "Return moved from " + sTo, False)
             Return True
-        Catch
+        Catch ex As Exception
+            lblError.Text = "Error moving return!" + ex.Message.ToString()
             Return False
         End Try
     End Function
