@@ -152,10 +152,17 @@ Partial Public Class RentalPropertyEdit
 
     Private _FieldDefaults As cFieldDefaults
     ''' <summary>
-    ''' Shared, so every instance of this control in the application domain uses this one value,
-    ''' across all requests and users. It is not kept per page or per user.
+    ''' Kept in the current request's items, like the page's hdnIsLOBAdded field, so one user's
+    ''' value never reaches another request.
     ''' </summary>
-    Shared _hdnIsLOBAdded As String
+    Shared Property _hdnIsLOBAdded As String
+        Get
+            Return CStr(HttpContext.Current.Items("hdnIsLOBAdded"))
+        End Get
+        Set(value As String)
+            HttpContext.Current.Items("hdnIsLOBAdded") = value
+        End Set
+    End Property
 #End Region
 
 End Class

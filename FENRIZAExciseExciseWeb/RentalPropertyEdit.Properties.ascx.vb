@@ -95,9 +95,8 @@ Partial Public Class RentalPropertyEdit
 
 
     ''' <summary>
-    ''' Shared, so one value is held for the whole application domain, not for each control or
-    ''' request. A value set while serving one user is seen by every other request until it is set
-    ''' again.
+    ''' Shared so the page can set it through the class name; the value is held for the current
+    ''' request only, not for other users' requests.
     ''' </summary>
     Public Shared Property IsLOBAdded As String
         Get
