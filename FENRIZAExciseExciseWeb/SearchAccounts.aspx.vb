@@ -23,9 +23,31 @@ Partial Public Class SearchAccounts
     Private _colIndexAlerts As Integer = -1
     Private _colIndexEditLink As Integer = 6
 
-    Private Shared _statusSearchDefaultToAll As Integer = -1
-    Private Shared _statusSearchRentalDefaultToAll As Integer = -1
-    Private Shared _statusSearchRentalFrequencyDefaultToAll As Integer = -1
+    ' Kept in the user's session (-1 until set), so they outlive the search's redirect and stay with one user.
+    Private Property _statusSearchDefaultToAll As Integer
+        Get
+            Return CInt(If(Session("SearchAccounts_statusSearchDefaultToAll"), -1))
+        End Get
+        Set(value As Integer)
+            Session("SearchAccounts_statusSearchDefaultToAll") = value
+        End Set
+    End Property
+    Private Property _statusSearchRentalDefaultToAll As Integer
+        Get
+            Return CInt(If(Session("SearchAccounts_statusSearchRentalDefaultToAll"), -1))
+        End Get
+        Set(value As Integer)
+            Session("SearchAccounts_statusSearchRentalDefaultToAll") = value
+        End Set
+    End Property
+    Private Property _statusSearchRentalFrequencyDefaultToAll As Integer
+        Get
+            Return CInt(If(Session("SearchAccounts_statusSearchRentalFrequencyDefaultToAll"), -1))
+        End Get
+        Set(value As Integer)
+            Session("SearchAccounts_statusSearchRentalFrequencyDefaultToAll") = value
+        End Set
+    End Property
 
     Private Function FetchValidEditAccountStatusesForUser() As DataTable
 

@@ -273,6 +273,53 @@ Public Class StaffJobTests
         Assert.Equal("Enter the amounts", args(0))
     End Sub
 
+    ' A master page for a page run here: the title-bar settings a page makes are kept and shown nowhere.
+    Private Class PlainMaster
+        Inherits Web.UI.MasterPage
+        Implements IMasterPage
+        Public Property TitleBarIconSkin As String Implements IMasterPage.TitleBarIconSkin
+        Public ReadOnly Property TitleBar As IUserTitleBar Implements IMasterPage.TitleBar
+        Public ReadOnly Property GoClicked As Boolean Implements IMasterPage.GoClicked
+        Public Property ShowAdminUser As Boolean Implements IMasterPage.ShowAdminUser
+    End Class
+
+    ' SearchAccounts.aspx for a staff user in a session of its own, with fresh controls and the payment frequencies
+    ' All, M, Q and A (the one given picked); the handlers named run. Returns the payment frequency then selected.
+    Private Shared Function SearchAccountsFrequency(psPicked As String, ParamArray psHandlers() As String) As String
+        Dim sSelected As String = ""
+        OnSite(
+            Sub(dl)
+                ExciseWebGlobal.CurrentUser().UserType = "Employee"
+                Dim page As New SearchAccounts()
+                For Each f In GetType(Web.UI.Page).GetFields(AnyMember)
+                    For Each o As Object In {HttpContext.Current, HttpContext.Current.Request, HttpContext.Current.Response}
+                        If f.FieldType Is o.GetType() Then f.SetValue(page, o)
+                    Next
+                    If f.Name = "masterPageFile" Then f.SetValue(page, "~/ExciseMaster.Master")
+                    If f.Name = "masterPage" Then f.SetValue(page, New PlainMaster())
+                Next
+                For Each prop In GetType(SearchAccounts).GetProperties(AnyMember).Where(Function(p) p.CanWrite AndAlso p.PropertyType.Namespace = "System.Web.UI.WebControls")
+                    prop.SetValue(page, Activator.CreateInstance(prop.PropertyType))
+                Next
+                Dim ddl As Web.UI.WebControls.DropDownList = GetType(SearchAccounts).GetProperty("ddlPaymentFrequency", AnyMember).GetValue(page)
+                ddl.Items.AddRange({New Web.UI.WebControls.ListItem("All", "ALL"), New Web.UI.WebControls.ListItem("M"), New Web.UI.WebControls.ListItem("Q"), New Web.UI.WebControls.ListItem("A")})
+                ddl.SelectedValue = psPicked
+                For Each sHandler In psHandlers
+                    GetType(SearchAccounts).GetMethod(sHandler, AnyMember).Invoke(page, {Nothing, EventArgs.Empty})
+                Next
+                sSelected = ddl.SelectedValue
+            End Sub)
+        Return sSelected
+    End Function
+
+    ' SearchAccounts.aspx: a user searches by payment frequency Q and gets Q back; another user who then opens the
+    ' page gets All.
+    <Fact>
+    Public Sub SearchAccounts_FrequencySearched_StaysWithThatUser()
+        Assert.Equal("Q", SearchAccountsFrequency("Q", "btnSearch_Click", "Page_PreRender"))
+        Assert.Equal("ALL", SearchAccountsFrequency("ALL", "Page_PreRender"))
+    End Sub
+
 End Class
 
 ' A request to a page of the site's folder, with a session, as the host would give it (Server.MapPath, Redirect).
