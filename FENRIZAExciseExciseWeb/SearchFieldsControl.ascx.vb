@@ -92,10 +92,11 @@ Partial Public Class controls_SearchParameters
     End Property
 
     ''' <summary>
-    ''' Controls and FieldValues are rebuilt before DoSearch handlers run, so they read the values
-    ''' just computed.
+    ''' Posted control values are read into FieldValues, then controls and FieldValues are rebuilt
+    ''' before DoSearch handlers run, so they read the values just computed.
     ''' </summary>
     Protected Sub btnSearch_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnSearch.Click
+        ParseEntryTable(phEntryTable.Controls)
         BuildFieldItems()
         RaiseEvent DoSearch()
     End Sub

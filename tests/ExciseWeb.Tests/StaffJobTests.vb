@@ -320,6 +320,29 @@ Public Class StaffJobTests
         Assert.Equal("ALL", SearchAccountsFrequency("ALL", "Page_PreRender"))
     End Sub
 
+    ' Reports.aspx's Run after a new date is typed in the first of the report's two date boxes (query 2): the report
+    ' gets the date typed.
+    <Fact>
+    Public Sub SearchFields_Run_TakesTheValuesTyped()
+        Dim sName As String = "", sValue As String = ""
+        OnSite(
+            Sub(dl)
+                Dim ctl As New controls_SearchParameters()
+                For Each sControl In {"phEntryTable", "CollapseStart", "btnSearch"}
+                    Dim prop = GetType(controls_SearchParameters).GetProperty(sControl, AnyMember)
+                    prop.SetValue(ctl, Activator.CreateInstance(prop.PropertyType))
+                Next
+                ctl.QueryID = 2
+                ctl.BuildFieldItems()
+                Dim picker = GetType(controls_SearchParameters).GetProperty("phEntryTable", AnyMember).GetValue(ctl).Controls(0).Rows(0).Cells(1).Controls(0)
+                picker.SelectedDate = #1/2/2020#
+                sName = CStr(picker.ID).Split("_"c).Last
+                GetType(controls_SearchParameters).GetMethod("btnSearch_Click", AnyMember).Invoke(ctl, {Nothing, EventArgs.Empty})
+                sValue = ctl.FieldValues(sName).FieldValue
+            End Sub)
+        Assert.Equal(#1/2/2020#, CDate(sValue))
+    End Sub
+
 End Class
 
 ' A request to a page of the site's folder, with a session, as the host would give it (Server.MapPath, Redirect).
