@@ -1505,15 +1505,15 @@ Public Class cAccountingDate
                         oPayment.ConvenienceFees = dConvenienceFees
                         oPayment.ConfirmationNumber = sConfirmationNumber
                         oPayment.Save()
-                    End If
 
-                    'Verify if we need to send an EMail to client about doing this payment
-                    If Not oUser Is Nothing AndAlso oUser.EmailRequested Then
-                        Me.EmailPayment(oUser.EMailAddress, oUser.UserName, oPayment)
-                    End If
+                        'Verify if we need to send an EMail to client about doing this payment
+                        If Not oUser Is Nothing AndAlso oUser.EmailRequested Then
+                            Me.EmailPayment(oUser.EMailAddress, oUser.UserName, oPayment)
+                        End If
 
-                    pPending.Save()
-                    total = oPayment.PaymentAmount
+                        pPending.Save()
+                        total = oPayment.PaymentAmount
+                    End If
                 End If
             End If
         End If

@@ -209,6 +209,28 @@ Public Class CloseDayJobTests
         Assert.Equal({"A"}, statuses.ToArray())
     End Sub
 
+    ' The close of a day whose e-check provider settles later: an e-check the provider accepts but that posts no
+    ' payment (its payment type no longer allows scheduling) adds nothing, and the close goes on with the rest.
+    <Fact>
+    Public Sub PendingEcheck_AcceptedButNotPosted_CloseGoesOn()
+        Dim day As cAccountingDate = NewDay()
+        day.PrimaryDate = day.PrimaryDate.AddYears(-100) ' not saved: no other pending payment is due by this date
+        _dl.Settings.ECheckPaymentProvider = "ProcessBILL2PAY"
+        _dl.Settings.ECheckTestMode = True
+        _dl.Globals.PaymentTypes.GetByCode("ECHECK").AllowSchedule = False
+        Dim r As cReturn = NewAccount(_dl, "closeday").CreateNewReturn(2026, 1, "R")
+        r.Save()
+        For Each type As String In {"ECHECK", "ACH"}
+            Dim pp As New cPendingPayment(_dl.DataBase, _dl.Globals)
+            pp.PaymentType = type : pp.Amount = 10D : pp.Status = "PENDING" : pp.PaymentSource = "E"
+            pp.ScheduledDate = day.PrimaryDate : pp.AsOfDate = Now.Date
+            pp.Save()
+            pp.AddAllocation(10D, r.ID)
+            pp.Save()
+        Next
+        Assert.Equal(10D, day.ProcessPendingPayments(_dl.SettingsGroup))
+    End Sub
+
 End Class
 
 ' A batch job run as RunJobs.aspx runs it (a tblBatchLog row, Conduct, Finished): the method
