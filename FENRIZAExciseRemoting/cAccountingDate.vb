@@ -439,16 +439,17 @@ Public Class cAccountingDate
             Dim dAmount As Decimal = 0D
             For Each rRow In pDT.Rows
                 Try
-                    iCount += 1
-                    SetPercentDone(iCount, pDT.Rows.Count)
-                    iT7Count = iT7Count + 1
-                    lCountyRT = lCountyRT + CLng(rRow("ABARouting").ToString().Substring(0, 8))
                     dAmount = CDec(rRow("PaymentAmount"))
-                    ' Zero-amount rows write no entry and add nothing to the debit total.
+                    ' Zero-amount rows write no entry and add nothing to the entry count, the
+                    ' entry hash, the record count or the debit total.
                     If dAmount = 0 Then
                         sbLine.Remove(0, sbLine.Length())
                         Continue For
                     End If
+                    iCount += 1
+                    SetPercentDone(iCount, pDT.Rows.Count)
+                    iT7Count = iT7Count + 1
+                    lCountyRT = lCountyRT + CLng(rRow("ABARouting").ToString().Substring(0, 8))
 
                     dTotalPayments += CDec(rRow("PaymentAmount").ToString())
 
@@ -508,7 +509,7 @@ Public Class cAccountingDate
             'END BATCH CONTROL RECORD
 
             'FILE CONTROL REC
-            Dim iFCBC As Integer = ((14 + pDT.Rows.Count()) \ 10)
+            Dim iFCBC As Integer = ((14 + iCount) \ 10)
             sbLine.Remove(0, sbLine.Length())
             sbLine.Append("9")
             sbLine.Append("000001")
@@ -529,7 +530,7 @@ Public Class cAccountingDate
 
             'PADDING FOR FILE CONTROL REC
             Dim l9Line As Integer = 0
-            Dim lRecCount As Integer = (4 + pDT.Rows.Count())
+            Dim lRecCount As Integer = (4 + iCount)
 
             If lRecCount < 10 Then
                 l9Line = (10 - lRecCount)

@@ -209,6 +209,19 @@ Public Class CloseDayJobTests
         Assert.Equal({"A"}, statuses.ToArray())
     End Sub
 
+    ' CloseAccountingDay's "just build the ACH file": a zero-amount row writes no entry, and the control records
+    ' count and hash only the entries written.
+    <Fact>
+    Public Sub AchTextFile_ZeroAmountRowIsLeftOutOfTheControlRecords()
+        Dim day As cAccountingDate = NewDay()
+        Dim sql As String = "SELECT '111000025' AS ABARouting, 'CHECKING' AS AccountType, '123456789' AS AccountNumber, 40.25 AS PaymentAmount, 1 AS PaymentID, 'A' AS AccountHolderName " &
+                            "UNION ALL SELECT '021000021', 'SAVINGS', '987654321012', 0, 2, 'B'"
+        Assert.Equal(40.25D, day.ProcessACHJustBuildTextFile(sql, day.PrimaryDate))
+        Dim lines As String() = IO.File.ReadAllLines(IO.Path.Combine(IO.Path.GetTempPath(), "achFile_" & day.PrimaryDate.ToShortDateString().Replace("/", "_") & ".txt"))
+        Assert.Equal(10, lines.Length)
+        Assert.Equal("000001" & "0011100002" & "000000004025", lines.Single(Function(l) l.StartsWith("8")).Substring(4, 28))
+    End Sub
+
     ' The close of a day whose e-check provider settles later: an e-check the provider accepts but that posts no
     ' payment (its payment type no longer allows scheduling) adds nothing, and the close goes on with the rest.
     <Fact>
