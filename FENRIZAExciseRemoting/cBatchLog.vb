@@ -777,7 +777,7 @@ WHERE a.accountid = __accountid__
     Public Function GetQueryText(queryKey As String) As String
         Dim qrytext As String = String.Empty
         Dim qry As String
-        qry = "select top(1) querykey From [tblQuery] (nolock) Where [QueryKey] =@parQueryKey "
+        qry = "select top(1) querytext From [tblQuery] (nolock) Where [QueryKey] =@parQueryKey "
         Using sqlconnection As New SqlClient.SqlConnection(Me._DB.GetConnectionStringFull)
             sqlconnection.Open()
             Using cmd = sqlconnection.CreateCommand
@@ -787,7 +787,7 @@ WHERE a.accountid = __accountid__
                 Using dr = cmd.ExecuteReader
                     If dr.HasRows Then
                         While dr.Read
-                            qrytext = dr.Item("querykey").ToString.Trim()
+                            qrytext = dr.Item("querytext").ToString.Trim()
                         End While
 
                     End If

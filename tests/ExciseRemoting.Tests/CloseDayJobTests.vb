@@ -342,4 +342,18 @@ Public Class RunJobTests
         Assert.Equal(letters, CInt(made))
     End Sub
 
+    ' CreateBtSeptemberLR runs the text of its stored query, so GetQueryText gives that text, not the key.
+    <Fact>
+    Public Sub GetQueryText_GivesTheStoredQueryText()
+        Dim key As String = "Text" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Dim cmd = _dl.DataBase.GetCommand("INSERT INTO tblQuery (QueryKey, Description, QueryType, QueryText) VALUES (@Key, 'Batch query', 'Batch', 'SELECT 1')")
+        cmd.Parameters.Add(_dl.DataBase.Param("Key", key))
+        _dl.DataBase.ExecuteNonQuery(cmd)
+        Dim text As String = New cBatchLog(_dl.DataBase, _dl.Globals).GetQueryText(key)
+        cmd = _dl.DataBase.GetCommand("DELETE FROM tblQuery WHERE QueryKey = @Key")
+        cmd.Parameters.Add(_dl.DataBase.Param("Key", key))
+        _dl.DataBase.ExecuteNonQuery(cmd)
+        Assert.Equal("SELECT 1", text)
+    End Sub
+
 End Class
