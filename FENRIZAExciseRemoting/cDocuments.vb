@@ -40,6 +40,7 @@ Public Class cDocuments
     End Function
 
     Function AddNewBitmap(poSourceObject As FENRIZABaseClassItem, pBytes As Byte()(), psDescription As String, psType As String, infoMessages As System.Collections.Specialized.StringCollection) As Boolean
+        Dim lReturn As Boolean = False
         Try
             ' infoMessages must not be Nothing, because both this line and the Catch use it
             ' and the Catch would throw again.
@@ -55,14 +56,14 @@ Public Class cDocuments
                 ' copies it into each page's ImageType.
                 .DocumentType = "image/tiff"
 
-                .StoreBitmap(pBytes, cDocument.DocumentOverwriteTypes.Overwrite, infoMessages)
+                lReturn = .StoreBitmap(pBytes, cDocument.DocumentOverwriteTypes.Overwrite, infoMessages)
             End With
 
         Catch ex As Exception
             infoMessages.Add("AddNewBitmap() ERROR" & ex.Message)
         End Try
         infoMessages.Add("END - AddNewBitmap() ")
-
+        Return lReturn
     End Function
 End Class
 

@@ -137,4 +137,21 @@ Public Class CorrespondenceImageJobTests
         End Try
     End Sub
 
+    ' SaveScantoDB: AddNewBitmap answers True once the scan is stored.
+    <Fact>
+    Public Sub AddNewBitmap_ReturnsTrueWhenStored()
+        Dim acct As cAccount = _dl.CF.NewcAccount
+        acct.Load(1)
+        Dim page As Byte()
+        Using bmp As New Drawing.Bitmap(20, 10), ms As New IO.MemoryStream
+            bmp.Save(ms, Drawing.Imaging.ImageFormat.Png)
+            page = ms.ToArray
+        End Using
+        Dim stored As Boolean = acct.ImageDocuments.AddNewBitmap(acct, New Byte()() {page}, "Stored scan", "AccountImage", New Specialized.StringCollection)
+        Dim reloaded As cDocuments = _dl.CF.NewcDocuments
+        reloaded.LoadDocumentsFor(acct)
+        reloaded.Cast(Of cDocument).Last(Function(d) d.DocumentDescription = "Stored scan").Delete(True)
+        Assert.True(stored)
+    End Sub
+
 End Class
