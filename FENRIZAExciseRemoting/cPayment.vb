@@ -587,7 +587,7 @@ Public Class cPayment
                         remainingAmount = SetAppliedAmount(remainingAmount, tPaymentAllocation.Fee1Applied, tPaymentAllocation.Fee1Balance)
                     Case Me.GlobalClass.Settings.Fee2Position(sCustomPayApplyWaterfall)
                         remainingAmount = SetAppliedAmount(remainingAmount, tPaymentAllocation.Fee2Applied, tPaymentAllocation.Fee2Balance)
-                    Case Me.GlobalClass.Settings.Fee3Position
+                    Case Me.GlobalClass.Settings.Fee3Position(sCustomPayApplyWaterfall)
                         remainingAmount = SetAppliedAmount(remainingAmount, tPaymentAllocation.Fee3Paid, tPaymentAllocation.Fee3Balance)
                     Case Me.GlobalClass.Settings.TaxPrincipalPosition(sCustomPayApplyWaterfall)
                         remainingAmount = SetAppliedAmount(remainingAmount, tPaymentAllocation.PrincipalApplied, tPaymentAllocation.PrincipalBalance)

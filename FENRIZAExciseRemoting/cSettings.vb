@@ -97,6 +97,17 @@ Partial Public Class cSettings
             Return iPos
         End Get
     End Property
+    Public ReadOnly Property Fee3Position(PaymentApplyOrder As String) As Integer
+        Get
+            Dim iPos As Integer = 0
+
+            iPos = InStr(PaymentApplyOrder.Trim, "3")
+            If (iPos = 0) Then
+                iPos = 6
+            End If
+            Return iPos
+        End Get
+    End Property
     Public ReadOnly Property CurrentAccountingDate(pGlobals As cGlobal) As cAccountingDate
         Get
             Dim lAccountingDates As cAccountingDates

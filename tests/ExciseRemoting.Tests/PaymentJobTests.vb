@@ -149,4 +149,19 @@ Public Class PaymentJobTests
         Assert.Equal(expected, PaymentProviders.RequiresDelayedAction(provider))
     End Sub
 
+    ' An apply order per return type (PaymentApplyOrder_R = "3TIP12") pays fee 3 at its own first step.
+    <Fact>
+    Public Sub ApplyOrderByReturnType_PaysFee3AtItsStep()
+        _dl.Settings.PaymentApplyOrderEnableByReturnType = True
+        _dl.Settings.Cast(Of cSetting).First(Function(s) s.SettingKey = "PaymentApplyOrder_R").SettingValue = "3TIP12"
+        Dim ret = NewReturn(NewAccount(_dl, "paytest"), 6, 1000D)
+        ret.Fee3Amount = 5D
+        ret.RecalcBalance(True, False, False)
+        ret.Save()
+        Dim p As cPayment = NewCheckPayment(5D)
+        p.AddPaymentAllocation(5D, ret, "", Nothing)
+        Dim r = _dl.CF.NewcReturn() : r.Load(ret.ID)
+        Assert.Equal(5D, r.Fee3Paid)
+    End Sub
+
 End Class
