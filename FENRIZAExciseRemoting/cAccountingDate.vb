@@ -266,7 +266,7 @@ Public Class cAccountingDate
             'END BATCH CONTROL RECORD
 
             'FILE CONTROL REC
-            Dim iFCBC As Integer = ((14 + pDT.Rows.Count()) \ 10)
+            Dim iFCBC As Integer = ((13 + pDT.Rows.Count()) \ 10)
             sbLine.Remove(0, sbLine.Length())
             sbLine.Append("9")
             sbLine.Append("000001")
@@ -298,7 +298,7 @@ Public Class cAccountingDate
             ElseIf lRecCount > 10 Then
                 Dim lMod As Integer = (lRecCount \ 10)
                 lMod = (lMod * 10)
-                l9Line = (10 - (lRecCount - lMod))
+                l9Line = (10 - (lRecCount - lMod)) Mod 10
             End If
 
             If l9Line > 0 Then
@@ -509,7 +509,7 @@ Public Class cAccountingDate
             'END BATCH CONTROL RECORD
 
             'FILE CONTROL REC
-            Dim iFCBC As Integer = ((14 + iCount) \ 10)
+            Dim iFCBC As Integer = ((13 + iCount) \ 10)
             sbLine.Remove(0, sbLine.Length())
             sbLine.Append("9")
             sbLine.Append("000001")
@@ -539,7 +539,7 @@ Public Class cAccountingDate
             ElseIf lRecCount > 10 Then
                 Dim lMod As Integer = (lRecCount \ 10)
                 lMod = (lMod * 10)
-                l9Line = (10 - (lRecCount - lMod))
+                l9Line = (10 - (lRecCount - lMod)) Mod 10
             End If
 
             If l9Line > 0 Then

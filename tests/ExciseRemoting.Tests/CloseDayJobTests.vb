@@ -222,6 +222,18 @@ Public Class CloseDayJobTests
         Assert.Equal("000001" & "0011100002" & "000000004025", lines.Single(Function(l) l.StartsWith("8")).Substring(4, 28))
     End Sub
 
+    ' The same file with six payments: the ten records fill one block, so no filler line follows and the file
+    ' control record gives one block.
+    <Fact>
+    Public Sub AchTextFile_TenRecords_MakeOneBlock()
+        Dim day As cAccountingDate = NewDay()
+        Dim sql As String = String.Join(" UNION ALL ", Enumerable.Repeat("SELECT '111000025' AS ABARouting, 'CHECKING' AS AccountType, '123456789' AS AccountNumber, 1.25 AS PaymentAmount, 1 AS PaymentID, 'A' AS AccountHolderName", 6))
+        Assert.Equal(7.5D, day.ProcessACHJustBuildTextFile(sql, day.PrimaryDate))
+        Dim lines As String() = IO.File.ReadAllLines(IO.Path.Combine(IO.Path.GetTempPath(), "achFile_" & day.PrimaryDate.ToShortDateString().Replace("/", "_") & ".txt"))
+        Assert.Equal(10, lines.Count(Function(l) l <> ""))
+        Assert.Equal("9000001000001", lines.Last(Function(l) l <> "").Substring(0, 13))
+    End Sub
+
     ' The close of a day whose e-check provider settles later: an e-check the provider accepts but that posts no
     ' payment (its payment type no longer allows scheduling) adds nothing, and the close goes on with the rest.
     <Fact>
