@@ -107,7 +107,7 @@ Public Class AdminEditorJobTests
     <Fact>
     Public Sub CustomRights_DatabaseUnreachable_Fails()
         Dim dl As New ExciseDataLayer(True, DatabaseFixture.ConnectionString)
-        GetType(ExciseDataLayer).GetField("_ConnectionString", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(dl, "Data Source=127.0.0.1,1;Initial Catalog=Excise;User ID=sa;Password=excise")
+        GetType(ExciseDataLayer).GetField("_ConnectionString", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(dl, "Data Source=127.0.0.1,1;Initial Catalog=Excise;User ID=sa;Password=excise;Connect Timeout=1")
         Assert.ThrowsAny(Of Exception)(Sub() Call New RightsCustom().AddNewRightsWithDefaults(dl))
     End Sub
 

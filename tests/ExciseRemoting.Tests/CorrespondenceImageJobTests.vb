@@ -111,7 +111,8 @@ Public Class CorrespondenceImageJobTests
         End Try
     End Sub
 
-    ' SaveScantoDB: each posted page becomes a TIF page of one new document, numbered in order.
+    ' SaveScantoDB: each posted page becomes a TIF page of one new document, numbered in order, and AddNewBitmap
+    ' answers True.
     <Fact>
     Public Sub AddNewBitmap_StoresEachScannedPageAsTif()
         Dim acct As cAccount = _dl.CF.NewcAccount
@@ -123,35 +124,19 @@ Public Class CorrespondenceImageJobTests
         End Using
         Dim docs As cDocuments = acct.ImageDocuments
         Dim messages As New Specialized.StringCollection
-        docs.AddNewBitmap(acct, New Byte()() {page, page, Nothing}, "Test scan", "AccountImage", messages)
+        Dim stored As Boolean = docs.AddNewBitmap(acct, New Byte()() {page, page, Nothing}, "Test scan", "AccountImage", messages)
 
         Dim reloaded As cDocuments = _dl.CF.NewcDocuments
         reloaded.LoadDocumentsFor(acct)
         Dim doc As cDocument = reloaded.Cast(Of cDocument).Last(Function(d) d.DocumentDescription = "Test scan")
         Try
+            Assert.True(stored)
             Assert.Equal("image/tiff", doc.DocumentType)
             Assert.Equal({1, 2}, doc.Images.Cast(Of cImage).Select(Function(i) i.SequenceNumber).ToArray)
             Assert.All(doc.Images.Cast(Of cImage), Sub(i) Assert.Equal("TIF", i.ImageFormat))
         Finally
             doc.Delete(True)
         End Try
-    End Sub
-
-    ' SaveScantoDB: AddNewBitmap answers True once the scan is stored.
-    <Fact>
-    Public Sub AddNewBitmap_ReturnsTrueWhenStored()
-        Dim acct As cAccount = _dl.CF.NewcAccount
-        acct.Load(1)
-        Dim page As Byte()
-        Using bmp As New Drawing.Bitmap(20, 10), ms As New IO.MemoryStream
-            bmp.Save(ms, Drawing.Imaging.ImageFormat.Png)
-            page = ms.ToArray
-        End Using
-        Dim stored As Boolean = acct.ImageDocuments.AddNewBitmap(acct, New Byte()() {page}, "Stored scan", "AccountImage", New Specialized.StringCollection)
-        Dim reloaded As cDocuments = _dl.CF.NewcDocuments
-        reloaded.LoadDocumentsFor(acct)
-        reloaded.Cast(Of cDocument).Last(Function(d) d.DocumentDescription = "Stored scan").Delete(True)
-        Assert.True(stored)
     End Sub
 
 End Class

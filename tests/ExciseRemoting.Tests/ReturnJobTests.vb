@@ -137,14 +137,15 @@ Public Class ReturnJobTests
         Assert.StartsWith("1 First Street" & vbCrLf & "Town, FL 32000", reloaded.PropertyFullAddress)
     End Sub
 
-    ' The $recalcreturn summary (FENRIZASupport) shows the tax due on its Total Tax line, not the taxable receipts.
+    ' The $recalcreturn summary (FENRIZASupport) shows the tax due on its Total Tax line, not the taxable receipts,
+    ' beside the period's tax rate (3) shown as 3.0%.
     <Fact>
     Public Sub TextSummary_TotalTaxLineShowsTaxDue()
         Dim ret As cReturn = _account.CreateNewReturn(2026, 11, "R")
         ret.GrossReceipts = 4321D
         ret.AsOfDate = New Date(2026, 12, 14)
         ret.Save()
-        Assert.Contains("): " & 129.63D.ToString("c") & " Balance", ret.GetTextSummary())
+        Assert.Contains("Total Tax/Balance (" & 0.03.ToString("0.0%") & "): " & 129.63D.ToString("c") & " Balance", ret.GetTextSummary())
     End Sub
 
     ' An amend-down allocation's principal comes back from AllocationExistForAmendToAdjustCredit as given.
@@ -155,13 +156,6 @@ Public Class ReturnJobTests
         Dim interest, penalty, principal As Decimal
         Assert.True(ret.AllocationExistForAmendToAdjustCredit(_account.ID, ret.ID, interest, penalty, principal))
         Assert.Equal(20D, principal)
-    End Sub
-
-    ' The summary's tax rate is the period's percentage (3), shown as 3.0%.
-    <Fact>
-    Public Sub TextSummary_ShowsTaxRateAsPercent()
-        Dim ret As cReturn = _account.CreateNewReturn(2026, 11, "R")
-        Assert.Contains("Total Tax/Balance (" & 0.03.ToString("0.0%") & ")", ret.GetTextSummary())
     End Sub
 
 End Class
