@@ -218,6 +218,7 @@ Partial Public Class controls_SearchParameters
                     End If
                     txtEntryBox.Text = sValue
                     oInputControl = txtEntryBox
+                    AddHandler txtEntryBox.TextChanged, AddressOf EntriesChanged
             End Select
 
 

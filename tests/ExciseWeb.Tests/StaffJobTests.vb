@@ -343,6 +343,38 @@ Public Class StaffJobTests
         Assert.Equal(#1/2/2020#, CDate(sValue))
     End Sub
 
+    ' The search control of a List query made here, whose text fields have the names given, built with its boxes.
+    Private Shared Function SearchFieldsBuilt(ParamArray psFields() As String) As controls_SearchParameters
+        Dim iQuery = Insert("INSERT INTO tblQuery (QueryKey, Description, QueryType, QueryText) VALUES (@p0, 'Search fields test', 'List', 'SELECT a.AccountID FROM tblAccount a')", "fields" & Guid.NewGuid.ToString("N").Substring(0, 8))
+        For Each sField In psFields
+            Insert("INSERT INTO tblQueryField (QueryID, FieldName, FieldQuestion, FieldType, Required, WildCardSearch) VALUES (@p0, @p1, @p1, 'string', 0, 0)", iQuery, sField)
+        Next
+        Dim ctl As New controls_SearchParameters()
+        For Each sControl In {"phEntryTable", "CollapseStart", "btnSearch"}
+            Dim prop = GetType(controls_SearchParameters).GetProperty(sControl, AnyMember)
+            prop.SetValue(ctl, Activator.CreateInstance(prop.PropertyType))
+        Next
+        ctl.QueryID = iQuery
+        ctl.BuildFieldItems()
+        Return ctl
+    End Function
+
+    ' List.aspx with a query of two text boxes: a status typed in the first box, not the last one built, is taken
+    ' when that box reports its change.
+    <Fact>
+    Public Sub SearchFields_FirstOfTwoBoxesChanged_TakesTheValueTyped()
+        Dim sValue As String = ""
+        OnSite(
+            Sub(dl)
+                Dim ctl = SearchFieldsBuilt("Status", "Community")
+                Dim box = GetType(controls_SearchParameters).GetProperty("phEntryTable", AnyMember).GetValue(ctl).Controls(0).Rows(0).Cells(1).Controls(0)
+                box.Text = "N"
+                GetType(Web.UI.WebControls.TextBox).GetMethod("OnTextChanged", AnyMember).Invoke(box, {EventArgs.Empty})
+                sValue = ctl.FieldValues("Status").FieldValue
+            End Sub)
+        Assert.Equal("N", sValue)
+    End Sub
+
 End Class
 
 ' A request to a page of the site's folder, with a session, as the host would give it (Server.MapPath, Redirect).
