@@ -196,8 +196,8 @@ Partial Public Class controls_SearchParameters
                     RadDatePicker1.Calendar.ShowRowHeaders = False
                     RadDatePicker1.Visible = True
                     RadDatePicker1.Skin = "Office2007"
-                    ' ParseEntryTable takes the text after the last underscore as the field name,
-                    ' e.g. "dtPicker12_StartDate" gives "StartDate".
+                    ' ParseEntryTable takes the text after the first underscore as the field name,
+                    ' e.g. "dtPicker12_Start_Date" gives "Start_Date".
                     RadDatePicker1.ID = "dtPicker" & oField.QueryFieldID & "_" + oField.FieldName
                     If sValue.Length = 0 Then
                         dt = DateTime.Now
@@ -272,7 +272,7 @@ Partial Public Class controls_SearchParameters
                 Dim oRadDate As Telerik.Web.UI.RadDatePicker
                 oRadDate = CType(oCntrl, Telerik.Web.UI.RadDatePicker)
                 Dim sName As String = ""
-                sName = Right(oRadDate.ID, oRadDate.ID.Length - InStrRev(oRadDate.ID, "_"))
+                sName = Right(oRadDate.ID, oRadDate.ID.Length - InStr(oRadDate.ID, "_"))
                 Dim ofValue As clsField = FieldValues.Item(sName)
                 If IsNothing(ofValue) Then
                     ofValue = New clsField
@@ -290,7 +290,7 @@ Partial Public Class controls_SearchParameters
                 oTextBox = CType(oCntrl, System.Web.UI.WebControls.TextBox)
                 Dim sName As String = ""
 
-                sName = Right(oTextBox.ID, oTextBox.ID.Length - InStrRev(oTextBox.ID, "_"))
+                sName = Right(oTextBox.ID, oTextBox.ID.Length - InStr(oTextBox.ID, "_"))
 
                 Dim ofValue As clsField = FieldValues.Item(sName)
                 If IsNothing(ofValue) Then

@@ -375,6 +375,20 @@ Public Class StaffJobTests
         Assert.Equal("N", sValue)
     End Sub
 
+    ' Search on a query whose field is named Acct_Status: the status typed is that field's value.
+    <Fact>
+    Public Sub SearchFields_FieldNameWithUnderscore_TakesTheValueTyped()
+        Dim sValue As String = ""
+        OnSite(
+            Sub(dl)
+                Dim ctl = SearchFieldsBuilt("Acct_Status")
+                GetType(controls_SearchParameters).GetProperty("phEntryTable", AnyMember).GetValue(ctl).Controls(0).Rows(0).Cells(1).Controls(0).Text = "N"
+                GetType(controls_SearchParameters).GetMethod("btnSearch_Click", AnyMember).Invoke(ctl, {Nothing, EventArgs.Empty})
+                sValue = ctl.FieldValues("Acct_Status").FieldValue
+            End Sub)
+        Assert.Equal("N", sValue)
+    End Sub
+
 End Class
 
 ' A request to a page of the site's folder, with a session, as the host would give it (Server.MapPath, Redirect).
