@@ -168,8 +168,6 @@ Imports FENRIZA.SharedRemoting.Attributes
 
 
 	Public Overrides Sub Delete(Optional ByVal bSave As Boolean = False)
-        GlobalClass.DeleteTackOnItems(Me) 'Delete any tacked on items (Notes, Relationships)
-
         For Each oAcct In Accounts
 		oAcct.Delete(bSave)
 	Next

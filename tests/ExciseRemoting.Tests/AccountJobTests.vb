@@ -129,4 +129,17 @@ Public Class AccountJobTests
         Assert.Equal(1, _dl.LoadAccountByAccountID(manager.ID).ManagedAccountTable.Count)
     End Sub
 
+    ' A user's delete that is not saved (Delete(False)) keeps the notes tacked on the user; the saved delete removes them.
+    <Fact>
+    Public Sub UserDelete_NotesGoOnlyWithTheSavedDelete()
+        Dim user = NewUser()
+        Dim note As New cNote(_dl.DataBase, _dl.Globals) With {.NoteText = "On the user", .NoteLinkTable = user.GetTableName(), .NoteLinkID = user.ID}
+        note.Save()
+        Dim sCount As String = "SELECT COUNT(*) FROM tblNote WHERE NoteID = " & note.ID
+        user.Delete(False)
+        Assert.Equal(1, CInt(_dl.DataBase.ExecuteScalar(sCount)))
+        user.Delete(True)
+        Assert.Equal(0, CInt(_dl.DataBase.ExecuteScalar(sCount)))
+    End Sub
+
 End Class
