@@ -180,6 +180,7 @@ Public Class PropertyAccountPicker
                         lblInvalidEntry.Visible = True
                         _ValidCoupon = False
                         _AccountID = 0
+                        txtAccount.Text = ""
                         _AccountUserID = 0
                         ReturnPicker1.AutoPostBack = False
                         _DoPostBack = False
@@ -275,6 +276,7 @@ Public Class PropertyAccountPicker
                     lblInvalidEntry.Visible = True
                     _ValidCoupon = False
                     _AccountID = 0
+                    txtAccount.Text = ""
 
 
                 End If

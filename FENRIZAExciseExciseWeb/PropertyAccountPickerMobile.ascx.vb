@@ -237,8 +237,10 @@ Partial Public Class PropertyAccountPickerMobile
                     lblInvalidEntry.Text = "Account # " & _AccountID & " does not exist"
                     lblInvalidEntry.Visible = True
                     _ValidCoupon = False
-                    ' Clearing the ID turns off auto postback below.
+                    ' Clearing the ID turns off auto postback below; clearing the box keeps AccountID
+                    ' from giving the rejected account.
                     _AccountID = 0
+                    txtAccount.Text = ""
                 End If
             End If
 

@@ -48,4 +48,36 @@ Public Class AccountJobTests
         End Try
     End Sub
 
+    ' Return.aspx's account picker (PropertyAccountPicker), a taxpayer entering another user's account: it is
+    ' rejected, and the picker gives the page no account.
+    <Fact>
+    Public Sub PropertyAccountPicker_AnotherUsersAccount_GivesNoAccount()
+        Dim dl As New ExciseDataLayer(True, DatabaseFixture.ConnectionString) With {.SettingsGroup = "Default"}
+        Dim ctx = SiteRequest.NewContext("Return.aspx", dl)
+        Try
+            Dim mine = NewAccount(dl, "pickmine"), theirs = NewAccount(dl, "picktheirs")
+            dl.CurrentUser.UserID = mine.UserID
+            dl.CurrentUser.UserCode = "pickmine"
+            ' Signed in: the session's user, with the data layer the site keeps for the session.
+            ctx.Cache("DL_" & ctx.Session.SessionID) = dl
+            ctx.Session("LoggedInUser") = dl.CurrentUser
+            Dim picker As New PropertyAccountPicker() With {.Page = New Web.UI.Page()}
+            Dim flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+            ' The markup's controls, fresh, in the picker and in its period picker.
+            Dim returnPicker As New ReturnPicker()
+            For Each ctl As Object In {picker, returnPicker}
+                For Each prop In ctl.GetType().GetProperties(flags).Where(Function(p) p.CanWrite AndAlso GetType(Web.UI.Control).IsAssignableFrom(p.PropertyType))
+                    prop.SetValue(ctl, If(prop.PropertyType Is GetType(ReturnPicker), returnPicker, Activator.CreateInstance(prop.PropertyType)))
+                Next
+            Next
+            picker.AccountID = theirs.AccountID
+            picker.InitControl()
+            Assert.False(picker.ValidCoupon)
+            Assert.Equal(0, picker.AccountID)
+        Finally
+            ctx.Cache.Remove("DL_" & ctx.Session.SessionID)
+            Web.HttpContext.Current = Nothing
+        End Try
+    End Sub
+
 End Class
