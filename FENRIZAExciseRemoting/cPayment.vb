@@ -518,22 +518,22 @@ Public Class cPayment
             End If
 
             If (loPaymentAllocation.InterestOwed - loPaymentAllocation.InterestApplied) <> 0 Then
-                loPaymentAllocation.InterestApplied = loPaymentAllocation.InterestApplied
+                loPaymentAllocation.InterestApplied = loPaymentAllocation.InterestOwed
                 loPaymentAllocation.InterestBalance = 0.0
             End If
 
             If (loPaymentAllocation.Fee1Owed - loPaymentAllocation.Fee1Applied) <> 0 Then
-                loPaymentAllocation.Fee1Applied = loPaymentAllocation.Fee1Applied
+                loPaymentAllocation.Fee1Applied = loPaymentAllocation.Fee1Owed
                 loPaymentAllocation.Fee1Balance = 0.0
             End If
 
             If (loPaymentAllocation.Fee2Owed - loPaymentAllocation.Fee2Applied) <> 0 Then
-                loPaymentAllocation.Fee2Applied = loPaymentAllocation.Fee2Applied
+                loPaymentAllocation.Fee2Applied = loPaymentAllocation.Fee2Owed
                 loPaymentAllocation.Fee2Balance = 0.0
             End If
 
             If (loPaymentAllocation.Fee3Amount - loPaymentAllocation.Fee3Paid) <> 0 Then
-                loPaymentAllocation.Fee3Paid = loPaymentAllocation.Fee3Paid
+                loPaymentAllocation.Fee3Paid = loPaymentAllocation.Fee3Amount
                 loPaymentAllocation.Fee3Balance = 0.0
             End If
             loPaymentAllocation.Save()

@@ -149,6 +149,26 @@ Public Class PaymentJobTests
         Assert.Equal(expected, PaymentProviders.RequiresDelayedAction(provider))
     End Sub
 
+    ' AdminPayment: a check 0.50 short (inside ShortageThreshold) pays the return off; fee 1, last in the
+    ' order TIP12, is then applied in full on the allocation, as penalty and principal are.
+    <Fact>
+    Public Sub ShortPaymentInsideThreshold_AppliesTheFeeLeftShortInFull()
+        Dim ret = NewReturn(NewAccount(_dl, "paytest"), 7, 1000D)
+        ret.Fee1Type = "LF"
+        ret.Fee1Amount = 5D
+        ret.RecalcBalance(True, False, False)
+        ret.Save()
+        Dim amount As Decimal = ret.Balance - 0.5D
+        Dim p As cPayment = NewCheckPayment(amount)
+        p.AddPaymentAllocation(amount, ret, "", Nothing)
+
+        Dim again As cPayment = _dl.CF.NewcPayment()
+        again.Load(p.ID)
+        Dim alloc As cPaymentAllocation = again.PaymentAllocations.Items(0)
+        Assert.Equal(5D, alloc.Fee1Owed)
+        Assert.Equal(5D, alloc.Fee1Applied)
+    End Sub
+
     ' An apply order per return type (PaymentApplyOrder_R = "3TIP12") pays fee 3 at its own first step.
     <Fact>
     Public Sub ApplyOrderByReturnType_PaysFee3AtItsStep()
