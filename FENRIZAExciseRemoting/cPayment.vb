@@ -205,6 +205,7 @@ Public Class cPayment
 
                     If loAlloc.ReturnClass.Status = "P" Then
                         loAlloc.ReturnClass.Status = "B"
+                        loAlloc.ReturnClass.Save()
                     End If
                 End If
             Next

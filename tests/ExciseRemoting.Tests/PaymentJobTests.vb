@@ -81,6 +81,27 @@ Public Class PaymentJobTests
         Assert.Equal(due, r.Balance)
     End Sub
 
+    ' EditPayment: voiding a second payment on a return the first one paid in full moves the return from P
+    ' to B, and the move is kept.
+    <Fact>
+    Public Sub Void_OfASecondPaymentOnAPaidReturn_KeepsTheMoveFromPToB()
+        Dim ret = NewReturn(NewAccount(_dl, "paytest"), 8, 1200D)
+        Dim id = ret.ID
+        Dim due = ret.Balance
+        NewCheckPayment(due).AddPaymentAllocation(due, ret, "", Nothing)
+        Dim paid = _dl.CF.NewcReturn() : paid.Load(id)
+        Assert.Equal("P", paid.Status)
+        Dim p As cPayment = NewCheckPayment(10D)
+        p.AddPaymentAllocation(10D, paid, "", Nothing)
+
+        Dim again As cPayment = _dl.CF.NewcPayment()
+        again.Load(p.ID)
+        again.MakeVoidPayment(False, False)
+
+        Dim r = _dl.CF.NewcReturn() : r.Load(id)
+        Assert.Equal("B", r.Status)
+    End Sub
+
     ' PaymentDetail: a taxpayer without the voids right gets the allocations without voids and
     ' reversals, even after the full list was read for the same payments.
     <Fact>
