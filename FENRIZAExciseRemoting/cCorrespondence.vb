@@ -260,7 +260,7 @@ Public Class cCorrespondence
     ''' <summary>
     ''' Fills myEmail.EmailAttachment with the folder files named in staticFiles, followed by
     ''' tAttchFromDbList. Any exception inside the Try leaves the email with no attachments at
-    ''' all rather than a partial list, and the send still goes ahead.
+    ''' all rather than a partial list, and is thrown on, so the letter is not sent.
     ''' </summary>
     Public Sub AddAttachments(myEmail As FENRIZA.[Shared].Utilities.SendEmail, ByVal templateKey As String, tAttchFromDbList As List(Of System.Net.Mail.Attachment), staticFiles As String)
         Dim lstAllPosibleAttachments As New System.Collections.Specialized.StringCollection
@@ -314,6 +314,7 @@ Public Class cCorrespondence
             Next
         Catch ex As Exception
             myEmail.EmailAttachment = Nothing
+            Throw
         End Try
     End Sub
 

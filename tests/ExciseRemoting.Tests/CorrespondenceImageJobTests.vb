@@ -85,6 +85,24 @@ Public Class CorrespondenceImageJobTests
         End Try
     End Sub
 
+    ' A letter's form file (AttachedForms) that cannot be read, here held open by another writer, stops the
+    ' letter rather than letting it go out without any of its attachments.
+    <Fact>
+    Public Sub AddAttachments_UnreadableFormFile_IsNotDroppedSilently()
+        Dim dir As String = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid.ToString("N")) & "/"
+        _dl.Globals.BaseReportPath = dir
+        Dim letter As New cCorrespondence(_dl.DataBase, _dl.Globals)
+        Dim form As String = IO.Path.Combine(letter.GetAttachmentPath("_Attachments"), "form.pdf")
+        Dim mail As New FENRIZA.Shared.Utilities.SendEmail
+        Try
+            Using IO.File.Open(form, IO.FileMode.Create, IO.FileAccess.ReadWrite, IO.FileShare.None)
+                Assert.ThrowsAny(Of IO.IOException)(Sub() letter.AddAttachments(mail, "", New List(Of Net.Mail.Attachment), "form.pdf"))
+            End Using
+        Finally
+            IO.Directory.Delete(dir, True)
+        End Try
+    End Sub
+
     ' UploadAttachment: a file becomes one document whose page is linked to it; executables are refused.
     <Theory>
     <InlineData("pdf", True)>
