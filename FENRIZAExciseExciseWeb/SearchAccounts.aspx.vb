@@ -22,6 +22,9 @@ Partial Public Class SearchAccounts
     Private _colIndexCommunity As Integer = -1
     Private _colIndexAlerts As Integer = -1
     Private _colIndexEditLink As Integer = 6
+    ' The FROM and WHERE of the last search and its command (for the parameters), which the custom export filters by.
+    Private _searchFromWhere As String = String.Empty
+    Private _searchCommand As Common.DbCommand = Nothing
 
     ' Kept in the user's session (-1 until set), so they outlive the search's redirect and stay with one user.
     Private Property _statusSearchDefaultToAll As Integer
@@ -620,6 +623,8 @@ Partial Public Class SearchAccounts
         If defaultJoin Then
             source = source & " INNER JOIN  tblRentalProperty ON tblAccount.AccountID = tblRentalProperty.AccountID "
         End If
+        _searchFromWhere = source & " " & whereString
+        _searchCommand = cmd
 
         Dim sParsedSortExpression As String = GetParsedSortExpression()
         If sParsedSortExpression.Trim = "" Then
@@ -863,6 +868,9 @@ Partial Public Class SearchAccounts
         End If
         Dim whereCriteria As String = String.Empty
 
+        ' The accounts the search itself finds, by all its criteria (community, notes, managing type, rental fields...).
+        PopulateGrid(0, False, False)
+        whereCriteria &= $" tblAccount.AccountID IN (SELECT tblAccount.AccountID FROM {_searchFromWhere}) {ddlsearchtypeSelectedValue} "
         If ddlStatusSelectedValue <> String.Empty Then
             whereCriteria &= $" tblAccount.Status=@ExportStatus {ddlsearchtypeSelectedValue} "
         End If
@@ -895,6 +903,9 @@ Partial Public Class SearchAccounts
             sqlCommand.Parameters.AddWithValue("@ExportUserName", txtUserNameText)
             sqlCommand.Parameters.AddWithValue("@ExportDescription", txtDescriptionText)
             sqlCommand.Parameters.AddWithValue("@ExportPhone", txtPhoneNumberText)
+            For Each param As Common.DbParameter In _searchCommand.Parameters
+                sqlCommand.Parameters.AddWithValue(param.ParameterName, param.Value)
+            Next
             Using da As New SqlDataAdapter(sqlCommand)
                 da.Fill(dt)
             End Using

@@ -320,6 +320,43 @@ Public Class StaffJobTests
         Assert.Equal("ALL", SearchAccountsFrequency("ALL", "Page_PreRender"))
     End Sub
 
+    ' SearchAccounts.aspx?an=...&c=XIN, then Export To Excel Custom (query AccountExport / Export): the export holds the
+    ' account of community XIN the search found, not the one of another community.
+    <Fact>
+    Public Sub SearchAccounts_CustomExport_KeepsToTheSearchedCommunity()
+        Dim sTag = Guid.NewGuid.ToString("N").Substring(0, 10), output As New IO.MemoryStream()
+        Dim iQuery = Insert("INSERT INTO tblQuery (QueryKey, Description, QueryType, QueryText) VALUES ('AccountExport', 'test', 'Export', 'SELECT tblAccount.Name FROM tblAccount INNER JOIN tblUser ON tblUser.UserID = tblAccount.UserID')")
+        OnSite(
+            Sub(dl)
+                Dim u = NewUser(3)
+                Insert("INSERT INTO tblAccount (UserID, Name, Status, Community) VALUES (@p0, @p1, 'A', 'XIN')", u.UserID, sTag & "In")
+                Insert("INSERT INTO tblAccount (UserID, Name, Status, Community) VALUES (@p0, @p1, 'A', 'XOUT')", u.UserID, sTag & "Out")
+                HttpContext.Current.RewritePath("/SearchAccounts.aspx", "", "c=XIN&an=" & sTag)
+                HttpContext.Current.Response.Filter = output
+                Dim page As New SearchAccounts()
+                For Each f In GetType(Web.UI.Page).GetFields(AnyMember)
+                    For Each o As Object In {HttpContext.Current, HttpContext.Current.Request, HttpContext.Current.Response}
+                        If f.FieldType Is o.GetType() Then f.SetValue(page, o)
+                    Next
+                Next
+                For Each f In GetType(SearchAccounts).GetFields(AnyMember).Where(Function(p) p.FieldType.Namespace = "System.Web.UI.WebControls")
+                    f.SetValue(page, Activator.CreateInstance(f.FieldType))
+                Next
+                Dim info As New PagingResultsInfo()
+                For Each f In GetType(PagingResultsInfo).GetFields(AnyMember).Where(Function(p) p.FieldType.Namespace = "System.Web.UI.HtmlControls")
+                    f.SetValue(info, Activator.CreateInstance(f.FieldType))
+                Next
+                GetType(SearchAccounts).GetField("_PagingResultsInfo1", AnyMember).SetValue(page, info)
+                DirectCast(GetType(SearchAccounts).GetField("_ddlCommunity", AnyMember).GetValue(page), Web.UI.WebControls.DropDownList).Items.Add("XIN")
+                GetType(SearchAccounts).GetMethod("lnkExportToExcelCustom_Click", AnyMember).Invoke(page, {Nothing, EventArgs.Empty})
+                HttpContext.Current.Response.Flush()
+            End Sub)
+        Scalar("DELETE FROM tblQuery WHERE QueryID = " & iQuery)
+        Dim sExport = Text.Encoding.UTF8.GetString(output.ToArray())
+        Assert.Contains(sTag & "In", sExport)
+        Assert.DoesNotContain(sTag & "Out", sExport)
+    End Sub
+
     ' Reports.aspx's Run after a new date is typed in the first of the report's two date boxes (query 2): the report
     ' gets the date typed.
     <Fact>
