@@ -161,9 +161,8 @@ Public Class EditQueries
     End Sub
 
     Private Sub CreateNewSubItem()
-        ' Does nothing when the sub-grid has no rows. FillSubGrid hides the button that calls this
-        ' in that case.
-        If grdSubItems.Rows.Count > 0 Then
+        ' Does nothing when no query is in edit in the main grid; a query with no fields yet gets its first one here.
+        If grvItems.EditIndex >= 0 Then
             Dim tQueryFields As cQueryFields = Globals.Queries.Items(0).QueryFields
             Dim newItem As cQueryField
             newItem = tQueryFields.CreateNew
@@ -197,7 +196,7 @@ Public Class EditQueries
 
     ''' <summary>
     ''' gridID is Int16, so a query ID above 32767 throws an OverflowException when passed in. A
-    ''' query with no fields hides the label, the New button and the sub-grid.
+    ''' query with no fields hides the label and the sub-grid but keeps the New button, for its first field.
     ''' </summary>
     Private Sub FillSubGrid(ByVal gridID As Int16)
         Dim cmd As DbCommand
@@ -215,7 +214,7 @@ Public Class EditQueries
             grdSubItems.DataBind()
         Else
             lblQF.Visible = False
-            btnNewSubItem.Visible = False
+            btnNewSubItem.Visible = True
             grdSubItems.Visible = False
         End If
     End Sub

@@ -211,6 +211,33 @@ Public Class StaffJobTests
         Assert.Equal(sBefore, Scalar("SELECT COUNT(*) FROM tblTaxAuthority"))
     End Sub
 
+    ' EditQueries.aspx: Edit on a query that has no fields yet, then New Sub Item: the button shows and the query gets its first field.
+    <Fact>
+    Public Sub EditQueries_QueryWithoutFields_NewSubItemAddsTheFirst()
+        Dim sTag = "Q" & Guid.NewGuid.ToString("N").Substring(0, 10), bShown As Boolean
+        Dim iQuery = Insert("INSERT INTO tblQuery (QueryKey, Description, QueryType, QueryText) VALUES (@p0, 'test', @p0, 'SELECT 1')", sTag)
+        Dim controls As New Dictionary(Of String, Object)
+        OnSite(
+            Sub(dl)
+                Dim page As New EditQueries()
+                For Each sControl In {"ddlGroups", "grvItems", "grdSubItems", "lblQF", "btnNewSubItem"}
+                    Dim prop = GetType(EditQueries).GetProperty(sControl, AnyMember)
+                    controls(sControl) = Activator.CreateInstance(prop.PropertyType)
+                    prop.SetValue(page, controls(sControl))
+                Next
+                controls("ddlGroups").Items.Add(sTag)
+                controls("grvItems").DataKeyNames = {"QueryID"}
+                GetType(EditQueries).GetMethod("grvItems_RowEditing", AnyMember).Invoke(page, {Nothing, New Web.UI.WebControls.GridViewEditEventArgs(0)})
+                bShown = controls("btnNewSubItem").Visible
+                GetType(EditQueries).GetMethod("btnNewSubItem_Click", AnyMember).Invoke(page, {Nothing, EventArgs.Empty})
+            End Sub)
+        Dim sFields = Scalar("SELECT COUNT(*) FROM tblQueryField WHERE QueryID = " & iQuery)
+        Scalar("DELETE FROM tblQueryField WHERE QueryID = " & iQuery)
+        Scalar("DELETE FROM tblQuery WHERE QueryID = " & iQuery)
+        Assert.True(bShown)
+        Assert.Equal("1", sFields)
+    End Sub
+
     ' ErrorLog.aspx?raw=... for staff who are not administrators: the grid shows the error log, not the query's result.
     <Fact>
     Public Sub ErrorLog_Raw_StaffNotAdministrator_ShowsTheErrorLog()
