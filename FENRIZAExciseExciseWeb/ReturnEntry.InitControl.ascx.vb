@@ -407,13 +407,13 @@ Partial Class ReturnEntry
     End Sub
 
     Public Sub HandlePreRenderIssues()
-        pnlJavaScript.Visible = Me.PropertyAccount.ValidCoupon
+        pnlJavaScript.Visible = Me.PropertyAccount.ValidCoupon AndAlso _Return IsNot Nothing
         If pnlJavaScript.Visible Then
             SetUpClientJavaScript()
         Else
             ' The master page must contain an HtmlGenericControl named "BodyMaster", otherwise
-            ' htmlBody is Nothing. Without a valid coupon the onload handler is dropped, because
-            ' the script panel it calls is hidden.
+            ' htmlBody is Nothing. Without a valid coupon or a loaded return the onload handler is
+            ' dropped, because the script panel it calls is hidden.
             Dim htmlBody As HtmlGenericControl = CType(Page.Master.FindControl("BodyMaster"), HtmlGenericControl)
             If htmlBody.Attributes("onload") IsNot Nothing Then
                 htmlBody.Attributes.Remove("onload")

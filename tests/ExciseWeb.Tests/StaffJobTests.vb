@@ -300,6 +300,29 @@ Public Class StaffJobTests
         Assert.Equal("Enter the amounts", args(0))
     End Sub
 
+    ' Return.aspx?addnew=1 when a taxpayer picks an account before a period: the account is valid but no return is
+    ' loaded, so the calculation script, which reads the return's rates, is withheld.
+    <Fact>
+    Public Sub ReturnEntry_AccountPickedNoReturnYet_WithholdsTheScript()
+        Dim pnl As New Web.UI.WebControls.Panel()
+        OnSite(
+            Sub(dl)
+                Dim page As New Web.UI.Page(), master As New PlainMaster()
+                master.Controls.Add(New Web.UI.HtmlControls.HtmlGenericControl("body") With {.ID = "BodyMaster"})
+                For Each f In GetType(Web.UI.Page).GetFields(AnyMember)
+                    If f.Name = "masterPageFile" Then f.SetValue(page, "~/ExciseMaster.Master")
+                    If f.Name = "masterPage" Then f.SetValue(page, master)
+                Next
+                Dim picker As New PropertyAccountPicker()
+                GetType(PropertyAccountPicker).GetField("_ValidCoupon", AnyMember).SetValue(picker, True)
+                Dim ctl As New ReturnEntry() With {.Page = page}
+                GetType(ReturnEntry).GetProperty("PropertyAccount", AnyMember).SetValue(ctl, picker)
+                GetType(ReturnEntry).GetProperty("pnlJavaScript", AnyMember).SetValue(ctl, pnl)
+                ctl.HandlePreRenderIssues()
+            End Sub)
+        Assert.False(pnl.Visible)
+    End Sub
+
     ' A master page for a page run here: the title-bar settings a page makes are kept and shown nowhere.
     Private Class PlainMaster
         Inherits Web.UI.MasterPage
