@@ -260,6 +260,10 @@ Public Class cPayment
         If Not _Documents Is Nothing Then
             _Documents.Save()
         End If
+
+        If Not _PaymentAllocations Is Nothing Then
+            _PaymentAllocations.Save()
+        End If
         Return iReturnValue
     End Function
 

@@ -102,6 +102,29 @@ Public Class PaymentJobTests
         Assert.Equal("B", r.Status)
     End Sub
 
+    ' EditPayment: voiding a second payment that overpaid a paid return takes its overage back off the
+    ' account's credit.
+    <Fact>
+    Public Sub Void_OfASecondPaymentOnAPaidReturn_TakesItsOverageOffTheCredit()
+        Dim acct = NewAccount(_dl, "paytest")
+        Dim ret = NewReturn(acct, 8, 1200D)
+        Dim id = ret.ID
+        Dim due = ret.Balance
+        NewCheckPayment(due).AddPaymentAllocation(due, ret, "", Nothing)
+        Dim paid = _dl.CF.NewcReturn() : paid.Load(id)
+        Dim p As cPayment = NewCheckPayment(10D)
+        p.AddPaymentAllocation(10D, paid, "", Nothing)
+        Dim credited = _dl.CF.NewcAccount() : credited.Load(acct.ID)
+        Assert.Equal(10D, credited.AvailableCredit)
+
+        Dim again As cPayment = _dl.CF.NewcPayment()
+        again.Load(p.ID)
+        again.MakeVoidPayment(False, False)
+
+        Dim a = _dl.CF.NewcAccount() : a.Load(acct.ID)
+        Assert.Equal(0D, a.AvailableCredit)
+    End Sub
+
     ' PaymentDetail: a taxpayer without the voids right gets the allocations without voids and
     ' reversals, even after the full list was read for the same payments.
     <Fact>
