@@ -795,9 +795,10 @@ Partial Class ReturnEntryMobile
     End Sub
 
     Public Sub HandlePreRenderIssues()
-        ' Without a valid coupon no client script is emitted, so the master's body onload is
-        ' removed to stop it calling missing functions. The master must contain "BodyMaster".
-        pnlJavaScript.Visible = PropertyAccount.ValidCoupon
+        ' Without a valid coupon or a loaded return no client script is emitted, so the master's
+        ' body onload is removed to stop it calling missing functions. The master must contain
+        ' "BodyMaster".
+        pnlJavaScript.Visible = PropertyAccount.ValidCoupon AndAlso _Return IsNot Nothing
         If pnlJavaScript.Visible Then
             SetUpClientJavaScript()
         Else

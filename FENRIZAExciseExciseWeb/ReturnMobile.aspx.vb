@@ -385,11 +385,12 @@ Partial Class _ReturnMobile
             ' AU returns need CreateAUReturns. All other types need CreateReturns.
             If (ExciseWebGlobal.CurrentUser.Rights.CanAccess("CreateReturns") And ReturnEntry1.ReturnType <> "AU") Or (ExciseWebGlobal.CurrentUser.Rights.CanAccess("CreateAUReturns") And ReturnEntry1.ReturnType = "AU") Then
                 Me.Page.Title = "Enter Tax Return"
-                ' With no account chosen yet, an unsaved blank return is used so the account
-                ' picker can be shown.
+                ' With no account chosen yet, an unsaved blank return is kept by the page and the
+                ' entry control is not bound to it, so only the account picker is used.
                 If _AccountID = 0 Then
                     _ActiveReturn = dl.CF.NewcReturn
                     _ActiveReturn.ReturnType = ReturnEntry1.ReturnType
+                    Exit Sub
                 Else
                     ' An inactive account gets no new return unless the type is AU. The page falls
                     ' back to _ReturnID instead.

@@ -323,6 +323,46 @@ Public Class StaffJobTests
         Assert.False(pnl.Visible)
     End Sub
 
+    ' ReturnMobile.aspx?addnew=1 when a taxpayer picks an account before a period: on that postback the page has no
+    ' account yet, so, as Return.aspx, it binds no blank return to the entry control (whose postback restyling reads the
+    ' return's account), and the calculation script is withheld once the picker holds the account.
+    <Fact>
+    Public Sub ReturnEntryMobile_AccountPickedNoReturnYet_BindsNoReturnAndWithholdsTheScript()
+        Dim ctl As New ReturnEntryMobile(), pnl As New Web.UI.WebControls.Panel()
+        OnSite(
+            Sub(dl)
+                HttpContext.Current.RewritePath("/ReturnMobile.aspx", "", "addnew=1")
+                ExciseWebGlobal.CurrentUser().Rights = New FENRIZALib.FENRIZARights()
+                ExciseWebGlobal.CurrentUser().Rights.Add("CreateReturns", FENRIZALib.FENRIZARight.PermissionFull)
+                Dim page As New _ReturnMobile(), master As New PlainMaster(), picker As New PropertyAccountPickerMobile(), periods As New ReturnPickerMobile()
+                master.Controls.Add(New Web.UI.HtmlControls.HtmlGenericControl("body") With {.ID = "BodyMaster"})
+                For Each f In GetType(Web.UI.Page).GetFields(AnyMember)
+                    If f.Name = "masterPageFile" Then f.SetValue(page, "~/ExciseMaster.Master")
+                    If f.Name = "masterPage" Then f.SetValue(page, master)
+                    If f.Name = "isPostBack" Then f.SetValue(page, True)
+                    If f.FieldType Is GetType(HttpRequest) Then f.SetValue(page, HttpContext.Current.Request)
+                    If f.FieldType Is GetType(HttpResponse) Then f.SetValue(page, HttpContext.Current.Response)
+                Next
+                ' Every control of the page, the entry control and its pickers is a fresh one; then they are put together.
+                For Each o As Object In {page, ctl, picker, periods}
+                    For Each prop In o.GetType().GetProperties(AnyMember Or Reflection.BindingFlags.DeclaredOnly).Where(Function(pp) pp.CanWrite AndAlso GetType(Web.UI.Control).IsAssignableFrom(pp.PropertyType))
+                        prop.SetValue(o, Activator.CreateInstance(prop.PropertyType))
+                    Next
+                Next
+                ctl.Page = page
+                GetType(PropertyAccountPickerMobile).GetProperty("ReturnPicker1", AnyMember).SetValue(picker, periods)
+                GetType(ReturnEntryMobile).GetProperty("PropertyAccount", AnyMember).SetValue(ctl, picker)
+                GetType(ReturnEntryMobile).GetProperty("pnlJavaScript", AnyMember).SetValue(ctl, pnl)
+                GetType(_ReturnMobile).GetProperty("ReturnEntry1", AnyMember).SetValue(page, ctl)
+                GetType(_ReturnMobile).GetField("_AddNew", AnyMember).SetValue(page, True)
+                page.LoadAccountData()
+                GetType(PropertyAccountPickerMobile).GetField("_ValidCoupon", AnyMember).SetValue(picker, True)
+                ctl.HandlePreRenderIssues()
+            End Sub)
+        Assert.Null(ctl.ReturnClass)
+        Assert.False(pnl.Visible)
+    End Sub
+
     ' A master page for a page run here: the title-bar settings a page makes are kept and shown nowhere.
     Private Class PlainMaster
         Inherits Web.UI.MasterPage
