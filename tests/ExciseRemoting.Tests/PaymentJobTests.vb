@@ -81,37 +81,17 @@ Public Class PaymentJobTests
         Assert.Equal(due, r.Balance)
     End Sub
 
-    ' EditPayment: voiding a second payment on a return the first one paid in full moves the return from P
-    ' to B, and the move is kept.
+    ' EditPayment: voiding a second payment that overpaid a return the first one paid in full moves the
+    ' return from P to B, and the move is kept; the overage comes back off the account's credit.
     <Fact>
     Public Sub Void_OfASecondPaymentOnAPaidReturn_KeepsTheMoveFromPToB()
-        Dim ret = NewReturn(NewAccount(_dl, "paytest"), 8, 1200D)
-        Dim id = ret.ID
-        Dim due = ret.Balance
-        NewCheckPayment(due).AddPaymentAllocation(due, ret, "", Nothing)
-        Dim paid = _dl.CF.NewcReturn() : paid.Load(id)
-        Assert.Equal("P", paid.Status)
-        Dim p As cPayment = NewCheckPayment(10D)
-        p.AddPaymentAllocation(10D, paid, "", Nothing)
-
-        Dim again As cPayment = _dl.CF.NewcPayment()
-        again.Load(p.ID)
-        again.MakeVoidPayment(False, False)
-
-        Dim r = _dl.CF.NewcReturn() : r.Load(id)
-        Assert.Equal("B", r.Status)
-    End Sub
-
-    ' EditPayment: voiding a second payment that overpaid a paid return takes its overage back off the
-    ' account's credit.
-    <Fact>
-    Public Sub Void_OfASecondPaymentOnAPaidReturn_TakesItsOverageOffTheCredit()
         Dim acct = NewAccount(_dl, "paytest")
         Dim ret = NewReturn(acct, 8, 1200D)
         Dim id = ret.ID
         Dim due = ret.Balance
         NewCheckPayment(due).AddPaymentAllocation(due, ret, "", Nothing)
         Dim paid = _dl.CF.NewcReturn() : paid.Load(id)
+        Assert.Equal("P", paid.Status)
         Dim p As cPayment = NewCheckPayment(10D)
         p.AddPaymentAllocation(10D, paid, "", Nothing)
         Dim credited = _dl.CF.NewcAccount() : credited.Load(acct.ID)
@@ -121,6 +101,8 @@ Public Class PaymentJobTests
         again.Load(p.ID)
         again.MakeVoidPayment(False, False)
 
+        Dim r = _dl.CF.NewcReturn() : r.Load(id)
+        Assert.Equal("B", r.Status)
         Dim a = _dl.CF.NewcAccount() : a.Load(acct.ID)
         Assert.Equal(0D, a.AvailableCredit)
     End Sub
